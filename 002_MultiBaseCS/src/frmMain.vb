@@ -1,0 +1,350 @@
+Imports System.Data.OleDb
+Imports Microsoft.VisualBasic.FileIO
+
+#Region " Namespaces "
+
+Imports NORNERIO.MultiBaseCS.BaseClasses.clsEnums
+Imports NORNERIO.MultiBaseCS.BaseClasses
+Imports NORNERIO.MultiBaseCS.Forms
+Imports NORNERIO.MultiBaseCS.Forms.BatBase
+Imports NORNERIO.MultiBaseCS.Forms.BirdBase
+Imports NORNERIO.MultiBaseCS.Interfaces
+Imports NORNERIO.MultiBaseCS.UserControls
+Imports NORNERIO.Standard.Components.Forms
+Imports NORNERIO.Standard.KryptonEx
+Imports NORNERIO.Standard.Controls
+Imports NORNERIO.Standard.Components.Imaging
+Imports ComponentFactory.Krypton.Toolkit
+
+Imports System.ComponentModel
+Imports Microsoft.Web.WebView2.WinForms
+Imports Microsoft.Web.WebView2.Core
+Imports Microsoft.WindowsAPICodePack.Controls.WindowsForms
+Imports Microsoft.WindowsAPICodePack.Shell
+Imports System.Data.SqlClient
+
+Imports DevExpress.Utils.Animation
+Imports DevExpress.XtraSplashScreen
+
+#End Region
+
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Partial Public Class frmMain
+    Inherits ComponentFactory.Krypton.Toolkit.KryptonForm
+
+#Region " Variablen/Objekte "
+
+#Region " Globale Variablen "
+
+    ' Splashscreen
+    Private _Splash As frmSplash
+
+    ' KryptonEx
+    Private _Ribbon As clsRibbon
+
+    ' KryptonPanels
+    Private _Panels As Dictionary(Of KryptonPanel, String)
+
+    ' EPSG-Liste im RubbonGroupComboBox
+    Private _EPSGCombos As Dictionary(Of Object, ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox)
+
+    ''' <summary>
+    ''' Adding a key that is already present throws an ArgumentException. Use the indexer to
+    ''' overwrite an entry, or ContainsKey to test for it first.
+    ''' </summary>
+    Private _Controls As Dictionary(Of String, System.Windows.Forms.Control)
+
+    ' Dient zur Auswahl der Module
+    Public WithEvents _ContextMenuModulauswahl As ContextMenuStrip
+    ''' <summary>
+    ''' These menus are public and WithEvents. Assigning a new menu from outside moves every
+    ''' Handles binding to it, and assigning Nothing detaches them without any error.
+    ''' </summary>
+    Public WithEvents _ContextMenuBundeslandauswahl As ContextMenuStrip
+    Public WithEvents _ContextMenuListeDetailModus As ContextMenuStrip
+    Public WithEvents _ContextMenuGISWMSServices As ContextMenuStrip
+
+    ' Klasse mit der Oberfläche
+    Public WithEvents _App As clsApplication
+
+    ' WebView
+    ' *********************************************************************
+    Public WithEvents _Browser As Microsoft.Web.WebView2.WinForms.WebView2
+
+    ' Windows Explorer
+    ' *********************************************************************
+    Public WithEvents _Explorer As Microsoft.WindowsAPICodePack.Controls.WindowsForms.ExplorerBrowser
+
+#End Region
+
+#Region " Klassen deklarieren "
+
+    Public WithEvents _Regionen As ctlRegionen
+
+    ' Baustein für MultiBaseCS-Applikationen
+    Public WithEvents _Auswertungen As ctlAnalysis
+
+    ' Module
+    Public WithEvents _BatBase As ctlBatBase
+    Public WithEvents _BirdBase As ctlBirdBase
+    Public WithEvents _Briefe As Briefe_List
+    Public WithEvents _Eingabe As ctlEingabe
+    Public WithEvents _Etiketten As ctlEtiketten
+    Public WithEvents _ExportMap As ctlExportMap
+    Public WithEvents _FFHMonitoring As ctlFFHMonitoring
+    Public WithEvents _FileManager As FileManager
+    Public WithEvents _Gruppe As ctlGruppe
+    Public WithEvents _Herausgabe As clsHerausgabe
+    Public WithEvents _Importe As Importe_List
+    Public WithEvents _ImportBirdBase As ctlImportBirdBase
+    Public WithEvents _Karte As OverViewMap
+    Public WithEvents _Liste As ctlListe
+    Public WithEvents _MapGlobal As clsMap
+    Public WithEvents _MonitoringWolf As ctlMonitoring
+    Public WithEvents _OrteUndGebiete As ctlOrteUndGebiete
+    Public WithEvents _Referenzpflege As ctlReferenzEditor
+    Public WithEvents _Stammdaten As ctlMasterData
+    Public WithEvents _WebTileKarte As GMapMap
+    Public WithEvents _Zusatzmodule As ctlZusatzmodule
+    ''' <summary>
+    ''' Private WithEvents, unlike most module fields here, so only this class can replace the
+    ''' instance and with it the Handles bindings.
+    ''' </summary>
+    Private WithEvents _Testlauf As clsTestKlasse
+    Private WithEvents _KorrekturElemente As KorrekturElemente_List
+    Public WithEvents _Fischkataster As ctlFischkataster
+
+    ' Datenimport
+    Public WithEvents _Import As clsImport
+
+    ' Datenexport
+    Public WithEvents _Export As clsExport
+    ''' <summary>
+    ''' Each new edit form assigned here takes over the Handles bindings. The previous form
+    ''' stops reporting its events to this class.
+    ''' </summary>
+    Public WithEvents _EditDataFile As frmEditDataFile
+
+    ' ProgressBar
+    Public WithEvents _ProgressBar As frmProgress
+    Public WithEvents _ProgressBarEx As ctlProgress
+
+    ' Timer
+    Public WithEvents _Timer_Connect_Database As System.Windows.Forms.Timer
+    ''' <summary>
+    ''' Windows Forms timers raise Tick on the UI thread and only while Enabled. A slow Tick
+    ''' handler freezes the whole window.
+    ''' </summary>
+    Public WithEvents _Timer_Start As System.Windows.Forms.Timer
+    Public WithEvents _Timer_Background As System.Windows.Forms.Timer
+    Public WithEvents _Timer_TaskDialog As System.Windows.Forms.Timer
+    Public WithEvents _Timer_Description As System.Windows.Forms.Timer
+
+    ' Comboboxen
+    Private WithEvents _Combo_Browser_URL As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
+    Private WithEvents _Combo_Liste_MaxList As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
+    Private WithEvents _Combo_Orte_MaxOrte As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
+    Private WithEvents _Combo_Auswertungen_ChartSeries As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
+    Private WithEvents _Combo_Orte_Ortstypen As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
+    Private WithEvents _Combo_Orte_Geometrietypen As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
+    Private WithEvents _Combo_GIS_EPSG As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
+    Private WithEvents _Combo_Importe_Importtypen As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
+    Private WithEvents _Combo_Importe_Jahre As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
+    Private WithEvents _Combo_Stammdaten_MaxList As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
+    ''' <summary>
+    ''' Also not WithEvents, so events of this button spec reach code only through AddHandler.
+    ''' </summary>
+    Private _Button_Modul_Function As ComponentFactory.Krypton.Toolkit.ButtonSpecAny
+
+    'Hilfe zu Stammdaten
+    Private _Stammdatenauswahl As eMasterData
+
+    ''' <summary>
+    ''' Not declared WithEvents, so no Handles clause can bind to this form's events. Handlers
+    ''' must be attached with AddHandler and removed when the instance is replaced.
+    ''' </summary>
+    Private _EditOrt As frmEditOrt
+
+#End Region
+
+#Region " Konstanten "
+
+    ''' <summary>
+    ''' Const values are fixed when the code is compiled. Another edition or type needs a
+    ''' rebuild and cannot be switched at run time.
+    ''' </summary>
+    Private Const cAppEdition As eAppEdition = eAppEdition.NotSpecified
+    Private Const cAppType As eAppType = eAppType.MultiBaseCS
+    Private Const cHelpPathWeb As String = "https://docs.example/server/"
+    Private Const cRegistryName As String = "MultiBaseCS.frmMain"
+    Private Const cTeamViewer As String = "TeamViewerQS.exe"
+
+    ''' <summary>
+    ''' Private constants, visible only within this class.
+    ''' </summary>
+    Private Const cErrorSource As String = "MultiBaseCS.Application"
+    Private Const cErrorModul As String = "frmMain"
+
+    Private Const cWindowsExtraTextVersion As String = ""
+
+    ''' <summary>
+    ''' User-facing messages. They are Private, so only this class shows them.
+    ''' </summary>
+    Private Const cMsgProgressHinweis As String = "Bitte beenden Sie erst den laufenden Prozess."
+    Private Const cMsgNoDataForExport As String = "Es sind keine Daten für den Export vorhanden."
+    Private Const cMsgNoDataForFilter As String = "Es sind keine Daten für die Filterung vorhanden."
+    Private Const cMsgExportErfolgreich As String = "Der Export wurde erfolgreich abgeschlossen."
+    Private Const cMsgKeineVerbindung As String = "Es konnte keine Verbindung mit der angegebenen MultiBaseCS-Datenbank hergestellt werden."
+
+    ''' <summary>
+    ''' As a Const, this flag cannot change at run time; another value needs a rebuild.
+    ''' </summary>
+    Private Const cSetOracleToCI As Boolean = False
+
+    ''' <summary>
+    ''' Status bar item names are kept as constants so every use in this class refers to the
+    ''' same string.
+    ''' </summary>
+    Private Const cStatusBar_StatusImage As String = "StatusBar_StatusImage"
+    Private Const cStatusBar_BrowserStatus As String = "StatusBar_BrowserStatus"
+    Private Const cStatusBar_DBMS As String = "StatusBar_DBMS"
+    Private Const cStatusBar_RowNums_Bundesland As String = "StatusBar_RowNums_Bundesland"
+    Private Const cStatusBar_Connection As String = "StatusBar_DB_Connection"
+    Private Const cStatusBar_Server_Time As String = "StatusBar_ServerTime"
+    Private Const cStatusBar_UserGroup As String = "StatusBar_UserGroup"
+    Private Const cStatusBar_FilterMode As String = "StatusBar_FilterMode"
+    Private Const cStatusBar_EditionVersion As String = "StatusBar_EditionVersion"
+    Private Const cStatusBar_LicenseImage As String = "StatusBar_LicenseImage"
+    Private Const cStatusBar_SystemErrors As String = "StatusBar_SystemErrors"
+
+#End Region
+
+#Region " Properties "
+
+    Private _WindowState As FormWindowState
+
+    ''' <summary>
+    ''' Integer fields start at 0, so a count read before it is assigned is zero.
+    ''' </summary>
+    Private _Max_Count_Orte As Integer
+
+    ' Liste
+    Private _Max_Count_Liste As Integer
+
+    ' Stammdaten
+    Private _Max_Count_Stammdaten As Integer
+
+    ' Anzahl der Reihen im Chart
+    Private _ChartSerie As Integer
+
+    ' Suchparameter für Kartenbuch
+    Private _RefreshFundpunkte As Boolean
+    ''' <summary>
+    ''' Boolean fields start as False until they are set.
+    ''' </summary>
+    Private _DrawOnlyMarkierte As Boolean
+    ' Zugriff auf Kartenmodule in MultiMapCS
+    Private _UserMaps As String
+
+    ' Die Kategorie wird benötigt, um zu erkennen ob Tiere, Pflanzen oder Orte angezeigt werden sollen.
+    Private _KategorieArtensucheReferenzPflege As eKategorie
+
+    Private _BackCommand As String
+
+    Private _ConnectionDataBase As String
+
+    ''' <summary>
+    ''' Starts as False until it is set.
+    ''' </summary>
+    Private _NoQueryEndApplication As Boolean
+
+    Private _DisableRefreshStatusbar As Boolean
+
+    Private _NoIsBusyInfo As Boolean
+
+    Private _HelpContext As eHelpContext
+
+#End Region
+
+#Region " Klassenvariablen Kartenbuch "
+
+    ' EigenschaftenProgressBar
+    Private _ProgressBar_CancelClick_Message As String
+    ''' <summary>
+    ''' Starts as False until it is set.
+    ''' </summary>
+    Private _ProgressBar_IsCancelClicked As Boolean
+
+#End Region
+
+#Region " Klassenvariablen Testlauf "
+
+    ' Control: Testlauf
+    Private _StarteTestlauf As Boolean
+    ''' <summary>
+    ''' Starts as False until it is set.
+    ''' </summary>
+    Private _NewProgress As Boolean
+
+#End Region
+
+#End Region
+
+    Private transitionManager As TransitionManager
+    Private transition2 As Transition
+    ''' <summary>
+    ''' Dim at class level declares a Private field, the same as the Private fields above.
+    ''' </summary>
+    Dim pictureEdit As DevExpress.XtraEditors.PictureEdit
+
+    ''' <summary>
+    ''' Container the Windows Forms designer uses for the non-visual components of this form.
+    ''' </summary>
+    Private components As System.ComponentModel.IContainer
+
+    ''' <summary>
+    ''' The class carries DesignerGenerated. Renaming one of these fields breaks every Handles
+    ''' clause that names it.
+    ''' </summary>
+    Friend WithEvents StatusStrip As System.Windows.Forms.StatusStrip
+    Friend WithEvents Header_Modul As ComponentFactory.Krypton.Toolkit.KryptonHeader
+    Friend WithEvents Panel_Main As ComponentFactory.Krypton.Toolkit.KryptonPanel
+    Friend WithEvents SplitContainer_Navigation As ComponentFactory.Krypton.Toolkit.KryptonSplitContainer
+    Friend WithEvents Panel_Module As ComponentFactory.Krypton.Toolkit.KryptonPanel
+    Friend WithEvents Tab_Browser As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Eingabe As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Liste As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_BatBase As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Karte As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_OrteUndGebiete As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Stammdaten As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents imlModulauswahl As System.Windows.Forms.ImageList
+    ''' <summary>
+    ''' Private, unlike the other designer fields, so only this class can reach the shortcut
+    ''' bar.
+    ''' </summary>
+    Private WithEvents _ShortcutBar As NORNERIO.MultiBaseCS.UserControls.ShortcutBar
+    Friend WithEvents Tab_Gruppenansicht As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Erweiterungen As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_MonitoringWolf As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_FFHMonitoring As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Explorer As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Auswertung As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Etikettendruck As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Export As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Import As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Extras As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_BirdBase As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Referenzpflege As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_WebTileKarte As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Hilfe As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Regionen As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_FileManager As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Briefe As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Importe As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_KorrekturInformationen As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_ExportMap As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_KorrekturElemente As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+    Friend WithEvents Tab_Fischkataster As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
+
+End Class
