@@ -1,12 +1,12 @@
 #Region "Imports"
 Imports System.Runtime.InteropServices
-Imports AK.Standard
-Imports AK.Standard.BaseClasses
-Imports AK.Standard.Components
-Imports AK.Standard.DevEx
-Imports AK.Standard.Keywords
-Imports AK.Standard.RessourcenFiles
-Imports AK.MultiBaseCS.BaseClasses
+Imports NORNERIO.Standard
+Imports NORNERIO.Standard.BaseClasses
+Imports NORNERIO.Standard.Components
+Imports NORNERIO.Standard.DevEx
+Imports NORNERIO.Standard.Keywords
+Imports NORNERIO.Standard.RessourcenFiles
+Imports NORNERIO.MultiBaseCS.BaseClasses
 Imports DevExpress.LookAndFeel
 Imports DevExpress.Utils
 Imports DevExpress.XtraBars
@@ -45,7 +45,7 @@ Public Class frmMain
 
     Private statusVersion As BarStaticItem
 
-    Private _HelpContext As AK.MultiBaseCS.BaseClasses.clsEnums.eHelpContext = AK.MultiBaseCS.BaseClasses.clsEnums.eHelpContext.AllgemeinesBedienFenster_IV
+    Private _HelpContext As NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eHelpContext = NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eHelpContext.AllgemeinesBedienFenster_IV
     Private _Res As New clsRessourcen
 
 #Region "DevEx Variable declaration"
@@ -453,7 +453,7 @@ Public Class frmMain
         Dim sCon As String = ""
 
         Try
-            Dim iForm As New AK.Standard.Components.Forms.DevEx.frmConnectionString()
+            Dim iForm As New NORNERIO.Standard.Components.Forms.DevEx.frmConnectionString()
 
             If iForm.ShowDialog() <> Windows.Forms.DialogResult.OK Then Exit Sub
 
@@ -600,7 +600,7 @@ Public Class frmMain
     ''' creating them.
     ''' </summary>
     Private Sub CreateTables()
-        Dim erg As AK.Standard.Components.clsGlobalFunctions.AKTaskDialogCommonButtons
+        Dim erg As NORNERIO.Standard.Components.clsGlobalFunctions.AKTaskDialogCommonButtons
         Dim er_MSG As String = "Die Datenbankstruktur konnte nicht erstellt werden."
 
         If Not Me._LizDataBase.CheckDataBaseStructure(False) Then
@@ -726,10 +726,10 @@ Public Class frmMain
     End Sub
 
     Private Sub ImportLizenzdatenWeb()
-        Dim iFrm As AK.Standard.Components.Forms.frmInputExt
+        Dim iFrm As NORNERIO.Standard.Components.Forms.frmInputExt
         Dim txt As String = ""
 
-        iFrm = New AK.Standard.Components.Forms.frmInputExt(cAppTitle, "Bitte geben Sie den Lizenzschlüssel an.", "")
+        iFrm = New NORNERIO.Standard.Components.Forms.frmInputExt(cAppTitle, "Bitte geben Sie den Lizenzschlüssel an.", "")
         With iFrm
             .Height = 150
             .Width = 400
@@ -838,11 +838,11 @@ Public Class frmMain
     End Sub
 
     Private Sub ShowProxySettings()
-        Dim iFRM As AK.Standard.Components.Forms.DevEx.frmProxy
+        Dim iFRM As NORNERIO.Standard.Components.Forms.DevEx.frmProxy
 
         If Me._LizDataBase Is Nothing Then Exit Sub
 
-        iFRM = New AK.Standard.Components.Forms.DevEx.frmProxy
+        iFRM = New NORNERIO.Standard.Components.Forms.DevEx.frmProxy
         iFRM.Proxy = Me._LizDataBase.Proxy
 
         Call iFRM.ShowDialog()

@@ -1,0 +1,327 @@
+' Stand-in for DevExpress WinForms (XtraBars.Ribbon), which cannot be had here: the ribbon is a
+' row of tab pages holding groups of buttons; the status bar is a row of labels.
+Imports System.ComponentModel
+Imports DevExpress.XtraBars
+
+Namespace DevExpress.XtraBars.Ribbon
+    Public Enum RibbonQuickAccessToolbarLocation
+        [Default] = 0
+        Above = 1
+        Below = 2
+        Hidden = 3
+    End Enum
+
+    Public Class IconOptions
+        Private ReadOnly _Form As Form
+        Friend Sub New(form As Form)
+            _Form = form
+        End Sub
+        Public Property Icon As Icon
+            Get
+                Return _Form.Icon
+            End Get
+            Set(value As Icon)
+                If value IsNot Nothing Then _Form.Icon = value
+            End Set
+        End Property
+    End Class
+
+    Public Class RibbonForm
+        Inherits Form
+
+        Public Property Ribbon As RibbonControl
+        Public Property StatusBar As RibbonStatusBar
+        Public ReadOnly Property IconOptions As IconOptions
+
+        Public Sub New()
+            IconOptions = New IconOptions(Me)
+        End Sub
+    End Class
+
+    Public Class RibbonPageGroup
+        Inherits Component
+        Private _Visible As Boolean = True
+        Public Property Name As String = ""
+        Public Property Text As String = ""
+        Public Property Tag As Object
+        Public ReadOnly Property ItemLinks As New BarItemLinkCollection
+        Public Property Visible As Boolean
+            Get
+                Return _Visible
+            End Get
+            Set(value As Boolean)
+                _Visible = value
+                RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
+        Public Event Changed As EventHandler
+        Public Sub New()
+            AddHandler ItemLinks.CollectionChanged, Sub() RaiseEvent Changed(Me, EventArgs.Empty)
+        End Sub
+    End Class
+
+    Public Class RibbonPageGroupCollection
+        Inherits ObjectModel.Collection(Of RibbonPageGroup)
+        Public Event CollectionChanged As EventHandler
+        Public Sub AddRange(groups As RibbonPageGroup())
+            For Each g As RibbonPageGroup In groups
+                Add(g)
+            Next
+        End Sub
+        Protected Overrides Sub InsertItem(index As Integer, item As RibbonPageGroup)
+            MyBase.InsertItem(index, item)
+            AddHandler item.Changed, Sub() RaiseEvent CollectionChanged(Me, EventArgs.Empty)
+            RaiseEvent CollectionChanged(Me, EventArgs.Empty)
+        End Sub
+    End Class
+
+    Public Class RibbonPage
+        Inherits Component
+        Private _Visible As Boolean = True
+        Private _Text As String = ""
+        Public Property Name As String = ""
+        Public Property Tag As Object
+        Public Property KeyTip As String = ""
+        Public ReadOnly Property Groups As New RibbonPageGroupCollection
+        Public Event Changed As EventHandler
+        Public Property Text As String
+            Get
+                Return _Text
+            End Get
+            Set(value As String)
+                _Text = value
+                RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
+        Public Property Visible As Boolean
+            Get
+                Return _Visible
+            End Get
+            Set(value As Boolean)
+                _Visible = value
+                RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
+        Public Sub New()
+            AddHandler Groups.CollectionChanged, Sub() RaiseEvent Changed(Me, EventArgs.Empty)
+        End Sub
+    End Class
+
+    Public Class RibbonPageCollection
+        Inherits ObjectModel.Collection(Of RibbonPage)
+        Public Event CollectionChanged As EventHandler
+        Public Sub AddRange(pages As RibbonPage())
+            For Each p As RibbonPage In pages
+                Add(p)
+            Next
+        End Sub
+        Protected Overrides Sub InsertItem(index As Integer, item As RibbonPage)
+            MyBase.InsertItem(index, item)
+            AddHandler item.Changed, Sub() RaiseEvent CollectionChanged(Me, EventArgs.Empty)
+            RaiseEvent CollectionChanged(Me, EventArgs.Empty)
+        End Sub
+    End Class
+
+    ''' <summary>Builds the WinForms controls that show bar item links, and keeps them in step with their items.</summary>
+    Friend Module LinkControls
+        Friend Function Create(link As BarItemLink, manager As BarManager) As Control
+            Dim item As BarItem = link.Item
+            Dim c As Control
+            If TypeOf item Is BarStaticItem Then
+                c = New Label With {.AutoSize = True, .Padding = New Padding(4, 4, 4, 0)}
+                AddHandler c.DoubleClick, Sub() item.PerformDoubleClick()
+            Else
+                Dim b As New CheckBox With {.Appearance = Appearance.Button, .AutoSize = True, .AutoCheck = False,
+                                            .MinimumSize = New Size(0, 30)}
+                If TypeOf item Is BarSubItem Then
+                    AddHandler b.Click, Sub() ShowMenu(DirectCast(item, BarSubItem), b)
+                Else
+                    AddHandler b.Click, Sub() item.PerformClick()
+                End If
+                c = b
+            End If
+            c.Tag = link
+            c.AccessibleName = item.AccessibleName
+            AddHandler c.MouseEnter, Sub() manager?.SetHighlightedLink(link)
+            AddHandler c.MouseLeave, Sub() manager?.SetHighlightedLink(Nothing)
+            Dim update As EventHandler = Nothing
+            update = Sub()
+                         If c.IsDisposed Then
+                             RemoveHandler item.Changed, update
+                             Exit Sub
+                         End If
+                         c.Text = item.Caption.Replace(vbCr, "").Replace(vbLf, " ")
+                         c.Enabled = item.Enabled
+                         c.Visible = item.IsVisible
+                         If TypeOf c Is CheckBox AndAlso TypeOf item Is BarBaseButtonItem Then DirectCast(c, CheckBox).Checked = DirectCast(item, BarBaseButtonItem).Down
+                     End Sub
+            AddHandler item.Changed, update
+            update(item, EventArgs.Empty)
+            Return c
+        End Function
+
+        Friend Sub ShowMenu(item As BarSubItem, owner As Control)
+            Dim menu As New ContextMenuStrip
+            FillMenu(menu.Items, item.ItemLinks)
+            menu.Show(owner, New Point(0, owner.Height))
+        End Sub
+
+        Friend Sub FillMenu(items As ToolStripItemCollection, links As BarItemLinkCollection)
+            For Each link As BarItemLink In links
+                Dim item As BarItem = link.Item
+                If Not item.IsVisible Then Continue For
+                If link.BeginGroup AndAlso items.Count > 0 Then items.Add(New ToolStripSeparator)
+                Dim mi As New ToolStripMenuItem(item.Caption.Replace(vbCr, "").Replace(vbLf, " ")) With {.Enabled = item.Enabled, .Tag = item}
+                If TypeOf item Is BarBaseButtonItem Then mi.Checked = DirectCast(item, BarBaseButtonItem).Down
+                If TypeOf item Is BarSubItem Then
+                    FillMenu(mi.DropDownItems, DirectCast(item, BarSubItem).ItemLinks)
+                Else
+                    AddHandler mi.Click, Sub() item.PerformClick()
+                End If
+                items.Add(mi)
+            Next
+        End Sub
+    End Module
+
+    ''' <summary>The ribbon: one tab page per visible RibbonPage, its groups side by side.</summary>
+    Public Class RibbonControl
+        Inherits UserControl
+        Implements ISupportInitialize
+
+        Private ReadOnly _Tabs As New TabControl With {.Dock = DockStyle.Fill}
+        Private _Dirty As Boolean = True
+        Private _Selected As RibbonPage
+
+        Public ReadOnly Property Pages As New RibbonPageCollection
+        Public ReadOnly Property Items As New BarItems
+        Public ReadOnly Property Manager As New BarManager
+        Public ReadOnly Property ExpandCollapseItem As New BarButtonItem
+        Public Property MaxItemId As Integer
+        Public Property StatusBar As RibbonStatusBar
+        Public Property ShowApplicationButton As DevExpress.Utils.DefaultBoolean
+        Public Property ApplicationButtonText As String = ""
+        Public Property ApplicationCaption As String = ""
+        Public Property ApplicationButtonKeyTip As String = ""
+        Public Property ShowToolbarCustomizeItem As Boolean
+        Public Property ToolbarLocation As RibbonQuickAccessToolbarLocation
+        Public Property AllowCustomization As Boolean
+        Public Property ShowDisplayOptionsMenuButton As DevExpress.Utils.DefaultBoolean
+        Public Shadows Property AutoSize As Boolean
+
+        Public Event SelectedPageChanged As EventHandler
+
+        Public Sub New()
+            Dock = DockStyle.Top
+            Height = 160
+            Controls.Add(_Tabs)
+            AddHandler Pages.CollectionChanged, AddressOf MarkDirty
+            AddHandler _Tabs.SelectedIndexChanged, Sub()
+                                                       If _Tabs.SelectedTab Is Nothing Then Exit Sub
+                                                       _Selected = DirectCast(_Tabs.SelectedTab.Tag, RibbonPage)
+                                                       RaiseEvent SelectedPageChanged(Me, EventArgs.Empty)
+                                                   End Sub
+        End Sub
+
+        Public Property SelectedPage As RibbonPage
+            Get
+                Return _Selected
+            End Get
+            Set(value As RibbonPage)
+                _Selected = value
+                For Each tp As TabPage In _Tabs.TabPages
+                    If tp.Tag Is value Then _Tabs.SelectedTab = tp
+                Next
+                RaiseEvent SelectedPageChanged(Me, EventArgs.Empty)
+            End Set
+        End Property
+
+        Private Sub MarkDirty(sender As Object, e As EventArgs)
+            If _Dirty Then Exit Sub
+            _Dirty = True
+            If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf Rebuild))
+        End Sub
+
+        Protected Overrides Sub OnHandleCreated(e As EventArgs)
+            MyBase.OnHandleCreated(e)
+            Rebuild()
+        End Sub
+
+        Private Sub Rebuild()
+            If Not _Dirty Then Exit Sub
+            _Dirty = False
+            _Tabs.SuspendLayout()
+            For Each tp As TabPage In _Tabs.TabPages
+                tp.Dispose()
+            Next
+            _Tabs.TabPages.Clear()
+            For Each page As RibbonPage In Pages
+                If Not page.Visible Then Continue For
+                Dim tp As New TabPage(page.Text) With {.Tag = page}
+                Dim row As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .WrapContents = False, .AutoScroll = True}
+                For Each group As RibbonPageGroup In page.Groups
+                    If Not group.Visible Then Continue For
+                    Dim box As New GroupBox With {.Text = group.Text, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}
+                    Dim flow As New FlowLayoutPanel With {.Location = New Point(4, 16), .AutoSize = True, .WrapContents = True,
+                                                          .FlowDirection = FlowDirection.TopDown, .MaximumSize = New Size(0, 102)}
+                    For Each link As BarItemLink In group.ItemLinks
+                        flow.Controls.Add(LinkControls.Create(link, Manager))
+                    Next
+                    box.Controls.Add(flow)
+                    row.Controls.Add(box)
+                Next
+                tp.Controls.Add(row)
+                _Tabs.TabPages.Add(tp)
+                If page Is _Selected Then _Tabs.SelectedTab = tp
+            Next
+            _Tabs.ResumeLayout()
+        End Sub
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
+    End Class
+
+    ''' <summary>The status bar: its item links as labels in a row.</summary>
+    Public Class RibbonStatusBar
+        Inherits FlowLayoutPanel
+
+        Public Property Ribbon As RibbonControl
+        Public ReadOnly Property ItemLinks As New BarItemLinkCollection
+
+        Public Sub New()
+            Dock = DockStyle.Bottom
+            Height = 24
+            WrapContents = False
+            AddHandler ItemLinks.CollectionChanged, AddressOf Rebuild
+        End Sub
+
+        Private Sub Rebuild(sender As Object, e As EventArgs)
+            Controls.Clear()
+            For Each link As BarItemLink In ItemLinks
+                Controls.Add(LinkControls.Create(link, Ribbon?.Manager))
+            Next
+        End Sub
+    End Class
+End Namespace
+
+Namespace DevExpress.XtraEditors
+    Public Class RepositoryItemMemoEdit
+        Implements ComponentModel.ISupportInitialize
+        Public Sub BeginInit() Implements ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ComponentModel.ISupportInitialize.EndInit
+        End Sub
+    End Class
+
+    Public Class MemoEdit
+        Inherits TextBox
+        Public ReadOnly Property Properties As New RepositoryItemMemoEdit
+        Public Property MenuManager As Object
+        Public Sub New()
+            Multiline = True
+            ScrollBars = ScrollBars.Vertical
+        End Sub
+    End Class
+End Namespace
