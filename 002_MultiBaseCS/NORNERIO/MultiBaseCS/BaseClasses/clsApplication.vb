@@ -81,9 +81,13 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Return HelpPathWeb & "?context=" & CInt(HelpContext) & If(Topic <> "", "&topic=" & Uri.EscapeDataString(Topic), "")
         End Function
 
-        ''' <summary>Opens the online help of a topic in the system's browser.</summary>
+        ''' <summary>Opens the online help of a topic in the system's browser (xdg-open under Linux).</summary>
         Public Sub ShowHelp(HelpContext As clsEnums.eHelpContext, Topic As String)
-            Process.Start(GetHelpURL(HelpContext, Topic))
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                Process.Start("xdg-open", """" & GetHelpURL(HelpContext, Topic) & """")
+            Else
+                Process.Start(GetHelpURL(HelpContext, Topic))
+            End If
         End Sub
     End Class
 End Namespace
