@@ -132,7 +132,7 @@ Namespace DevExpress.XtraBars.Ribbon
                 AddHandler c.DoubleClick, Sub() item.PerformDoubleClick()
             Else
                 Dim b As New CheckBox With {.Appearance = Appearance.Button, .AutoSize = True, .AutoCheck = False,
-                                            .MinimumSize = New Size(0, 30)}
+                                            .MinimumSize = New Size(0, 28)}
                 If TypeOf item Is BarSubItem Then
                     AddHandler b.Click, Sub() ShowMenu(DirectCast(item, BarSubItem), b)
                 Else
@@ -260,13 +260,23 @@ Namespace DevExpress.XtraBars.Ribbon
                 Dim row As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .WrapContents = False, .AutoScroll = True}
                 For Each group As RibbonPageGroup In page.Groups
                     If Not group.Visible Then Continue For
-                    Dim box As New GroupBox With {.Text = group.Text, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}
-                    Dim flow As New FlowLayoutPanel With {.Location = New Point(4, 16), .AutoSize = True, .WrapContents = True,
-                                                          .FlowDirection = FlowDirection.TopDown, .MaximumSize = New Size(0, 102)}
+                    Dim box As New GroupBox With {.Text = group.Text}
+                    Dim x As Integer = 6, y As Integer = 18, colWidth As Integer = 0
                     For Each link As BarItemLink In group.ItemLinks
-                        flow.Controls.Add(LinkControls.Create(link, Manager))
+                        Dim c As Control = LinkControls.Create(link, Manager)
+                        c.Margin = Padding.Empty
+                        Dim size As Size = c.GetPreferredSize(Size.Empty)
+                        If y + size.Height > 112 Then
+                            x += colWidth + 4
+                            y = 18
+                            colWidth = 0
+                        End If
+                        c.SetBounds(x, y, size.Width, size.Height)
+                        y += size.Height + 3
+                        colWidth = Math.Max(colWidth, size.Width)
+                        box.Controls.Add(c)
                     Next
-                    box.Controls.Add(flow)
+                    box.Size = New Size(x + colWidth + 8, 120)
                     row.Controls.Add(box)
                 Next
                 tp.Controls.Add(row)
