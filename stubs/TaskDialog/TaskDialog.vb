@@ -47,9 +47,9 @@ Namespace Microsoft.Samples
                                                       .AutoScroll = True, .Padding = New Padding(10)}
                 Dim textWidth As Integer = f.ClientSize.Width - 30
                 Dim icon As Image = IconImage(MainIcon)
+                If icon IsNot Nothing Then flow.Controls.Add(New PictureBox With {.Image = icon, .SizeMode = PictureBoxSizeMode.AutoSize})
                 flow.Controls.Add(New Label With {.Text = MainInstruction, .Font = New Font(f.Font, FontStyle.Bold), .AutoSize = True,
-                                                  .MaximumSize = New Size(textWidth, 0), .Image = icon, .ImageAlign = ContentAlignment.MiddleLeft,
-                                                  .Padding = New Padding(If(icon Is Nothing, 0, 36), 8, 0, 8), .Name = "MainInstruction"})
+                                                  .MaximumSize = New Size(textWidth, 0), .Padding = New Padding(0, 4, 0, 8), .Name = "MainInstruction"})
                 If Content <> "" Then flow.Controls.Add(New Label With {.Text = Content, .AutoSize = True, .MaximumSize = New Size(textWidth, 0), .Name = "Content"})
                 If ExpandedInformation <> "" Then
                     Dim details As New TextBox With {.Text = ExpandedInformation.Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf), .Multiline = True,
