@@ -38,51 +38,13 @@ Namespace DevExpress.XtraBars.Ribbon
         End Sub
     End Class
 
-    Public Class RibbonPageGroup
-        Inherits Component
-        Private _Visible As Boolean = True
-        Public Property Name As String = ""
-        Public Property Text As String = ""
-        Public Property Tag As Object
-        Public ReadOnly Property ItemLinks As New BarItemLinkCollection
-        Public Property Visible As Boolean
-            Get
-                Return _Visible
-            End Get
-            Set(value As Boolean)
-                _Visible = value
-                RaiseEvent Changed(Me, EventArgs.Empty)
-            End Set
-        End Property
-        Public Event Changed As EventHandler
-        Public Sub New()
-            AddHandler ItemLinks.CollectionChanged, Sub() RaiseEvent Changed(Me, EventArgs.Empty)
-        End Sub
-    End Class
-
-    Public Class RibbonPageGroupCollection
-        Inherits ObjectModel.Collection(Of RibbonPageGroup)
-        Public Event CollectionChanged As EventHandler
-        Public Sub AddRange(groups As RibbonPageGroup())
-            For Each g As RibbonPageGroup In groups
-                Add(g)
-            Next
-        End Sub
-        Protected Overrides Sub InsertItem(index As Integer, item As RibbonPageGroup)
-            MyBase.InsertItem(index, item)
-            AddHandler item.Changed, Sub() RaiseEvent CollectionChanged(Me, EventArgs.Empty)
-            RaiseEvent CollectionChanged(Me, EventArgs.Empty)
-        End Sub
-    End Class
-
-    Public Class RibbonPage
+    ''' <summary>A page or group of the ribbon: a caption that can be hidden; Changed tells the ribbon to show it anew.</summary>
+    Public MustInherit Class RibbonElement
         Inherits Component
         Private _Visible As Boolean = True
         Private _Text As String = ""
         Public Property Name As String = ""
         Public Property Tag As Object
-        Public Property KeyTip As String = ""
-        Public ReadOnly Property Groups As New RibbonPageGroupCollection
         Public Event Changed As EventHandler
         Public Property Text As String
             Get
@@ -90,7 +52,7 @@ Namespace DevExpress.XtraBars.Ribbon
             End Get
             Set(value As String)
                 _Text = value
-                RaiseEvent Changed(Me, EventArgs.Empty)
+                OnChanged()
             End Set
         End Property
         Public Property Visible As Boolean
@@ -99,26 +61,43 @@ Namespace DevExpress.XtraBars.Ribbon
             End Get
             Set(value As Boolean)
                 _Visible = value
-                RaiseEvent Changed(Me, EventArgs.Empty)
+                OnChanged()
             End Set
         End Property
-        Public Sub New()
-            AddHandler Groups.CollectionChanged, Sub() RaiseEvent Changed(Me, EventArgs.Empty)
+        Protected Sub OnChanged()
+            RaiseEvent Changed(Me, EventArgs.Empty)
         End Sub
     End Class
 
-    Public Class RibbonPageCollection
-        Inherits ObjectModel.Collection(Of RibbonPage)
+    Public Class RibbonElementCollection(Of T As RibbonElement)
+        Inherits ObjectModel.Collection(Of T)
         Public Event CollectionChanged As EventHandler
-        Public Sub AddRange(pages As RibbonPage())
-            For Each p As RibbonPage In pages
-                Add(p)
+        Public Sub AddRange(elements As T())
+            For Each e As T In elements
+                Add(e)
             Next
         End Sub
-        Protected Overrides Sub InsertItem(index As Integer, item As RibbonPage)
+        Protected Overrides Sub InsertItem(index As Integer, item As T)
             MyBase.InsertItem(index, item)
             AddHandler item.Changed, Sub() RaiseEvent CollectionChanged(Me, EventArgs.Empty)
             RaiseEvent CollectionChanged(Me, EventArgs.Empty)
+        End Sub
+    End Class
+
+    Public Class RibbonPageGroup
+        Inherits RibbonElement
+        Public ReadOnly Property ItemLinks As New BarItemLinkCollection
+        Public Sub New()
+            AddHandler ItemLinks.CollectionChanged, Sub() OnChanged()
+        End Sub
+    End Class
+
+    Public Class RibbonPage
+        Inherits RibbonElement
+        Public Property KeyTip As String = ""
+        Public ReadOnly Property Groups As New RibbonElementCollection(Of RibbonPageGroup)
+        Public Sub New()
+            AddHandler Groups.CollectionChanged, Sub() OnChanged()
         End Sub
     End Class
 
@@ -192,7 +171,7 @@ Namespace DevExpress.XtraBars.Ribbon
         Private _Dirty As Boolean = True
         Private _Selected As RibbonPage
 
-        Public ReadOnly Property Pages As New RibbonPageCollection
+        Public ReadOnly Property Pages As New RibbonElementCollection(Of RibbonPage)
         Public ReadOnly Property Items As New BarItems
         Public ReadOnly Property Manager As New BarManager
         Public ReadOnly Property ExpandCollapseItem As New BarButtonItem

@@ -5,8 +5,6 @@ Namespace NORNERIO.Standard.Components.Forms
 
         Private ReadOnly lblHeader As New Label With {.Dock = DockStyle.Top, .Height = 24, .Name = "lblHeader"}
         Private ReadOnly txtValue As New TextBox With {.Dock = DockStyle.Top, .Name = "txtValue"}
-        Private ReadOnly btnOK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Name = "btnOK"}
-        Private ReadOnly btnCancel As New Button With {.Text = "Abbrechen", .DialogResult = DialogResult.Cancel, .Name = "btnCancel"}
 
         Public Property AllowedChars As String = ""
         Public Property IsShowCaption As Boolean = True
@@ -15,15 +13,8 @@ Namespace NORNERIO.Standard.Components.Forms
             Text = Caption
             lblHeader.Text = Prompt
             txtValue.Text = DefaultValue
-            FormBorderStyle = FormBorderStyle.FixedDialog
-            StartPosition = FormStartPosition.CenterParent
-            MinimizeBox = False
-            MaximizeBox = False
-            Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .Height = 34}
-            buttons.Controls.AddRange({btnCancel, btnOK})
-            Controls.AddRange({txtValue, lblHeader, buttons})
-            AcceptButton = btnOK
-            CancelButton = btnCancel
+            Controls.AddRange({txtValue, lblHeader})
+            AddOKCancel(Me)
             AddHandler txtValue.KeyPress, AddressOf txtValue_KeyPress
         End Sub
 

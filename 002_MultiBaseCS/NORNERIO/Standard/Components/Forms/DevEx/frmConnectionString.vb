@@ -13,10 +13,6 @@ Namespace NORNERIO.Standard.Components.Forms.DevEx
 
         Public Sub New()
             Text = "Datenbankverbindung festlegen"
-            FormBorderStyle = FormBorderStyle.FixedDialog
-            StartPosition = FormStartPosition.CenterParent
-            MinimizeBox = False
-            MaximizeBox = False
             Dim table As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .Padding = New Padding(8)}
             For Each row As Tuple(Of String, TextBox) In {Tuple.Create("Server:", txtServer), Tuple.Create("Port:", txtPort),
                                                            Tuple.Create("Datenbank:", txtDataBase), Tuple.Create("Benutzer:", txtUser),
@@ -25,13 +21,8 @@ Namespace NORNERIO.Standard.Components.Forms.DevEx
                 row.Item2.Width = 220
                 table.Controls.Add(row.Item2)
             Next
-            Dim btnOK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Name = "btnOK"}
-            Dim btnCancel As New Button With {.Text = "Abbrechen", .DialogResult = DialogResult.Cancel, .Name = "btnCancel"}
-            Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .Height = 34}
-            buttons.Controls.AddRange({btnCancel, btnOK})
-            Controls.AddRange({table, buttons})
-            AcceptButton = btnOK
-            CancelButton = btnCancel
+            Controls.Add(table)
+            AddOKCancel(Me)
             ClientSize = New Size(340, 210)
         End Sub
 

@@ -10,19 +10,10 @@ Namespace NORNERIO.Standard.Components.Forms.DevEx
 
         Public Sub New()
             Text = "Proxy-Einstellungen"
-            FormBorderStyle = FormBorderStyle.FixedDialog
-            StartPosition = FormStartPosition.CenterParent
-            MinimizeBox = False
-            MaximizeBox = False
             Dim flow As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .FlowDirection = FlowDirection.TopDown, .Padding = New Padding(8)}
             flow.Controls.AddRange({chkUseProxy, New Label With {.Text = "Adresse (z. B. http://proxy:8080):", .AutoSize = True}, txtAddress})
-            Dim btnOK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Name = "btnOK"}
-            Dim btnCancel As New Button With {.Text = "Abbrechen", .DialogResult = DialogResult.Cancel, .Name = "btnCancel"}
-            Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .Height = 34}
-            buttons.Controls.AddRange({btnCancel, btnOK})
-            Controls.AddRange({flow, buttons})
-            AcceptButton = btnOK
-            CancelButton = btnCancel
+            Controls.Add(flow)
+            AddOKCancel(Me)
             ClientSize = New Size(300, 150)
         End Sub
 
