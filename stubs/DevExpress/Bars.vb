@@ -26,12 +26,10 @@ Namespace DevExpress.LookAndFeel
     Public Class UserLookAndFeel
         Public Shared ReadOnly Property [Default] As New UserLookAndFeel
         Public Property SkinName As String = ""
-        Public Event StyleChanged As EventHandler
 
         Public Sub SetSkinStyle(style As SkinStyle)
             If style Is Nothing Then Exit Sub
             SkinName = style.Name
-            RaiseEvent StyleChanged(Me, EventArgs.Empty)
         End Sub
     End Class
 End Namespace
@@ -78,13 +76,11 @@ Namespace DevExpress.XtraBars
         Public Property AccessibleRole As AccessibleRole
         Public Property AccessibleName As String
         Public Property AccessibleDescription As String
-        Public Property Manager As BarManager
         Public ReadOnly Property Links As New List(Of BarItemLink)
 
         ''' <summary>Raised when a shown property changes, so that the controls showing the item follow.</summary>
         Public Event Changed As EventHandler
         Public Event ItemClick As ItemClickEventHandler
-        Public Event ItemDoubleClick As ItemClickEventHandler
 
         Public Property Caption As String
             Get
@@ -134,10 +130,6 @@ Namespace DevExpress.XtraBars
             If Not Enabled Then Exit Sub
             RaiseEvent ItemClick(Me, New ItemClickEventArgs(Me, If(Links.Count > 0, Links(0), Nothing)))
         End Sub
-
-        Public Sub PerformDoubleClick()
-            RaiseEvent ItemDoubleClick(Me, New ItemClickEventArgs(Me, If(Links.Count > 0, Links(0), Nothing)))
-        End Sub
     End Class
 
     Public Class BarStaticItem
@@ -177,7 +169,6 @@ Namespace DevExpress.XtraBars
 
     Public Class BarItemLink
         Public ReadOnly Property Item As BarItem
-        Public Property BeginGroup As Boolean
         Friend Sub New(item As BarItem)
             Me.Item = item
             item.Links.Add(Me)
@@ -202,12 +193,6 @@ Namespace DevExpress.XtraBars
             Return link
         End Function
 
-        Public Overloads Function Add(item As BarItem, beginGroup As Boolean) As BarItemLink
-            Dim link As BarItemLink = Add(item)
-            link.BeginGroup = beginGroup
-            Return link
-        End Function
-
         Public Sub AddRange(items As BarItem())
             For Each item As BarItem In items
                 Add(item)
@@ -216,16 +201,6 @@ Namespace DevExpress.XtraBars
 
         Protected Overrides Sub InsertItem(index As Integer, item As BarItemLink)
             MyBase.InsertItem(index, item)
-            RaiseEvent CollectionChanged(Me, EventArgs.Empty)
-        End Sub
-
-        Protected Overrides Sub ClearItems()
-            MyBase.ClearItems()
-            RaiseEvent CollectionChanged(Me, EventArgs.Empty)
-        End Sub
-
-        Protected Overrides Sub RemoveItem(index As Integer)
-            MyBase.RemoveItem(index)
             RaiseEvent CollectionChanged(Me, EventArgs.Empty)
         End Sub
     End Class

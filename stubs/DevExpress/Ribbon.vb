@@ -108,7 +108,6 @@ Namespace DevExpress.XtraBars.Ribbon
             Dim c As Control
             If TypeOf item Is BarStaticItem Then
                 c = New Label With {.AutoSize = True, .Padding = New Padding(4, 4, 4, 0)}
-                AddHandler c.DoubleClick, Sub() item.PerformDoubleClick()
             Else
                 Dim b As New CheckBox With {.Appearance = Appearance.Button, .AutoSize = True, .AutoCheck = False,
                                             .MinimumSize = New Size(0, 28)}
@@ -119,7 +118,6 @@ Namespace DevExpress.XtraBars.Ribbon
                 End If
                 c = b
             End If
-            c.Tag = link
             c.AccessibleName = item.AccessibleName
             AddHandler c.MouseEnter, Sub() manager?.SetHighlightedLink(link)
             AddHandler c.MouseLeave, Sub() manager?.SetHighlightedLink(Nothing)
@@ -129,7 +127,7 @@ Namespace DevExpress.XtraBars.Ribbon
                              RemoveHandler item.Changed, update
                              Exit Sub
                          End If
-                         c.Text = item.Caption.Replace(vbCr, "").Replace(vbLf, " ")
+                         c.Text = OneLine(item.Caption)
                          c.Enabled = item.Enabled
                          c.Visible = item.IsVisible
                          If TypeOf c Is CheckBox AndAlso TypeOf item Is BarBaseButtonItem Then DirectCast(c, CheckBox).Checked = DirectCast(item, BarBaseButtonItem).Down
@@ -137,6 +135,11 @@ Namespace DevExpress.XtraBars.Ribbon
             AddHandler item.Changed, update
             update(item, EventArgs.Empty)
             Return c
+        End Function
+
+        ''' <summary>A caption written over two lines ("Lizenz" &amp; vbNewLine &amp; "aktualisieren") shown on one.</summary>
+        Private Function OneLine(caption As String) As String
+            Return caption.Replace(vbCr, "").Replace(vbLf, " ")
         End Function
 
         Friend Sub ShowMenu(item As BarSubItem, owner As Control)
@@ -149,8 +152,7 @@ Namespace DevExpress.XtraBars.Ribbon
             For Each link As BarItemLink In links
                 Dim item As BarItem = link.Item
                 If Not item.IsVisible Then Continue For
-                If link.BeginGroup AndAlso items.Count > 0 Then items.Add(New ToolStripSeparator)
-                Dim mi As New ToolStripMenuItem(item.Caption.Replace(vbCr, "").Replace(vbLf, " ")) With {.Enabled = item.Enabled, .Tag = item}
+                Dim mi As New ToolStripMenuItem(OneLine(item.Caption)) With {.Enabled = item.Enabled, .Tag = item}
                 If TypeOf item Is BarBaseButtonItem Then mi.Checked = DirectCast(item, BarBaseButtonItem).Down
                 If TypeOf item Is BarSubItem Then
                     FillMenu(mi.DropDownItems, DirectCast(item, BarSubItem).ItemLinks)
@@ -180,39 +182,22 @@ Namespace DevExpress.XtraBars.Ribbon
         Public Property ShowApplicationButton As DevExpress.Utils.DefaultBoolean
         Public Property ApplicationButtonText As String = ""
         Public Property ApplicationCaption As String = ""
-        Public Property ApplicationButtonKeyTip As String = ""
         Public Property ShowToolbarCustomizeItem As Boolean
         Public Property ToolbarLocation As RibbonQuickAccessToolbarLocation
         Public Property AllowCustomization As Boolean
         Public Property ShowDisplayOptionsMenuButton As DevExpress.Utils.DefaultBoolean
         Public Shadows Property AutoSize As Boolean
 
-        Public Event SelectedPageChanged As EventHandler
-
         Public Sub New()
             Dock = DockStyle.Top
             Height = 160
             Controls.Add(_Tabs)
             AddHandler Pages.CollectionChanged, AddressOf MarkDirty
+            ' Remembered so that a rebuild keeps the tab the user chose.
             AddHandler _Tabs.SelectedIndexChanged, Sub()
-                                                       If _Tabs.SelectedTab Is Nothing Then Exit Sub
-                                                       _Selected = DirectCast(_Tabs.SelectedTab.Tag, RibbonPage)
-                                                       RaiseEvent SelectedPageChanged(Me, EventArgs.Empty)
+                                                       If _Tabs.SelectedTab IsNot Nothing Then _Selected = DirectCast(_Tabs.SelectedTab.Tag, RibbonPage)
                                                    End Sub
         End Sub
-
-        Public Property SelectedPage As RibbonPage
-            Get
-                Return _Selected
-            End Get
-            Set(value As RibbonPage)
-                _Selected = value
-                For Each tp As TabPage In _Tabs.TabPages
-                    If tp.Tag Is value Then _Tabs.SelectedTab = tp
-                Next
-                RaiseEvent SelectedPageChanged(Me, EventArgs.Empty)
-            End Set
-        End Property
 
         Private Sub MarkDirty(sender As Object, e As EventArgs)
             If _Dirty Then Exit Sub
@@ -228,6 +213,7 @@ Namespace DevExpress.XtraBars.Ribbon
         Private Sub Rebuild()
             If Not _Dirty Then Exit Sub
             _Dirty = False
+            Dim selected As RibbonPage = _Selected
             _Tabs.SuspendLayout()
             For Each tp As TabPage In _Tabs.TabPages
                 tp.Dispose()
@@ -260,7 +246,7 @@ Namespace DevExpress.XtraBars.Ribbon
                 Next
                 tp.Controls.Add(row)
                 _Tabs.TabPages.Add(tp)
-                If page Is _Selected Then _Tabs.SelectedTab = tp
+                If page Is selected Then _Tabs.SelectedTab = tp
             Next
             _Tabs.ResumeLayout()
         End Sub

@@ -239,7 +239,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         End Function
 
         Private Function RequestLicense(Action As String, LicenseKey As String) As Boolean
-            Dim Server As String = New clsApplication().Version.INIFileData.LicenseServerURL
+            Dim Server As String = New clsVersion().INIFileData.LicenseServerURL
             If Server = "" Then
                 RaiseEvent ShowLicenseMessage("Es ist kein Lizenzserver konfiguriert (LicenseServerURL in der INI-Datei).")
                 Return False

@@ -22,7 +22,6 @@ Namespace NORNERIO.Standard.DevEx
         End Enum
 
         Private ReadOnly _RibbonControl As RibbonControl
-        Private ReadOnly _Res As New clsRessourcen
 
         Public Sub New(RibbonControl As RibbonControl)
             _RibbonControl = RibbonControl
