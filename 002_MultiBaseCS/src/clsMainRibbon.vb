@@ -1005,7 +1005,7 @@ Public Class clsMainRibbon
     ''' Gets or sets the visibility of a tab found by its tag. Without a ribbon control the getter
     ''' returns False and the setter does nothing.
     ''' </summary>
-    Public Property [TabVisible](ByVal Tab As eRibbonTabs) As Boolean
+    Default Public Property [TabVisible](ByVal Tab As eRibbonTabs) As Boolean
         Get
             If _RibbonControl Is Nothing Then Return False
             ' The getter uses the found page directly, so it requires a page with this tag to

@@ -7,7 +7,7 @@ Imports ComponentFactory.Krypton.Toolkit
 Imports Microsoft.WindowsAPICodePack.Taskbar
 
 Partial Public Class frmMain
-  Inherits KryptonForm
+  Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
   ''' <summary>
   ''' Checks rights, switches module, asks for settings, then gathers records and either queues

@@ -4,7 +4,7 @@ Imports NORNERIO.MultiBaseCS.BaseClasses
 Imports NORNERIO.MultiBaseCS.BaseClasses.clsEnums
 
 Partial Public Class frmMain
-    Inherits ComponentFactory.Krypton.Toolkit.KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
     Public WithEvents KryptonManager As ComponentFactory.Krypton.Toolkit.KryptonManager
 
@@ -229,7 +229,7 @@ Partial Public Class frmMain
 
         ' The numeric status check only runs in the Fledermaus module. Here only the recycle bin
         ' and not-found states stop the search.
-        If NORNERIO.Standard.BaseClasses.clsGlobalFunctions.IsNumber(SearchText) Then
+        If NORNERIO.Standard.Components.clsGlobalFunctions.IsNumber(SearchText) Then
             Select Case _ShortcutBar.SelectedPage
                 Case UserControls.ShortcutBar.eModule.Fledermaus
                     Dim eState As eDataStatus
@@ -255,7 +255,7 @@ Partial Public Class frmMain
                 ' Text that is neither a GUID nor a number is ignored in this module.
                 If NORNERIO.Standard.Components.clsGlobalFunctions.IsGUID(SearchText) Then
                     _Eingabe.GUID_Daten = SearchText
-                ElseIf NORNERIO.Standard.BaseClasses.clsGlobalFunctions.IsNumber(SearchText) Then
+                ElseIf NORNERIO.Standard.Components.clsGlobalFunctions.IsNumber(SearchText) Then
                     _Eingabe.ID_Daten = CInt(SearchText)
                 End If
             Case UserControls.ShortcutBar.eModule.Batbase
@@ -267,7 +267,7 @@ Partial Public Class frmMain
                     ' NZ turns a missing record or a NULL ring number into "", which the check
                     ' below reports as not found.
                     strSearch = NORNERIO.Standard.Components.clsGlobalFunctions.NZ(_App.NetObjects.Access.DLookup(_App.Database.OLEDBConnection, "Ringnummer", "tblDaten", "GUID_Daten = " & NORNERIO.Standard.Components.clsGlobalFunctions.FormatGUID(SearchText, _App.Database.DBMS, ",", True), 0, Nothing, True), "")
-                ElseIf NORNERIO.Standard.BaseClasses.clsGlobalFunctions.IsNumber(SearchText) Then
+                ElseIf NORNERIO.Standard.Components.clsGlobalFunctions.IsNumber(SearchText) Then
                     strSearch = NORNERIO.Standard.Components.clsGlobalFunctions.NZ(_App.NetObjects.Access.DLookup(_App.Database.OLEDBConnection, "Ringnummer", "tblDaten", "ID_Daten = " & SearchText, 0, Nothing, True), "")
                 End If
 

@@ -2,7 +2,7 @@ Imports NORNERIO.MultiBaseCS.UserControls.ShortcutBar
 Imports NORNERIO.MultiBaseCS.BaseClasses
 
 Partial Public Class frmMain
-    Inherits ComponentFactory.Krypton.Toolkit.KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
 #Region "Modul schließen"
 

@@ -4,7 +4,7 @@ Imports AK.Standard.BaseClasses
 Imports AK.Standard.BaseClasses.Enums
 
 Partial Public Class frmMain
-    Inherits KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
     ''' <summary>
     ''' Sets each observer's country region from the free-text note in Bemerkung. Every distinct

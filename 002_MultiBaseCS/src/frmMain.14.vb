@@ -27,7 +27,7 @@ Imports NORNERIO.MultiBaseCS.Assistents
 Imports NORNERIO.MultiBaseCS.Forms
 
 Partial Public Class frmMain
-    Inherits KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
 #Region "Dim"
 

@@ -12,7 +12,7 @@ Imports NORNERIO.Standard.Components.My.Resources
 Imports NORNERIO.Standard.RessourcenFiles
 
 Partial Public Class frmMain
-    Inherits KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
     ' Daten anzeigen
 #Region "Fundpunkte anzeigen"

@@ -22,7 +22,7 @@ Imports TaskDialogInterop
 #End Region
 
 Partial Public Class frmMain
-    Inherits KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
     ' Konstanten
 

@@ -13,7 +13,7 @@ Imports System.ComponentModel
 Imports System.Text
 
 Partial Class frmMain
-    Inherits ComponentFactory.Krypton.Toolkit.KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
 #Region "Properties"
 
@@ -22,58 +22,6 @@ Partial Class frmMain
 #Region "Private Methods"
 
 #Region "AllowSelect- und CanSelect-Methoden"
-
-    Private Function AllowSelectModul(ZielModul As ShortcutBar.eModule) As Boolean
-
-        ' Every group except Anwender passes this check. Anwender may only open the startup page
-        ' or no module, and gets a message for anything else.
-        Select Case _App.User.UserGroup
-            Case Is <> eUserGroup.Anwender
-                'Alle Funktionen sichtbar
-            Case Else
-                Select Case ZielModul
-                    Case ShortcutBar.eModule.frmStartup,
-                         ShortcutBar.eModule.none
-                    Case Else
-                        _App.ShowMsgBox_Error("Sie besitzen keine Berechtigung dieses Modul zu öffnen.")
-                        Return False
-                End Select
-        End Select
-
-        ' Admin exclusions apply to all user groups and refuse silently. Modules not listed here
-        ' are never excluded.
-        Select Case ZielModul
-            Case ShortcutBar.eModule.Explorer
-                If Optionen.AdminSettings.ExcludeModul_Explorer Then Return False
-            Case ShortcutBar.eModule.RaeumlicheEinheiten
-                If Optionen.AdminSettings.ExcludeModul_RaeumlicheEinheiten Then Return False
-            Case ShortcutBar.eModule.BilderUndDokumente
-                If Optionen.AdminSettings.ExcludeModul_BilderUndDokumente Then Return False
-            Case ShortcutBar.eModule.Korrekturliste
-                If Optionen.AdminSettings.ExcludeModul_Korrekturliste Then Return False
-            Case ShortcutBar.eModule.BatBase
-                If Optionen.AdminSettings.ExcludeModul_BatBase Then Return False
-            Case ShortcutBar.eModule.Karte
-                If Optionen.AdminSettings.ExcludeModul_Karte Then Return False
-            Case ShortcutBar.eModule.Kartenexport
-                If Optionen.AdminSettings.ExcludeModul_Kartenexport Then Return False
-            Case ShortcutBar.eModule.Etikettendruck
-                If Optionen.AdminSettings.ExcludeModul_Etikettendruck Then Return False
-            Case ShortcutBar.eModule.Erweiterungen
-                If Optionen.AdminSettings.ExcludeModul_Erweiterungen Then Return False
-            Case ShortcutBar.eModule.Fischkataster
-                If Optionen.AdminSettings.ExcludeModul_Fischkataster Then Return False
-            Case ShortcutBar.eModule.MonitoringWolf
-                If Optionen.AdminSettings.ExcludeModul_MonitoringWolf Then Return False
-            Case ShortcutBar.eModule.FFHMonitoring
-                If Optionen.AdminSettings.ExcludeModul_FFHMonitoring Then Return False
-            Case ShortcutBar.eModule.Referenzdatenpflege
-                If Optionen.AdminSettings.ExcludeModul_Referenzlistenpflege Then Return False
-        End Select
-
-        Return True
-
-    End Function
 
     Private Function CanSelectModul(ZielModul As ShortcutBar.eModule) As Boolean
 

@@ -8,7 +8,7 @@ Imports NORNERIO.Standard.Components.clsGlobalFunctions
 
 
 Partial Public Class frmMain
-    Inherits ComponentFactory.Krypton.Toolkit.KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
 
     Private Sub Ext_FFHBW_ImportDataLRT()
@@ -377,15 +377,15 @@ Partial Public Class frmMain
                 ' never get a measured value.
                 Select Case kbsitem.ID_DataType
                     Case clsEnums.eFFHDataType.Double, clsEnums.eFFHDataType.Percent, clsEnums.eFFHDataType.Temp
-                        If NORNERIO.Standard.BaseClasses.clsGlobalFunctions.IsNumber(NZ(DR_Param("Messwert Parameter"), "")) Then
+                        If NORNERIO.Standard.Components.clsGlobalFunctions.IsNumber(NZ(DR_Param("Messwert Parameter"), "")) Then
                             Bewertung.Wert_Double = NZ(DR_Param("Messwert Parameter"), "")
                         End If
                     Case clsEnums.eFFHDataType.Long, clsEnums.eFFHDataType.Length, clsEnums.eFFHDataType.Area
-                        If NORNERIO.Standard.BaseClasses.clsGlobalFunctions.IsNumber(NZ(DR_Param("Messwert Parameter"), "")) Then
+                        If NORNERIO.Standard.Components.clsGlobalFunctions.IsNumber(NZ(DR_Param("Messwert Parameter"), "")) Then
                             Bewertung.Wert_Long = NZ(DR_Param("Messwert Parameter"), "")
                         End If
                     Case clsEnums.eFFHDataType.Date, clsEnums.eFFHDataType.RangeDouble, clsEnums.eFFHDataType.Text
-                        If NORNERIO.Standard.BaseClasses.clsGlobalFunctions.IsNumber(NZ(DR_Param("Messwert Parameter"), "")) Then
+                        If NORNERIO.Standard.Components.clsGlobalFunctions.IsNumber(NZ(DR_Param("Messwert Parameter"), "")) Then
                             Bewertung.Wert_Double = NZ(DR_Param("Messwert Parameter"), "")
                         End If
                     Case clsEnums.eFFHDataType.DateBool

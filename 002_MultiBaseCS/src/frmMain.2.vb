@@ -2,18 +2,8 @@ Imports NORNERIO.MultiBaseCS.BaseClasses
 Imports Microsoft.SqlServer.Management.Smo
 
 Partial Public Class frmMain
-    Inherits ComponentFactory.Krypton.Toolkit.KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
-    Private ReadOnly Property Optionen As clsOptionen
-        Get
-            Return _App.Optionen
-        End Get
-    End Property
-    Public ReadOnly Property Application As clsApplication
-        Get
-            Return _App
-        End Get
-    End Property
     ''' <summary>
     ''' Returns True only once both the database and the MultiBaseCS marker table exist. Returns
     ''' False on either wait timing out or on any exception, which is shown to the user first.

@@ -23,7 +23,7 @@ Imports NORNERIO.MultiBaseCS.Tables.clsEnums
 
 
 Partial Public Class frmMain
-    Inherits KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
 
 #Region "Botschaft"

@@ -8,7 +8,7 @@ Imports NORNERIO.MultiBaseCS.BaseClasses
 
 
 Partial Public Class frmMain
-    Inherits ComponentFactory.Krypton.Toolkit.KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
 
     ''' <summary>

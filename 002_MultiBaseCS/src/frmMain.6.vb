@@ -14,7 +14,7 @@ Imports ComponentFactory.Krypton.Toolkit
 Imports DevExpress.XtraNavBar
 
 Partial Public Class frmMain
-  Inherits KryptonForm
+  Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
 #Region "Attributes"
 

@@ -12,7 +12,7 @@ Imports ComponentFactory.Krypton.Ribbon
 Imports ComponentFactory.Krypton.Toolkit
 
 Partial Public Class frmMain
-    Inherits KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
 #Region "WS: Karteninteraktion"
 

@@ -4,7 +4,7 @@ Imports NORNERIO.MultiBaseCS.Forms
 Imports NORNERIO.MultiBaseCS.UserControls
 
 Partial Public Class frmMain
-	Inherits ComponentFactory.Krypton.Toolkit.KryptonForm
+	Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
 #Region "Methoden"
 

@@ -8,7 +8,7 @@ Imports DevExpress.XtraEditors
 Imports System.Xml
 
 Partial Public Class frmMain
-	Inherits ComponentFactory.Krypton.Toolkit.KryptonForm
+	Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
 #Region "Private Constants"
 

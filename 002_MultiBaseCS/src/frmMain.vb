@@ -28,9 +28,8 @@ Imports DevExpress.XtraSplashScreen
 
 #End Region
 
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class frmMain
-    Inherits ComponentFactory.Krypton.Toolkit.KryptonForm
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
 #Region " Variablen/Objekte "
 
@@ -38,9 +37,6 @@ Partial Public Class frmMain
 
     ' Splashscreen
     Private _Splash As frmSplash
-
-    ' KryptonEx
-    Private _Ribbon As clsRibbon
 
     ' KryptonPanels
     Private _Panels As Dictionary(Of KryptonPanel, String)
@@ -64,69 +60,11 @@ Partial Public Class frmMain
     Public WithEvents _ContextMenuListeDetailModus As ContextMenuStrip
     Public WithEvents _ContextMenuGISWMSServices As ContextMenuStrip
 
-    ' Klasse mit der Oberfläche
-    Public WithEvents _App As clsApplication
-
-    ' WebView
-    ' *********************************************************************
-    Public WithEvents _Browser As Microsoft.Web.WebView2.WinForms.WebView2
-
-    ' Windows Explorer
-    ' *********************************************************************
-    Public WithEvents _Explorer As Microsoft.WindowsAPICodePack.Controls.WindowsForms.ExplorerBrowser
-
 #End Region
 
 #Region " Klassen deklarieren "
 
-    Public WithEvents _Regionen As ctlRegionen
-
-    ' Baustein für MultiBaseCS-Applikationen
-    Public WithEvents _Auswertungen As ctlAnalysis
-
-    ' Module
-    Public WithEvents _BatBase As ctlBatBase
-    Public WithEvents _BirdBase As ctlBirdBase
-    Public WithEvents _Briefe As Briefe_List
-    Public WithEvents _Eingabe As ctlEingabe
-    Public WithEvents _Etiketten As ctlEtiketten
-    Public WithEvents _ExportMap As ctlExportMap
-    Public WithEvents _FFHMonitoring As ctlFFHMonitoring
-    Public WithEvents _FileManager As FileManager
-    Public WithEvents _Gruppe As ctlGruppe
-    Public WithEvents _Herausgabe As clsHerausgabe
-    Public WithEvents _Importe As Importe_List
-    Public WithEvents _ImportBirdBase As ctlImportBirdBase
-    Public WithEvents _Karte As OverViewMap
-    Public WithEvents _Liste As ctlListe
-    Public WithEvents _MapGlobal As clsMap
-    Public WithEvents _MonitoringWolf As ctlMonitoring
-    Public WithEvents _OrteUndGebiete As ctlOrteUndGebiete
-    Public WithEvents _Referenzpflege As ctlReferenzEditor
-    Public WithEvents _Stammdaten As ctlMasterData
-    Public WithEvents _WebTileKarte As GMapMap
-    Public WithEvents _Zusatzmodule As ctlZusatzmodule
-    ''' <summary>
-    ''' Private WithEvents, unlike most module fields here, so only this class can replace the
-    ''' instance and with it the Handles bindings.
-    ''' </summary>
-    Private WithEvents _Testlauf As clsTestKlasse
-    Private WithEvents _KorrekturElemente As KorrekturElemente_List
-    Public WithEvents _Fischkataster As ctlFischkataster
-
-    ' Datenimport
-    Public WithEvents _Import As clsImport
-
-    ' Datenexport
-    Public WithEvents _Export As clsExport
-    ''' <summary>
-    ''' Each new edit form assigned here takes over the Handles bindings. The previous form
-    ''' stops reporting its events to this class.
-    ''' </summary>
-    Public WithEvents _EditDataFile As frmEditDataFile
-
     ' ProgressBar
-    Public WithEvents _ProgressBar As frmProgress
     Public WithEvents _ProgressBarEx As ctlProgress
 
     ' Timer
@@ -168,38 +106,6 @@ Partial Public Class frmMain
 #End Region
 
 #Region " Konstanten "
-
-    ''' <summary>
-    ''' Const values are fixed when the code is compiled. Another edition or type needs a
-    ''' rebuild and cannot be switched at run time.
-    ''' </summary>
-    Private Const cAppEdition As eAppEdition = eAppEdition.NotSpecified
-    Private Const cAppType As eAppType = eAppType.MultiBaseCS
-    Private Const cHelpPathWeb As String = "https://docs.example/server/"
-    Private Const cRegistryName As String = "MultiBaseCS.frmMain"
-    Private Const cTeamViewer As String = "TeamViewerQS.exe"
-
-    ''' <summary>
-    ''' Private constants, visible only within this class.
-    ''' </summary>
-    Private Const cErrorSource As String = "MultiBaseCS.Application"
-    Private Const cErrorModul As String = "frmMain"
-
-    Private Const cWindowsExtraTextVersion As String = ""
-
-    ''' <summary>
-    ''' User-facing messages. They are Private, so only this class shows them.
-    ''' </summary>
-    Private Const cMsgProgressHinweis As String = "Bitte beenden Sie erst den laufenden Prozess."
-    Private Const cMsgNoDataForExport As String = "Es sind keine Daten für den Export vorhanden."
-    Private Const cMsgNoDataForFilter As String = "Es sind keine Daten für die Filterung vorhanden."
-    Private Const cMsgExportErfolgreich As String = "Der Export wurde erfolgreich abgeschlossen."
-    Private Const cMsgKeineVerbindung As String = "Es konnte keine Verbindung mit der angegebenen MultiBaseCS-Datenbank hergestellt werden."
-
-    ''' <summary>
-    ''' As a Const, this flag cannot change at run time; another value needs a rebuild.
-    ''' </summary>
-    Private Const cSetOracleToCI As Boolean = False
 
     ''' <summary>
     ''' Status bar item names are kept as constants so every use in this class refers to the
@@ -262,8 +168,6 @@ Partial Public Class frmMain
 
     Private _NoIsBusyInfo As Boolean
 
-    Private _HelpContext As eHelpContext
-
 #End Region
 
 #Region " Klassenvariablen Kartenbuch "
@@ -289,18 +193,6 @@ Partial Public Class frmMain
 #End Region
 
 #End Region
-
-    Private transitionManager As TransitionManager
-    Private transition2 As Transition
-    ''' <summary>
-    ''' Dim at class level declares a Private field, the same as the Private fields above.
-    ''' </summary>
-    Dim pictureEdit As DevExpress.XtraEditors.PictureEdit
-
-    ''' <summary>
-    ''' Container the Windows Forms designer uses for the non-visual components of this form.
-    ''' </summary>
-    Private components As System.ComponentModel.IContainer
 
     ''' <summary>
     ''' The class carries DesignerGenerated. Renaming one of these fields breaks every Handles

@@ -18,7 +18,7 @@ Imports NORNERIO.Standard.Components.Forms
 Imports NORNERIO.Standard.DevEx
 Imports NORNERIO.Standard.RessourcenFiles
 
-Public Class frmRibbon
+Partial Public Class frmMain
     Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
     Private WithEvents _App As clsApplication = Nothing
@@ -242,7 +242,7 @@ Public Class frmRibbon
                                 .OnlyProtected = False
                             Case Else
                                 Select Case _App.Version.AppEdition
-                                    Case clsEnums.eAppEdition.Profi_Artenschutz
+                                    Case NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eAppEdition.Profi_Artenschutz
                                         .NoFalse = False
                                         .NoIntern = False
                                         .OnlyProtected = False
@@ -926,7 +926,7 @@ Public Class frmRibbon
             Case eModule.OrteGebiete
                 If _OrteUndGebiete IsNot Nothing Then
                     ' Shown only in list view; in the tree view the caption stays empty.
-                    If _OrteUndGebiete.LastServerResponseTime > 0 AndAlso _OrteUndGebiete.DisplayType = clsEnums.eOrteDisplayType.List Then
+                    If _OrteUndGebiete.LastServerResponseTime > 0 AndAlso _OrteUndGebiete.DisplayType = NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eOrteDisplayType.List Then
                         _MainRibbon.StatusBar_Server_Time.Caption = "Antwortzeit: " & _OrteUndGebiete.LastServerResponseTime.ToString("0.000", System.Globalization.CultureInfo.CreateSpecificCulture("de-DE")).Replace(".", ",") & "s - CommandTimeOut: " & _App.Database.CommandTimeOut & "s"
                     End If
                 End If
@@ -934,7 +934,7 @@ Public Class frmRibbon
 
         ' The login "admin" (any case, trimmed) is shown without a user group.
         If _App.User.Login.Trim.ToLower <> "admin" Then
-            _MainRibbon.StatusBar_UserGroup.Caption = _App.User.UserName & " (" & GetEnumDescription(_App.User.UserGroup) & ")"
+            _MainRibbon.StatusBar_UserGroup.Caption = _App.User.UserName & " (" & NORNERIO.MultiBaseCS.BaseClasses.clsEnums.GetEnumDescription(_App.User.UserGroup) & ")"
         Else
             _MainRibbon.StatusBar_UserGroup.Caption = _App.User.UserName
         End If
@@ -946,7 +946,7 @@ Public Class frmRibbon
         ' both cleared so no old error tooltip remains.
         If _App.System.SystemErrors.Trim <> "" Then
             _MainRibbon.StatusBar_SystemErrors.ImageOptions.Image = _App.NetObjects.RessourcenFiles.GetImage(eIcons16.Lupe_weiß)
-            _Ribbon.AddTooltipToStatusBarItem(_MainRibbon.StatusBar_SystemErrors, __App.System.SystemErrors)
+            _Ribbon.AddTooltipToStatusBarItem(_MainRibbon.StatusBar_SystemErrors, _App.System.SystemErrors)
         Else
             _MainRibbon.StatusBar_SystemErrors.ImageOptions.Image = Nothing
             _MainRibbon.StatusBar_SystemErrors.SuperTip = Nothing
@@ -1133,7 +1133,7 @@ Public Class frmRibbon
         Dim arrphValidatorInfo() As Control
         Dim CustomButton As ComponentFactory.Krypton.Toolkit.ButtonSpecAny = Nothing
         Dim FilterModus As clsBeobachtungenList.eFilterModus = Nothing
-        Dim eDataSourceMode As clsEnums.eDataSourceMode = clsEnums.eDataSourceMode.Standard
+        Dim eDataSourceMode As NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eDataSourceMode = NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eDataSourceMode.Standard
         Dim HelpLink As String = ""
         Dim bLeadingFormFilter As Boolean = True
         Dim bCallReloadData As Boolean = False
@@ -1398,9 +1398,9 @@ Public Class frmRibbon
                     ' per request.
                     If _App.ContainsRefreshItem(clsApplication.eRefreshItems.LoadBundeslandObjects) Then
                         Select Case _OrteUndGebiete.DisplayType
-                            Case clsEnums.eOrteDisplayType.List
+                            Case NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eOrteDisplayType.List
                                 _OrteUndGebiete.RefreshList()
-                            Case clsEnums.eOrteDisplayType.Treelist
+                            Case NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eOrteDisplayType.Treelist
                                 _OrteUndGebiete.RefreshTreeList()
                         End Select
                         _App.RemoveRefreshItem(clsApplication.eRefreshItems.LoadBundeslandObjects)
@@ -1529,7 +1529,7 @@ Public Class frmRibbon
                     End If
                     ' Replaces the nav bar module name set earlier, including any
                     ' HeadingTextAdditional.
-                    Me.HeaderText = GetEnumDescription(eAddInType.Fischkataster)
+                    Me.HeaderText = NORNERIO.MultiBaseCS.BaseClasses.clsEnums.GetEnumDescription(eAddInType.Fischkataster)
 
                 Case eModule.Korrekturliste
                     If _KorrekturElemente Is Nothing Then
@@ -1696,7 +1696,7 @@ Public Class frmRibbon
     ''' </summary>
     Private Sub Create_ModulPanels()
         ''Für jedes Modul wird ein Panel erzeugt und in PanelControlModule hinzugefügt
-        For Each iModul As Integer In System.Enum.GetValues(GetType(eModule))
+        For Each iModul As Integer In System.Enum.GetValues(GetType(eModule)).Cast(Of eModule)().Distinct()
             ''Neues Panel-Objekt wird erzeugt
             Dim objActualPanel As New PanelControl
             With objActualPanel
@@ -1721,7 +1721,7 @@ Public Class frmRibbon
                 Case WaitingAnimatorType.Ring
                     transition2.RingWaitingIndicatorProperties.ContentAlignment = ContentAlignment.MiddleCenter
                     transitionManager.StartWaitingIndicator(PanelControlModule, New RingWaitingIndicatorProperties() With {.ContentAlignment = ContentAlignment.MiddleCenter, .Caption = sText, .Description = ""})
-                Case WaitingAnimatorType.Ellipse
+                Case WaitingAnimatorType.Bar
                     transition2.RingWaitingIndicatorProperties.ContentAlignment = ContentAlignment.MiddleCenter
                     transitionManager.StartWaitingIndicator(PanelControlModule, New WaitingIndicatorProperties() With {.Caption = sText, .Description = ""})
                 Case Else

@@ -48,6 +48,24 @@ Namespace DevExpress.XtraBars
         Right = 2
     End Enum
 
+    Public Enum BarStaticItemSize
+        None = 0
+        Content = 1
+        Spring = 2
+    End Enum
+
+    Public Enum BarButtonStyle
+        [Default] = 0
+        DropDown = 1
+        Check = 2
+        CheckDropDown = 3
+    End Enum
+
+    Public Class BarItemImageOptions
+        Public Property Image As Image
+        Public Property LargeImage As Image
+    End Class
+
     Public Delegate Sub ItemClickEventHandler(sender As Object, e As ItemClickEventArgs)
 
     Public Class ItemClickEventArgs
@@ -76,11 +94,14 @@ Namespace DevExpress.XtraBars
         Public Property AccessibleRole As AccessibleRole
         Public Property AccessibleName As String
         Public Property AccessibleDescription As String
+        Public Property SuperTip As DevExpress.Utils.SuperToolTip
+        Public ReadOnly Property ImageOptions As New BarItemImageOptions
         Public ReadOnly Property Links As New List(Of BarItemLink)
 
         ''' <summary>Raised when a shown property changes, so that the controls showing the item follow.</summary>
         Public Event Changed As EventHandler
         Public Event ItemClick As ItemClickEventHandler
+        Public Event ItemDoubleClick As ItemClickEventHandler
 
         Public Property Caption As String
             Get
@@ -130,10 +151,38 @@ Namespace DevExpress.XtraBars
             If Not Enabled Then Exit Sub
             RaiseEvent ItemClick(Me, New ItemClickEventArgs(Me, If(Links.Count > 0, Links(0), Nothing)))
         End Sub
+        Friend Sub PerformDoubleClick()
+            RaiseEvent ItemDoubleClick(Me, New ItemClickEventArgs(Me, If(Links.Count > 0, Links(0), Nothing)))
+        End Sub
     End Class
-
     Public Class BarStaticItem
         Inherits BarItem
+        Public Property Width As Integer
+        Public Property MinWidth As Integer
+        Public Property MaxWidth As Integer
+        Public Property AutoSize As BarStaticItemSize = BarStaticItemSize.Content
+        Public Property Border As DevExpress.XtraEditors.Controls.BorderStyles
+        Public Property TextAlignment As StringAlignment
+    End Class
+    ''' <summary>A caption that heads a part of a menu.</summary>
+    Public Class BarHeaderItem
+        Inherits BarItem
+    End Class
+    ''' <summary>An editor in a bar; EditValue is what it shows.</summary>
+    Public Class BarEditItem
+        Inherits BarItem
+        Private _EditValue As Object
+        Public Property Edit As DevExpress.XtraEditors.Repository.RepositoryItem
+        Public Property Width As Integer = 100
+        Public Property EditValue As Object
+            Get
+                Return _EditValue
+            End Get
+            Set(value As Object)
+                _EditValue = value
+                OnChanged()
+            End Set
+        End Property
     End Class
 
     Public Class BarBaseButtonItem
@@ -154,6 +203,7 @@ Namespace DevExpress.XtraBars
 
     Public Class BarButtonItem
         Inherits BarBaseButtonItem
+        Public Property ButtonStyle As BarButtonStyle
 
         Friend Overrides Function CreateLink() As BarItemLink
             Return New BarButtonItemLink(Me)
@@ -165,6 +215,20 @@ Namespace DevExpress.XtraBars
         Inherits BarItem
 
         Public ReadOnly Property ItemLinks As New BarItemLinkCollection
+
+        Friend Overrides Function CreateLink() As BarItemLink
+            Return New BarSubItemLink(Me)
+        End Function
+    End Class
+
+    Public Class BarSubItemLink
+        Inherits BarItemLink
+
+        Public Property KeyTip As String = ""
+
+        Friend Sub New(item As BarItem)
+            MyBase.New(item)
+        End Sub
     End Class
 
     Public Class BarItemLink

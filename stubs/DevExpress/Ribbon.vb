@@ -31,6 +31,7 @@ Namespace DevExpress.XtraBars.Ribbon
 
         Public Property Ribbon As RibbonControl
         Public Property StatusBar As RibbonStatusBar
+        Public Property AllowFormGlass As DevExpress.Utils.DefaultBoolean
         Public ReadOnly Property IconOptions As IconOptions
 
         Public Sub New()
@@ -107,12 +108,21 @@ Namespace DevExpress.XtraBars.Ribbon
             Dim item As BarItem = link.Item
             Dim c As Control
             If TypeOf item Is BarStaticItem Then
-                c = New Label With {.AutoSize = True, .Padding = New Padding(4, 4, 4, 0)}
+                Dim st = DirectCast(item, BarStaticItem)
+                c = New Label With {.AutoSize = st.AutoSize <> BarStaticItemSize.None, .Width = st.Width, .Height = 20,
+                                    .Padding = New Padding(4, 4, 4, 0), .ImageAlign = ContentAlignment.MiddleLeft}
+                AddHandler c.DoubleClick, Sub() st.PerformDoubleClick()
+            ElseIf TypeOf item Is BarEditItem Then
+                Dim ed = DirectCast(item, BarEditItem)
+                Dim combo = TryCast(ed.Edit, DevExpress.XtraEditors.Repository.RepositoryItemComboBox)
+                c = If(combo IsNot Nothing, New ComboBox With {.DataSource = combo.Items.ToList()}, New TextBox)
+                c.Width = ed.Width
+                AddHandler c.TextChanged, Sub() If c.Focused Then ed.EditValue = c.Text
             Else
                 Dim b As New CheckBox With {.Appearance = Appearance.Button, .AutoSize = True, .AutoCheck = False,
                                             .MinimumSize = New Size(0, 28)}
                 If TypeOf item Is BarSubItem Then
-                    AddHandler b.Click, Sub() ShowMenu(DirectCast(item, BarSubItem), b)
+                    AddHandler b.Click, Sub() ShowMenu(DirectCast(item, BarSubItem).ItemLinks, b)
                 Else
                     AddHandler b.Click, Sub() item.PerformClick()
                 End If
@@ -127,7 +137,13 @@ Namespace DevExpress.XtraBars.Ribbon
                              RemoveHandler item.Changed, update
                              Exit Sub
                          End If
-                         c.Text = OneLine(item.Caption)
+                         If TypeOf item Is BarEditItem Then
+                             If Not c.Focused Then c.Text = CStr(If(DirectCast(item, BarEditItem).EditValue, ""))
+                         Else
+                             c.Text = OneLine(item.Caption)
+                         End If
+                         If TypeOf c Is Label Then DirectCast(c, Label).Image = item.ImageOptions.Image
+                         Tips.SetToolTip(c, If(item.SuperTip?.ToString(), item.Hint))
                          c.Enabled = item.Enabled
                          c.Visible = item.IsVisible
                          If TypeOf c Is CheckBox AndAlso TypeOf item Is BarBaseButtonItem Then DirectCast(c, CheckBox).Checked = DirectCast(item, BarBaseButtonItem).Down
@@ -142,9 +158,11 @@ Namespace DevExpress.XtraBars.Ribbon
             Return caption.Replace(vbCr, "").Replace(vbLf, " ")
         End Function
 
-        Friend Sub ShowMenu(item As BarSubItem, owner As Control)
+        Private ReadOnly Tips As New ToolTip
+
+        Friend Sub ShowMenu(links As BarItemLinkCollection, owner As Control)
             Dim menu As New ContextMenuStrip
-            FillMenu(menu.Items, item.ItemLinks)
+            FillMenu(menu.Items, links)
             menu.Show(owner, New Point(0, owner.Height))
         End Sub
 
@@ -152,7 +170,7 @@ Namespace DevExpress.XtraBars.Ribbon
             For Each link As BarItemLink In links
                 Dim item As BarItem = link.Item
                 If Not item.IsVisible Then Continue For
-                Dim mi As New ToolStripMenuItem(OneLine(item.Caption)) With {.Enabled = item.Enabled, .Tag = item}
+                Dim mi As New ToolStripMenuItem(OneLine(item.Caption)) With {.Enabled = item.Enabled AndAlso Not TypeOf item Is BarHeaderItem, .Tag = item}
                 If TypeOf item Is BarBaseButtonItem Then mi.Checked = DirectCast(item, BarBaseButtonItem).Down
                 If TypeOf item Is BarSubItem Then
                     FillMenu(mi.DropDownItems, DirectCast(item, BarSubItem).ItemLinks)
@@ -164,12 +182,21 @@ Namespace DevExpress.XtraBars.Ribbon
         End Sub
     End Module
 
-    ''' <summary>The ribbon: one tab page per visible RibbonPage, its groups side by side.</summary>
+    ''' <summary>The menu of the application button.</summary>
+    Public Class ApplicationMenu
+        Inherits Component
+        Public ReadOnly Property ItemLinks As New BarItemLinkCollection
+        Public Property Ribbon As RibbonControl
+    End Class
+
+    ''' <summary>The ribbon: the application button and one tab page per visible RibbonPage, its groups side by side.</summary>
     Public Class RibbonControl
         Inherits UserControl
         Implements ISupportInitialize
 
         Private ReadOnly _Tabs As New TabControl With {.Dock = DockStyle.Fill}
+        Private ReadOnly _AppButton As New Button With {.Dock = DockStyle.Left, .Width = 100, .Visible = False, .Name = "ApplicationButton"}
+        Private _ApplicationCaption As String = ""
         Private _Dirty As Boolean = True
         Private _Selected As RibbonPage
 
@@ -181,7 +208,31 @@ Namespace DevExpress.XtraBars.Ribbon
         Public Property StatusBar As RibbonStatusBar
         Public Property ShowApplicationButton As DevExpress.Utils.DefaultBoolean
         Public Property ApplicationButtonText As String = ""
-        Public Property ApplicationCaption As String = ""
+        Public Property ApplicationButtonKeyTip As String = ""
+        Public Property ApplicationButtonDropDownControl As ApplicationMenu
+        Public ReadOnly Property RepositoryItems As New List(Of DevExpress.XtraEditors.Repository.RepositoryItem)
+        ''' <summary>Shown as the title of the window that holds the ribbon.</summary>
+        Public Property ApplicationCaption As String
+            Get
+                Return _ApplicationCaption
+            End Get
+            Set(value As String)
+                _ApplicationCaption = value
+                ShowCaption()
+            End Set
+        End Property
+
+        Public Property SelectedPage As RibbonPage
+            Get
+                Return _Selected
+            End Get
+            Set(value As RibbonPage)
+                _Selected = value
+                For Each tp As TabPage In _Tabs.TabPages
+                    If tp.Tag Is value Then _Tabs.SelectedTab = tp
+                Next
+            End Set
+        End Property
         Public Property ShowToolbarCustomizeItem As Boolean
         Public Property ToolbarLocation As RibbonQuickAccessToolbarLocation
         Public Property AllowCustomization As Boolean
@@ -192,6 +243,10 @@ Namespace DevExpress.XtraBars.Ribbon
             Dock = DockStyle.Top
             Height = 160
             Controls.Add(_Tabs)
+            Controls.Add(_AppButton)
+            AddHandler _AppButton.Click, Sub()
+                                             If ApplicationButtonDropDownControl IsNot Nothing Then LinkControls.ShowMenu(ApplicationButtonDropDownControl.ItemLinks, _AppButton)
+                                         End Sub
             AddHandler Pages.CollectionChanged, AddressOf MarkDirty
             ' Remembered so that a rebuild keeps the tab the user chose.
             AddHandler _Tabs.SelectedIndexChanged, Sub()
@@ -207,12 +262,19 @@ Namespace DevExpress.XtraBars.Ribbon
 
         Protected Overrides Sub OnHandleCreated(e As EventArgs)
             MyBase.OnHandleCreated(e)
+            ShowCaption()
             Rebuild()
+        End Sub
+
+        Private Sub ShowCaption()
+            If _ApplicationCaption <> "" AndAlso FindForm() IsNot Nothing Then FindForm().Text = _ApplicationCaption
         End Sub
 
         Private Sub Rebuild()
             If Not _Dirty Then Exit Sub
             _Dirty = False
+            _AppButton.Text = ApplicationButtonText
+            _AppButton.Visible = ShowApplicationButton = DevExpress.Utils.DefaultBoolean.True
             Dim selected As RibbonPage = _Selected
             _Tabs.SuspendLayout()
             For Each tp As TabPage In _Tabs.TabPages

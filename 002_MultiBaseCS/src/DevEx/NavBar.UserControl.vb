@@ -58,8 +58,8 @@ Namespace DevEx
     Public Event Layer_Zoom(ByVal LayerKey As String)
 
     Private WithEvents _NavBarControl As DevExpress.XtraNavBar.NavBarControl
-    Private WithEvents _NavBarBrowser As DevEx.NavBarBrowser
-    Private WithEvents _NavBarEingabe As DevEx.NavBarEingabe
+    Private WithEvents _NavBarBrowser As NavBarBrowser
+    Private WithEvents _NavBarEingabe As NavBarEingabe
     ''' <summary>
     ''' Browser is the starting value.
     ''' </summary>
@@ -205,7 +205,7 @@ Namespace DevEx
       ' numeric makes the click do nothing.
       If (nIndex Is Nothing) Then nIndex = sender.tag
 
-      If NORNERIO.Standard.BaseClasses.clsGlobalFunctions.IsNumber(nIndex) = False Then Exit Sub
+      If NORNERIO.Standard.Components.clsGlobalFunctions.IsNumber(nIndex) = False Then Exit Sub
 
       ' Menu IDs that stand for web pages are turned into NavigateURL. Every other ID is passed on
       ' unchanged as MenuClickedEx.
@@ -249,7 +249,7 @@ Namespace DevEx
     ''' </summary>
     Public Sub Create_ModulPages()
 
-      For Each index As Integer In CType([Enum].GetValues(GetType(ShortcutBar.eModule)), Integer())
+      For Each index As Integer In CType([Enum].GetValues(GetType(ShortcutBar.eModule)), Integer()).Distinct()
         Select Case _App.Version.AppType
           Case BaseClasses.clsEnums.eAppType.Home
             ' For the Home app type, the modules listed with Continue For get no group. The empty

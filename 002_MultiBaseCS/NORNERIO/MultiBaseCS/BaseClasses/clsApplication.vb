@@ -1,17 +1,138 @@
+Imports System.Data.Common
+Imports Microsoft.Samples
 Imports NORNERIO.Standard.BaseClasses
+Imports NORNERIO.Standard.BaseClasses.Enums
 Imports NORNERIO.Standard.Components
+Imports NORNERIO.Standard.RessourcenFiles
 
 Namespace NORNERIO.MultiBaseCS.BaseClasses
-    ''' <summary>The running program: its version, settings file, system helpers and shared objects.</summary>
+    ''' <summary>
+    ''' The running program: its version, settings file, database, user, options, system helpers and shared
+    ''' objects, its busy state and its logs. The MultiBaseCS database is the one the INI file names under
+    ''' Default_ConnectionString.
+    ''' </summary>
     Public Class clsApplication
+        ''' <summary>Work that other parts of the program still have to do when they are shown next.</summary>
+        Public Enum eRefreshItems
+            LoadBundeslandObjects = 1
+            Import_Refresh = 2
+        End Enum
+
+        Private ReadOnly _BusyItems As New List(Of String)
+        Private ReadOnly _RefreshItems As New List(Of eRefreshItems)
+
         Public ReadOnly Property Version As New clsVersion
         Public ReadOnly Property System As New clsSystem
         Public ReadOnly Property NetObjects As New clsNetObjects
+        Public ReadOnly Property Database As New clsDatabase
+        Public ReadOnly Property User As New clsUser
+        Public ReadOnly Property UserRights As New clsUserRights
+        Public ReadOnly Property Optionen As New clsOptionen
+        ''' <summary>Application and text logs of this run, newest last.</summary>
+        Public ReadOnly Property Logs As New List(Of String)
+        Public Property AppWindowExtraText As String = "MultiBaseCS"
+        Public Property SumIDVersion As Integer
+        Public Property Session_ExclusiveUserName As String = ""
+        Public Property TestLauf As Boolean
+
+        ''' <summary>Connects to the MultiBaseCS database of the INI file, where it names one.</summary>
+        Public Sub New()
+            Dim ConnectionString As String = Version.INIFileData.Default_ConnectionString
+            If ConnectionString = "" Then Exit Sub
+            Try
+                Database.Connect(ConnectionString)
+                User.Load(Database)
+            Catch ex As Exception
+                AddErrorLog(ex.Message, "NORNERIO.MultiBaseCS.BaseClasses.clsApplication", "New", "", "", "", 0, False)
+            End Try
+        End Sub
+
+        ''' <summary>This program has no timers of its own; the windows start theirs.</summary>
+        Public Sub InitTimers()
+        End Sub
+
+        Public ReadOnly Property IsBusy As Boolean
+            Get
+                Return _BusyItems.Count > 0
+            End Get
+        End Property
+
+        ''' <summary>What the program is busy with, one item per line.</summary>
+        Public ReadOnly Property BusyItems As String
+            Get
+                Return String.Join(vbNewLine, _BusyItems)
+            End Get
+        End Property
+
+        Public Sub BusyStart(Item As String)
+            _BusyItems.Add(Item)
+        End Sub
+
+        Public Sub BusyEnd(Item As String)
+            _BusyItems.Remove(Item)
+        End Sub
+
+        Public Function ContainsRefreshItem(Item As eRefreshItems) As Boolean
+            Return _RefreshItems.Contains(Item)
+        End Function
+
+        Public Sub RemoveRefreshItem(Item As eRefreshItems)
+            _RefreshItems.Remove(Item)
+        End Sub
+
+        Public Sub AddApplicationLog(Source As String, Method As String, Message As String, Optional Position As String = "")
+            Logs.Add(Now.ToString("G") & " " & Source & "." & Method & ": " & Message & If(Position <> "", " (" & Position & ")", ""))
+        End Sub
+
+        Public Sub AddTextLog(Source As String, Message As String, Details As String)
+            Logs.Add(Now.ToString("G") & " " & Source & ": " & Message & If(Details <> "", " " & Details, ""))
+        End Sub
+
+        ''' <summary>
+        ''' Records an error: in the system errors of this run (status bar) and, while the database is
+        ''' connected, in its table tblFehlerprotokoll.
+        ''' </summary>
+        Public Sub AddErrorLog(Message As String, ClassName As String, MethodName As String, Cause As String, CallStack As String,
+                               DebugInfo As String, ErrorNumber As Integer, IsSilent As Boolean)
+            System.AddSystemError(Message & If(Cause <> "", " (" & Cause.Replace(vbNewLine, "; ") & ")", ""))
+            If Database.OLEDBConnection Is Nothing Then Exit Sub
+            Try
+                Using cmd As DbCommand = Database.OLEDBConnection.CreateCommand()
+                    cmd.CommandText = "INSERT INTO tblFehlerprotokoll (Meldung, Klasse, Methode, Ursache, Aufrufliste, Info, Benutzer) " &
+                                      "VALUES (@Meldung, @Klasse, @Methode, @Ursache, @Aufrufliste, @Info, @Benutzer)"
+                    For Each p In {({"@Meldung", Message}), ({"@Klasse", ClassName}), ({"@Methode", MethodName}), ({"@Ursache", Cause}),
+                                   ({"@Aufrufliste", CallStack}), ({"@Info", DebugInfo}), ({"@Benutzer", User.Login})}
+                        Dim param As DbParameter = cmd.CreateParameter()
+                        param.ParameterName = p(0)
+                        param.Value = If(p(1), "")
+                        cmd.Parameters.Add(param)
+                    Next
+                    cmd.ExecuteNonQuery()
+                End Using
+            Catch ex As DbException
+                System.AddSystemError(ex.Message)
+            End Try
+        End Sub
+
+        Public Sub ShowMsgBox_Error(Message As String)
+            MessageBox.Show(System.MainWindow, Message, Version.AppTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Sub
+
+        Public Function ShowTaskDialog(Owner As IWin32Window, Title As String, MainInstruction As String, MainIcon As TaskDialogIcon,
+                                       Content As String, Buttons As TaskDialogCommonButtons, ExpandedInformation As String,
+                                       Width As Integer, Footer As String, FooterIcon As TaskDialogIcon) As Integer
+            Return Standard.Components.clsGlobalFunctions.ShowTaskDialog(Owner, Title, MainInstruction, MainIcon, Content, Buttons, ExpandedInformation, Width, Footer, FooterIcon)
+        End Function
+
+        ''' <summary>The WebTile maps keep no context menus in this program.</summary>
+        Public Sub UpdateWebTileMapsContextMenus()
+        End Sub
     End Class
 
     Public Class clsNetObjects
         Public ReadOnly Property Registry As New clsRegistry
         Public ReadOnly Property Access As New clsAccess
+        Public ReadOnly Property RessourcenFiles As New clsRessourcen
     End Class
 
     Public Class clsVersion
@@ -19,10 +140,29 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         Public Property Version_Minor As Integer
         Public Property Version_Build As Integer
         Public Property AppTitle As String = "MultiBaseCS"
+        Public Property AppType As clsEnums.eAppType = clsEnums.eAppType.Multi_Base_CS
+        Public Property AppEdition As clsEnums.eAppEdition = clsEnums.eAppEdition.Multi_Base_CS
+        Public Property AppPath As String = ""
+        ''' <summary>True in a build for the developers (a Debug build).</summary>
+        Public Property Entwicklung As Boolean
+        Public Property LicenseInfo As String = "Lizenz: siehe MultiBaseCS Lizenzmanager"
 
         Public ReadOnly Property Version As String
             Get
                 Return Version_Major & "." & Version_Minor & "." & Version_Build
+            End Get
+        End Property
+
+        Public ReadOnly Property AppTypeTextWithVersion As String
+            Get
+                Return AppTitle & " " & Version
+            End Get
+        End Property
+
+        ''' <summary>The folder of the local database files.</summary>
+        Public ReadOnly Property LocalDBPath As String
+            Get
+                Return IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "MultiBaseCS", "LocalDB")
             End Get
         End Property
 
@@ -59,6 +199,13 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Return If(Value, "")
         End Function
 
+        ''' <summary>Connection string of the MultiBaseCS database.</summary>
+        Public ReadOnly Property Default_ConnectionString As String
+            Get
+                Return GetValue("Default_ConnectionString")
+            End Get
+        End Property
+
         Public ReadOnly Property Default_ConnectionString_License As String
             Get
                 Return GetValue("Default_ConnectionString_License")
@@ -74,7 +221,31 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
     End Class
 
     Public Class clsSystem
+        Private ReadOnly _SystemErrors As New List(Of String)
+
         Public Property HelpPathWeb As String = "https://hilfe.example/server/"
+        Public Property MainWindow As Form
+        Public Property Bundesland As eBundeslaender = eBundeslaender.Deutschland
+        ''' <summary>The start page of the browser.</summary>
+        Public Property URLBrowserPage As String = "https://blog.naturdaten.example/"
+
+        ''' <summary>The errors of this run, one per line.</summary>
+        Public ReadOnly Property SystemErrors As String
+            Get
+                Return String.Join(vbNewLine, _SystemErrors)
+            End Get
+        End Property
+
+        Friend Sub AddSystemError(Message As String)
+            _SystemErrors.Add(Now.ToString("G") & ": " & Message)
+        End Sub
+
+        ''' <summary>The data folder of the browser.</summary>
+        Public ReadOnly Property WebView2Folder As String
+            Get
+                Return IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "MultiBaseCS", "WebView2")
+            End Get
+        End Property
 
         ''' <summary>The address of the online help page of a topic.</summary>
         Public Function GetHelpURL(HelpContext As clsEnums.eHelpContext, Topic As String) As String

@@ -31,5 +31,19 @@ Namespace NORNERIO.Standard.BaseClasses
                 key.SetValue(ValueName, Value)
             End Using
         End Sub
+
+        ''' <summary>The settings key of a program of the maker: HKCU\Software\melrevik GmbH\&lt;AppTitle&gt;\&lt;Section&gt;.</summary>
+        Private Shared Function AppKey(AppTitle As String, Section As String) As String
+            Return "Software\melrevik GmbH\" & AppTitle & "\" & Section
+        End Function
+
+        Public Sub Save34uAppSetting(AppTitle As String, Section As String, Key As String, Value As String)
+            SaveSetting(eRegistryType.HKEY_CURRENT_USER, AppKey(AppTitle, Section), Key, Value)
+        End Sub
+
+        ''' <summary>A setting of a form or control, kept under its name below "Forms".</summary>
+        Public Function Get34uFormSetting(AppTitle As String, FormName As String, Key As String, DefaultValue As String) As String
+            Return GetSetting(eRegistryType.HKEY_CURRENT_USER, AppKey(AppTitle, "Forms\" & FormName), Key, DefaultValue)
+        End Function
     End Class
 End Namespace

@@ -27,7 +27,8 @@ Namespace NORNERIO.Standard.DevEx
             _RibbonControl = RibbonControl
         End Sub
 
-        Public Function AddTab(Caption As String, ID As Integer, Name As String, KeyTip As String, Category As String, Description As String,
+        ''' <summary>Adds a tab; its Tag keeps the value passed, as passed.</summary>
+        Public Function AddTab(Caption As String, ID As Object, Name As String, KeyTip As String, Category As String, Description As String,
                                Role As AccessibleRole, Visible As Boolean) As RibbonPage
             Dim page As New RibbonPage With {.Text = Caption, .Name = Name, .KeyTip = KeyTip, .Tag = ID, .Visible = Visible}
             _RibbonControl.Pages.Add(page)
@@ -42,14 +43,89 @@ Namespace NORNERIO.Standard.DevEx
 
         Private Function AddButton(Group As RibbonPageGroup, Caption As String, ID As Integer, Description As String, SuperTipTitle As String,
                                    Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler) As BarButtonItem
+            Dim item As BarButtonItem = NewButton(Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler)
+            Group.ItemLinks.Add(item)
+            Return item
+        End Function
+
+        Private Function NewButton(Caption As String, ID As Integer, Description As String, SuperTipTitle As String,
+                                   Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler) As BarButtonItem
             Dim item As New BarButtonItem With {.Caption = Caption, .Id = ID, .Name = "Button_" & ID, .Tag = ID, .Hint = Description,
                                                 .AccessibleName = If(SuperTipTitle <> "", SuperTipTitle, Caption),
                                                 .AccessibleDescription = Description, .Visibility = Visibility, .Enabled = Enabled}
             If Handler IsNot Nothing Then AddHandler item.ItemClick, Handler
             _RibbonControl.Items.Add(item)
+            Return item
+        End Function
+
+        ''' <summary>The menu of the application button.</summary>
+        Public Function AddApplicationMenu() As ApplicationMenu
+            Dim menu As New ApplicationMenu With {.Ribbon = _RibbonControl}
+            _RibbonControl.ApplicationButtonDropDownControl = menu
+            Return menu
+        End Function
+
+        Public Sub AddApplicationHeader(Menu As ApplicationMenu, Caption As String, ID As Integer, HelpContext As Integer, Icon16 As Object,
+                                        Icon32 As Object, Description As String, SuperTipTitle As String, Shortcut As Keys, KeyTip As String,
+                                        Visibility As BarItemVisibility, Enabled As Boolean)
+            Dim item As New BarHeaderItem With {.Caption = Caption, .Id = ID, .Name = "Header_" & ID, .Visibility = Visibility}
+            _RibbonControl.Items.Add(item)
+            Menu.ItemLinks.Add(item)
+        End Sub
+
+        Public Function AddApplicationButton(Menu As ApplicationMenu, Caption As String, ID As Integer, HelpContext As Integer, Icon16 As eIcons16,
+                                             Icon32 As eIcons32, Description As String, SuperTipTitle As String, Shortcut As Keys, KeyTip As String,
+                                             Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler) As BarButtonItem
+            Dim item As BarButtonItem = NewButton(Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler)
+            Menu.ItemLinks.Add(item)
+            Return item
+        End Function
+
+        ''' <summary>A drop button; its entries are added with AddDropMenuItem.</summary>
+        Public Function AddBigDropButton(Group As RibbonPageGroup, Caption As String, ID As Integer, HelpContext As Integer, Icon16 As eIcons16,
+                                         Icon32 As eIcons32, Description As String, SuperTipTitle As String, Shortcut As Keys, KeyTip As String,
+                                         Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler) As BarSubItem
+            Dim item As New BarSubItem With {.Caption = Caption, .Id = ID, .Name = "Drop_" & ID, .Hint = Description, .Visibility = Visibility,
+                                             .Enabled = Enabled, .AccessibleName = If(SuperTipTitle <> "", SuperTipTitle, Caption)}
+            If Handler IsNot Nothing Then AddHandler item.ItemClick, Handler
+            _RibbonControl.Items.Add(item)
             Group.ItemLinks.Add(item)
             Return item
         End Function
+
+        Public Function AddSmallDropDownButton(Group As RibbonPageGroup, Caption As String, ID As Integer, HelpContext As Integer, Icon16 As eIcons16,
+                                               Icon32 As eIcons32, Description As String, SuperTipTitle As String, Shortcut As Keys, KeyTip As String,
+                                               Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler) As BarButtonItem
+            Return AddButton(Group, Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler)
+        End Function
+
+        ''' <summary>An entry of a drop button's menu (of a drop-down button's menu too).</summary>
+        Public Function AddDropMenuItem(Parent As BarItem, Caption As String, ID As Integer, HelpContext As Integer, Icon16 As eIcons16,
+                                        Description As String, Shortcut As Keys, KeyTip As String, Visibility As BarItemVisibility,
+                                        Enabled As Boolean, Checked As Boolean, BeginGroup As Boolean, Style As BarButtonStyle,
+                                        Handler As ItemClickEventHandler) As BarButtonItem
+            Dim item As BarButtonItem = NewButton(Caption, ID, Description, "", Visibility, Enabled, Handler)
+            item.ButtonStyle = Style
+            item.Down = Checked
+            If TypeOf Parent Is BarSubItem Then
+                DirectCast(Parent, BarSubItem).ItemLinks.Add(item)
+            Else
+                DropDownMenu(Parent).ItemLinks.Add(item)
+            End If
+            Return item
+        End Function
+
+        ''' <summary>A drop-down button keeps its menu as a drop item in its Tag.</summary>
+        Private Function DropDownMenu(Button As BarItem) As BarSubItem
+            If Not TypeOf Button.Tag Is BarSubItem Then Button.Tag = New BarSubItem With {.Caption = Button.Caption}
+            Return DirectCast(Button.Tag, BarSubItem)
+        End Function
+
+        Public Sub AddTooltipToStatusBarItem(Item As BarStaticItem, Text As String)
+            Dim tip As New DevExpress.Utils.SuperToolTip
+            tip.Items.Add(New DevExpress.Utils.ToolTipItem With {.Text = Text})
+            Item.SuperTip = tip
+        End Sub
 
         Public Function AddBigButton(Group As RibbonPageGroup, Caption As String, ID As Integer, HelpContext As Integer, Icon16 As eIcons16,
                                      Icon32 As eIcons32, Description As String, SuperTipTitle As String, Shortcut As Keys, KeyTip As String,
@@ -99,6 +175,7 @@ Namespace NORNERIO.Standard.DevEx
         End Property
 
         Public Function GetMenuConstants(sender As Object, e As ItemClickEventArgs) As Integer
+            If TypeOf e.Item.Tag Is clsRibbonTag Then Return DirectCast(e.Item.Tag, clsRibbonTag).MenuConstants
             Return e.Item.Id
         End Function
 
@@ -115,5 +192,10 @@ Namespace NORNERIO.Standard.DevEx
             End Select
             Return Nothing
         End Function
+    End Class
+
+    ''' <summary>What a ribbon item carries in its Tag: its command number.</summary>
+    Public Class clsRibbonTag
+        Public Property MenuConstants As Integer
     End Class
 End Namespace

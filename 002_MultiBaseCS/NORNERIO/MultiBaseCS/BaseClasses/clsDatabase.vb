@@ -1,0 +1,96 @@
+Imports System.Data
+Imports System.Data.Common
+Imports Npgsql
+Imports NORNERIO.Standard.BaseClasses.Enums
+
+Namespace NORNERIO.MultiBaseCS.BaseClasses
+    ''' <summary>The connection to the MultiBaseCS database (PostgreSQL) and what is known about it.</summary>
+    Public Class clsDatabase
+        Public Property DBMS As eDBMS = eDBMS.PostgreSQL
+        ''' <summary>The open connection, or Nothing while none is made.</summary>
+        Public Property OLEDBConnection As DbConnection
+        Public Property OLEDBTransaction As DbTransaction
+        ''' <summary>Where the database is: host, port and name; a module compares it to know whether the database changed.</summary>
+        Public Property DataBasePath As String = ""
+        Public Property DataBaseName As String = ""
+        Public Property DataBaseMachineName As String = ""
+        Public Property Schema As String = ""
+        Public Property CommandTimeOut As Integer = 30
+
+        Public ReadOnly Property DataBaseNameWithInstance As String
+            Get
+                Return DataBaseMachineName & "/" & DataBaseName
+            End Get
+        End Property
+
+        Public Sub Connect(ConnectionString As String)
+            Dim builder As New NpgsqlConnectionStringBuilder(ConnectionString)
+            Dim conn As New NpgsqlConnection(ConnectionString)
+            conn.Open()
+            OLEDBConnection = conn
+            DBMS = eDBMS.PostgreSQL
+            DataBaseMachineName = builder.Host
+            DataBaseName = conn.Database
+            DataBasePath = builder.Host & ":" & builder.Port & "/" & conn.Database
+            CommandTimeOut = builder.CommandTimeout
+        End Sub
+
+        ''' <summary>True when the database holds no table of its own.</summary>
+        Public ReadOnly Property IsEmptyDataBase As Boolean
+            Get
+                If OLEDBConnection Is Nothing Then Return True
+                Using cmd As DbCommand = OLEDBConnection.CreateCommand()
+                    cmd.CommandText = "SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = current_schema()"
+                    Return CLng(cmd.ExecuteScalar()) = 0
+                End Using
+            End Get
+        End Property
+
+        Public Function GetDataset(SQL As String) As DataSet
+            Dim ds As New DataSet
+            Using adapter As New NpgsqlDataAdapter(SQL, DirectCast(OLEDBConnection, NpgsqlConnection))
+                adapter.Fill(ds)
+            End Using
+            Return ds
+        End Function
+    End Class
+
+    ''' <summary>The user logged in: the database login and its row in tblBenutzer.</summary>
+    Public Class clsUser
+        Public Property Login As String = ""
+        Public Property UserName As String = ""
+        Public Property UserGroup As clsEnums.eUserGroup = clsEnums.eUserGroup.Anwender
+
+        Public ReadOnly Property CurrentUserName As String
+            Get
+                Return Login
+            End Get
+        End Property
+
+        Friend Sub Load(Database As clsDatabase)
+            Using cmd As DbCommand = Database.OLEDBConnection.CreateCommand()
+                cmd.CommandText = "SELECT current_user, b.Benutzername, b.Benutzergruppe FROM (SELECT 1) AS x " &
+                                  "LEFT JOIN tblBenutzer AS b ON lower(b.Login) = lower(current_user)"
+                Using r As DbDataReader = cmd.ExecuteReader()
+                    r.Read()
+                    Login = r.GetString(0)
+                    UserName = If(r.IsDBNull(1), Login, r.GetString(1))
+                    If Not r.IsDBNull(2) Then UserGroup = CType(r.GetInt32(2), clsEnums.eUserGroup)
+                End Using
+            End Using
+        End Sub
+
+        ''' <summary>
+        ''' The user's own restriction of the observation list, as an SQL condition. Users of this program
+        ''' have none, so the condition is empty.
+        ''' </summary>
+        Public Function UserWhereClause(DisableUserSQL As Boolean, OnlyProtected As Boolean, NoIntern As Boolean, NoFalse As Boolean,
+                                        Bundesland As eBundeslaender) As String
+            Return ""
+        End Function
+    End Class
+
+    Public Class clsUserRights
+        Public Property AllowEditBirdBaseOrte As Boolean
+    End Class
+End Namespace

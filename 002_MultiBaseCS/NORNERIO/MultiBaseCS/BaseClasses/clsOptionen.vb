@@ -1,0 +1,61 @@
+Namespace NORNERIO.MultiBaseCS.BaseClasses
+    ''' <summary>The program's options: what the administrator allows, which modules are shown, how data is viewed.</summary>
+    Public Class clsOptionen
+        Public ReadOnly Property Options As New clsOptions
+        Public ReadOnly Property AdminSettings As New clsAdminSettings
+        Public ReadOnly Property ViewSettings As New clsViewSettings
+        Public ReadOnly Property AppSettings As New clsAppSettings
+        Public ReadOnly Property MapViewSettings As New clsMapViewSettings
+        Public ReadOnly Property AddInSettings As New clsAddInSettings
+
+        Public Class clsOptions
+            Public Property IsOpenDataBaseWithWriteProtection As Boolean
+        End Class
+
+        ''' <summary>What the database administrator switches off.</summary>
+        Public Class clsAdminSettings
+            Public Property IsNoShowServerName As Boolean
+            Public Property IsNoBrowserConnection As Boolean
+            Public Property ExcludeModul_Explorer As Boolean
+            Public Property ExcludeModul_RaeumlicheEinheiten As Boolean
+            Public Property ExcludeModul_BilderUndDokumente As Boolean
+            Public Property ExcludeModul_Korrekturliste As Boolean
+            Public Property ExcludeModul_BatBase As Boolean
+            Public Property ExcludeModul_Karte As Boolean
+            Public Property ExcludeModul_Kartenexport As Boolean
+            Public Property ExcludeModul_Etikettendruck As Boolean
+            Public Property ExcludeModul_Erweiterungen As Boolean
+            Public Property ExcludeModul_Fischkataster As Boolean
+            Public Property ExcludeModul_MonitoringWolf As Boolean
+            Public Property ExcludeModul_FFHMonitoring As Boolean
+            Public Property ExcludeModul_Referenzlistenpflege As Boolean
+        End Class
+
+        Public Class clsViewSettings
+            Public Property IsExcludeAddInData As Boolean
+        End Class
+
+        Public Class clsAppSettings
+            Public Property IsShowTK25Gitter As Boolean
+        End Class
+
+        Public Class clsMapViewSettings
+            Public Property MapType As Integer
+        End Class
+
+        ''' <summary>Which modules the nav bar shows.</summary>
+        Public Class clsAddInSettings
+            Public Property IsShowModul_OrteUndGebiete As Boolean = True
+            Public Property IsShowModul_Eingabe As Boolean = True
+            Public Property IsShowModul_Gruppenansicht As Boolean = True
+            Public Property IsShowModul_Karte As Boolean = True
+            Public Property IsShowModul_WebTileKarte As Boolean = True
+            Public Property IsShowModul_BatBase As Boolean = True
+            Public Property IsShowModul_Erweiterungen As Boolean = True
+            Public Property IsShowModul_MonitoringWolf As Boolean = True
+            Public Property IsShowModul_Fischkataster As Boolean = True
+            Public Property IsShowModul_Monitoring As Boolean = True
+            Public Property IsShowModul_TaxaPflege As Boolean = True
+        End Class
+    End Class
+End Namespace

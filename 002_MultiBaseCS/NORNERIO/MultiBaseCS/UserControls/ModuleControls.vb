@@ -1,0 +1,372 @@
+Imports NORNERIO.MultiBaseCS.BaseClasses
+
+Namespace NORNERIO.MultiBaseCS.UserControls
+    ''' <summary>
+    ''' A module of the main window. The modules' own content comes with their issues; until then each
+    ''' shows its name and keeps what the window sets on it.
+    ''' </summary>
+    Public MustInherit Class ctlModul
+        Inherits UserControl
+        Public Property Application As clsApplication
+
+        Protected Sub New(ModulName As String)
+            Name = [GetType]().Name
+            Controls.Add(New Label With {.Text = ModulName, .Name = "ModulName", .AutoSize = True, .Location = New Point(12, 12),
+                                         .Font = New Font(SystemFonts.DefaultFont.FontFamily, 14)})
+        End Sub
+    End Class
+
+    ''' <summary>A module that lists rows.</summary>
+    Public MustInherit Class ctlListModul
+        Inherits ctlModul
+        Public Property MaxItems As Integer
+        Public Property WhereClause As String = ""
+        Public Property NumRows As Integer
+        Public Property NumSelected As Integer
+        Protected Sub New(ModulName As String)
+            MyBase.New(ModulName)
+        End Sub
+        Public Sub RefreshData(ShowWait As Boolean)
+        End Sub
+    End Class
+
+    Public Class ctlListe
+        Inherits ctlModul
+        Public Property CanShowFilterBar As Boolean
+        Public Property MaxListCount As Integer
+        Public Property FilterText As String = ""
+        Public Property NoFalse As Boolean
+        Public Property NoIntern As Boolean
+        Public Property OnlyProtected As Boolean
+        Public Property DisableUserSQL As Boolean
+        Public Property MustReload As Boolean
+        Public Property NumFilteredRows As Integer
+        Public Property NumSelected As Integer
+        Public Property FilterDescription As String = ""
+        Public Property WhereClause As String = ""
+        Public Property LastServerResponseTime As Double
+        Public Property TrefferText As String = ""
+        Public Sub New()
+            MyBase.New("Liste")
+        End Sub
+        Public Sub RefreshList(Reload As Boolean, MaxCount As Integer, ShowWait As Boolean)
+        End Sub
+        Public Sub RefreshDesign()
+        End Sub
+    End Class
+
+    Public Class ctlZusatzmodule
+        Inherits ctlModul
+        Public Property IsWriteProtected As Boolean
+        Public Sub New()
+            MyBase.New("Erweiterungen")
+        End Sub
+        Public Sub Navigate(Navigation As clsEnums.eNavigation)
+        End Sub
+        Public Sub RefreshList(Reload As Boolean)
+        End Sub
+        Public Sub RefreshDesign()
+        End Sub
+    End Class
+
+    Public Class ctlFFHMonitoring
+        Inherits ctlModul
+        Public Property IsWriteProtected As Boolean
+        Public Sub New()
+            MyBase.New("FFH-Monitoring")
+        End Sub
+        Public Sub RefreshCombos()
+        End Sub
+        Public Sub RefreshControl(Reload As Boolean)
+        End Sub
+    End Class
+
+    Public Class ctlReferenzEditor
+        Inherits ctlModul
+        Public Enum eDisplayType
+            HistorieReferenzliste = 1
+        End Enum
+        Public Property MustCheckDataBaseStructure As Boolean
+        Public Property DisplayType As eDisplayType
+        Public Sub New(Application As clsApplication)
+            MyBase.New("Referenzlistenpflege")
+            Me.Application = Application
+        End Sub
+        Public Sub CheckDataBaseStructure()
+        End Sub
+        Public Sub Init()
+        End Sub
+        Public Sub DoCheckForSync()
+        End Sub
+        Public Sub RefreshGrid(Reload As Boolean, KeepPosition As Boolean)
+        End Sub
+    End Class
+
+    Public Class ctlAnalysis
+        Inherits ctlModul
+        Public Sub New()
+            MyBase.New("Auswertung")
+        End Sub
+        Public Sub RefreshStatusBarEx()
+        End Sub
+    End Class
+
+    Public Class ctlExportMap
+        Inherits ctlModul
+        Public Sub New(Application As clsApplication)
+            MyBase.New("Kartenexport")
+            Me.Application = Application
+        End Sub
+    End Class
+
+    Public Class ctlEtiketten
+        Inherits ctlModul
+        Public Sub New()
+            MyBase.New("Etikettendruck")
+        End Sub
+        Public Sub InitControl()
+        End Sub
+        Public Sub RefreshGrid()
+        End Sub
+    End Class
+
+    Public Class GMapMap
+        Inherits ctlModul
+        Public Property ToolBarVisible As Boolean
+        Public Sub New()
+            MyBase.New("WebTile-Karte")
+        End Sub
+        Public Sub RefreshWMSServices()
+        End Sub
+        Public Sub RefreshWMTSProvider()
+        End Sub
+        Public Sub ZoomToProviderExtent()
+        End Sub
+        Public Sub RefreshMap(Reload As Boolean, ZoomToExtent As Boolean, ShowWait As Boolean)
+        End Sub
+    End Class
+
+    Public Class ctlEingabe
+        Inherits ctlModul
+        Public Property IsWriteProtected As Boolean
+        Public Property DescriptionText As String = ""
+        Public Sub New()
+            MyBase.New("Eingabe")
+        End Sub
+        Public Sub Navigate(Navigation As clsEnums.eNavigation, IsExcludeAddInData As Boolean)
+        End Sub
+        Public Sub ReloadData(Reload As Boolean)
+        End Sub
+    End Class
+
+    Public Class ctlGruppe
+        Inherits ctlModul
+        Public Property IsWriteProtected As Boolean
+        Public Sub New()
+            MyBase.New("Gruppenansicht")
+        End Sub
+        Public Sub Navigate(Navigation As clsEnums.eNavigation, IsExcludeAddInData As Boolean)
+        End Sub
+        Public Sub RefreshData(Reload As Boolean)
+        End Sub
+    End Class
+
+    Public Class OverViewMap
+        Inherits ctlModul
+        Public Property IsShowContextMenu As Boolean
+        Public Property AllowUserMaps As Boolean
+        Public Property AllowUserSelectBox As Boolean
+        Public Property IsShowInfos As Boolean
+        Public Property IsShowRaster As Boolean
+        Public Property IsShowProgressBar As Boolean
+        Public Property MaxLayers As Integer
+        Public Sub New(Application As clsApplication)
+            MyBase.New("Karte")
+            Me.Application = Application
+        End Sub
+        Public Sub RefreshMap(Reload As Boolean)
+        End Sub
+    End Class
+
+    Public Class ctlBatBase
+        Inherits ctlModul
+        Public Property IsWriteProtected As Boolean
+        Public Sub New()
+            MyBase.New("BatBase")
+        End Sub
+    End Class
+
+    Public Class ctlBirdBase
+        Inherits ctlModul
+        Public Property NumRows As Integer
+        Public Property NumSelected As Integer
+        Public Sub New()
+            MyBase.New("BirdBase")
+        End Sub
+    End Class
+
+    Public Class Briefe_List
+        Inherits ctlListModul
+        Public Property RegistryType As String = ""
+        Public Sub New()
+            MyBase.New("Briefe")
+        End Sub
+    End Class
+
+    Public Class Importe_List
+        Inherits ctlListModul
+        Public Sub New()
+            MyBase.New("Importe")
+        End Sub
+    End Class
+
+    Public Class ctlImportBirdBase
+        Inherits ctlModul
+        Public Property NumRows As Integer
+        Public Property NumSelectedRows As Integer
+        Public Sub New()
+            MyBase.New("Import Bewegungsdaten")
+        End Sub
+    End Class
+
+    Public Class ctlMonitoring
+        Inherits ctlModul
+        Public Property IsWriteProtected As Boolean
+        Public Property ID_AddIn As clsEnums.eAddInType
+        Public Sub New()
+            MyBase.New("Monitoring Wolf")
+        End Sub
+        Public Sub Navigate(Navigation As clsEnums.eNavigation, AddIn As clsEnums.eAddInType)
+        End Sub
+        Public Sub RefreshData(Reload As Boolean)
+        End Sub
+    End Class
+
+    Public Class ctlFischkataster
+        Inherits ctlModul
+        Public Property IsWriteProtected As Boolean
+        Public Sub New()
+            MyBase.New("Fischkataster")
+        End Sub
+        Public Sub Navigate(Navigation As clsEnums.eNavigation)
+        End Sub
+        Public Sub RefreshData(Reload As Boolean)
+        End Sub
+    End Class
+
+    Public Class KorrekturElemente_List
+        Inherits ctlModul
+        Public Property NumRows As Integer
+        Public Property NumSelected As Integer
+        Public Sub New()
+            MyBase.New("Korrekturliste")
+        End Sub
+        Public Sub FillGrid(Reload As Boolean)
+        End Sub
+    End Class
+
+    Public Class ctlOrteUndGebiete
+        Inherits ctlModul
+        Public Property List_NumFilteredRows As Integer
+        Public Property List_NumSelected As Integer
+        Public Property LastServerResponseTime As Double
+        Public Property DisplayType As clsEnums.eOrteDisplayType
+        Public Sub New()
+            MyBase.New("Orte und Gebiete")
+        End Sub
+        Public Sub RefreshList()
+        End Sub
+        Public Sub RefreshTreeList()
+        End Sub
+    End Class
+
+    Public Class ctlRegionen
+        Inherits ctlModul
+        Public Property List_NumFilteredRows As Integer
+        Public Property List_NumSelected As Integer
+        Public Sub New()
+            MyBase.New("Räumliche Einheiten")
+        End Sub
+    End Class
+
+    Public Class FileManager
+        Inherits ctlModul
+        Public Property NumFilteredRows As Integer
+        Public Property NumSelected As Integer
+        Public Property WhereClauseCaption As String = ""
+        Public Sub New()
+            MyBase.New("Bilder und Dokumente")
+        End Sub
+    End Class
+
+    Public Class ctlMasterData
+        Inherits ctlModul
+        Public Property NumFilteredRows As Integer
+        Public Property NumSelected As Integer
+        Public Sub New()
+            MyBase.New("Stammdaten")
+        End Sub
+    End Class
+
+    ''' <summary>The layers of a map, for the nav bar.</summary>
+    Public Class MapLayers
+        Inherits UserControl
+        Public Property Application As clsApplication
+        Public Property SelectedLayer As String = ""
+        Public Sub SetSelectedLayer(LayerKey As String)
+            SelectedLayer = LayerKey
+        End Sub
+    End Class
+
+    ''' <summary>The buttons of the module bar.</summary>
+    Public Class ShortcutBarButtons
+        Inherits UserControl
+        Public Property Application As clsApplication
+    End Class
+
+    ''' <summary>The map shared by the map modules.</summary>
+    Public Class clsMap
+    End Class
+
+    ''' <summary>A progress bar inside the window.</summary>
+    Public Class ctlProgress
+        Inherits UserControl
+    End Class
+End Namespace
+
+Namespace NORNERIO.MultiBaseCS.Interfaces
+    ''' <summary>Hands out data to others (content comes with the export issues).</summary>
+    Public Class clsHerausgabe
+    End Class
+End Namespace
+
+Namespace NORNERIO.MultiBaseCS.BaseClasses
+    Public Class clsArtengruppe
+    End Class
+
+    Public Class clsSpezielleArtengruppe
+    End Class
+
+    Public Class clsBeobachtungenList
+        Public Enum eFilterModus
+            mFilterText = 0
+        End Enum
+    End Class
+End Namespace
+
+Namespace NORNERIO.MultiBaseCS.Forms
+    ''' <summary>Edits a data file (content comes with its module issue).</summary>
+    Public Class frmEditDataFile
+        Inherits Form
+    End Class
+
+    ''' <summary>Edits a place (content comes with its module issue).</summary>
+    Public Class frmEditOrt
+        Inherits Form
+    End Class
+
+    ''' <summary>The start screen.</summary>
+    Public Class frmSplash
+        Inherits Form
+    End Class
+End Namespace

@@ -1,0 +1,65 @@
+Imports System.ComponentModel
+
+Namespace NORNERIO.MultiBaseCS.UserControls
+    ''' <summary>The module bar: holds the list of the program's modules.</summary>
+    Public Class ShortcutBar
+        ''' <summary>
+        ''' One value per module. The files name several modules in more than one way; each other name is
+        ''' an alias with the same value. A value is also the number in the module's panel and nav bar group.
+        ''' </summary>
+        Public Enum eModule
+            <Description("Keines")> none = -1
+            Undefined = none
+            <Description("Browser")> Browser = 1
+            Startseite = Browser
+            frmStartup = Browser
+            <Description("Explorer")> Explorer = 2
+            <Description("Eingabe")> Eingabe = 3
+            <Description("Gruppenansicht")> Gruppenansicht = 4
+            Gruppe = Gruppenansicht
+            <Description("Liste")> Liste = 5
+            Beobachtungen = Liste
+            mObservations = Liste
+            <Description("Karte")> Karte = 6
+            <Description("BatBase")> BatBase = 7
+            <Description("BirdBase")> BirdBase = 8
+            <Description("Stammdaten")> Stammdaten = 9
+            mMasterdata = Stammdaten
+            <Description("Orte und Gebiete")> OrteUndGebiete = 10
+            OrteGebiete = OrteUndGebiete
+            <Description("FFH-Monitoring")> FFH_Monitoring = 11
+            FFHMonitoring = FFH_Monitoring
+            <Description("WebTile-Karte")> WebTileKarte = 12
+            <Description("Erweiterungen")> Erweiterungen = 13
+            <Description("Etikettendruck")> Etikettendruck = 14
+            <Description("Auswertung")> Auswertungen = 15
+            Auswertung = Auswertungen
+            <Description("Monitoring Wolf")> MonitoringWolf = 16
+            <Description("Fischkataster")> Fischkataster = 17
+            <Description("Referenzlistenpflege")> Referenzlistenpflege = 18
+            ReferenzPflege = Referenzlistenpflege
+            Referenzdatenpflege = Referenzlistenpflege
+            <Description("Räumliche Einheiten")> Raeumliche_Einheiten = 19
+            Regionen = Raeumliche_Einheiten
+            RaeumlicheEinheiten = Raeumliche_Einheiten
+            <Description("Bilder und Dokumente")> Bilder_und_Dokumente = 20
+            Dateimanager = Bilder_und_Dokumente
+            FileManager = Bilder_und_Dokumente
+            BilderUndDokumente = Bilder_und_Dokumente
+            <Description("Briefe")> Briefe = 21
+            <Description("Importe")> Importe = 22
+            Import = Importe
+            <Description("Import Bewegungsdaten")> Import_Bewegungsdaten = 23
+            ImportÖffentlich = Import_Bewegungsdaten
+            <Description("Kartenexport")> Kartenexport = 24
+            <Description("Korrekturliste")> Korrekturliste = 25
+            <Description("Fortschritt")> Progress = 26
+            <Description("Dieses Programm")> DiesesProgramm = 27
+            <Description("Support")> Support = 28
+        End Enum
+
+        Public Shared Function GetEnumDescription(Modul As eModule) As String
+            Return BaseClasses.clsEnums.GetEnumDescription(Modul)
+        End Function
+    End Class
+End Namespace
