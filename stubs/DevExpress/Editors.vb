@@ -208,7 +208,7 @@ Namespace DevExpress.XtraLayout
         Public Property CustomizationFormText As String = ""
         Public Property Enabled As Boolean = True
         Public Property BestFitWeight As Integer = 100
-        Public Overridable Property Text As String = ""
+        Public Overridable Property Text As String
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
         Public Sub EndInit() Implements ISupportInitialize.EndInit

@@ -138,7 +138,7 @@ Namespace DevExpress.XtraBars.Ribbon
                              Exit Sub
                          End If
                          If TypeOf item Is BarEditItem Then
-                             If Not c.Focused Then c.Text = CStr(If(DirectCast(item, BarEditItem).EditValue, ""))
+                             If Not c.Focused Then c.Text = If(DirectCast(item, BarEditItem).EditValue, "").ToString()
                          Else
                              c.Text = OneLine(item.Caption)
                          End If
@@ -194,7 +194,8 @@ Namespace DevExpress.XtraBars.Ribbon
         Inherits UserControl
         Implements ISupportInitialize
 
-        Private ReadOnly _Tabs As New TabControl With {.Dock = DockStyle.Fill}
+        ' Not a tab stop: Mono's TabControl fails when it takes the focus while its last page goes.
+        Private ReadOnly _Tabs As New TabControl With {.Dock = DockStyle.Fill, .TabStop = False}
         Private ReadOnly _AppButton As New Button With {.Dock = DockStyle.Left, .Width = 100, .Visible = False, .Name = "ApplicationButton"}
         Private _ApplicationCaption As String = ""
         Private _Dirty As Boolean = True
@@ -311,6 +312,9 @@ Namespace DevExpress.XtraBars.Ribbon
                 If page Is selected Then _Tabs.SelectedTab = tp
             Next
             _Tabs.ResumeLayout()
+            ' Mono's TabControl fails to paint with no pages.
+            _Tabs.Visible = _Tabs.TabPages.Count > 0
+            Height = 160
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit

@@ -184,6 +184,8 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
 
         Public Enum eInterfaceTableType
             TableView = 0
+            Beobachtungen = 1
+            Daten = 2
         End Enum
 
         Public Enum eMasterData
