@@ -53,7 +53,7 @@ Partial Public Class frmMain
 
 		' In the reference-editor module the state goes only to the editor; the form's Bundesland
 		' stays unchanged and no message is shown.
-		Select Case _ShortcutBar.SelectedPage
+		Select Case NavBarControlEx.SelectedPage
 			Case ShortcutBar.eModule.ReferenzPflege
 
 				If Not _Referenzpflege Is Nothing Then
@@ -63,7 +63,7 @@ Partial Public Class frmMain
 			Case Else
 
 
-				Bundesland = nBundesland
+				_App.System.Bundesland = nBundesland
 				If bShowMessage Then
 					_App.MsgBoxCheckBox(clsApplication.eMsgBoxCheckBox.Info, "")
 				End If

@@ -553,6 +553,8 @@ Partial Public Class frmMain
                     If _Eingabe IsNot Nothing Then
                         _Eingabe.ReloadData(True)
                     End If
+                Case eBundeslaender.Baden_Wuerttemberg To eBundeslaender.Berlin
+                    SetBundesland(CType(Tag, eBundeslaender))
                 Case eMenuConstants.Menu_NavBar_Position
                 Case eMenuConstants.Menu_NavBar_Zoomfaktor
                 Case eMenuConstants.Menu_Card_Template

@@ -1,3 +1,4 @@
+Imports System.ComponentModel
 ' Stand-in for the Krypton Toolkit (ComponentFactory.Krypton), which is not to be had here: the types the
 ' main window's Krypton-era declarations name, as their plain WinForms twins.
 Namespace ComponentFactory.Krypton.Toolkit
@@ -9,8 +10,44 @@ Namespace ComponentFactory.Krypton.Toolkit
         Inherits Panel
     End Class
 
+    ''' <summary>A header line: its heading and description, shown one after the other.</summary>
+    Public Class KryptonManager
+        Inherits Component
+    End Class
+
     Public Class KryptonHeader
         Inherits Label
+        Public ReadOnly Property Values As New HeaderValues(Me)
+    End Class
+
+    Public Class HeaderValues
+        Private ReadOnly _Header As KryptonHeader
+        Private _Heading As String = ""
+        Private _Description As String = ""
+        Friend Sub New(Header As KryptonHeader)
+            _Header = Header
+        End Sub
+        Public Property Heading As String
+            Get
+                Return _Heading
+            End Get
+            Set(value As String)
+                _Heading = value
+                Show()
+            End Set
+        End Property
+        Public Property Description As String
+            Get
+                Return _Description
+            End Get
+            Set(value As String)
+                _Description = value
+                Show()
+            End Set
+        End Property
+        Private Sub Show()
+            _Header.Text = _Heading & If(_Description = "", "", "   " & _Description)
+        End Sub
     End Class
 
     Public Class KryptonSplitContainer

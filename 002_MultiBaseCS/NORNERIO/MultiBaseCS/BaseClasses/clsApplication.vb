@@ -41,6 +41,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             If ConnectionString = "" Then Exit Sub
             Try
                 Database.Connect(ConnectionString)
+                NetObjects.Access.Connection = Database.OLEDBConnection
                 User.Load(Database)
             Catch ex As Exception
                 AddErrorLog(ex.Message, "NORNERIO.MultiBaseCS.BaseClasses.clsApplication", "New", "", "", "", 0, False)
@@ -112,6 +113,26 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Catch ex As DbException
                 System.AddSystemError(ex.Message)
             End Try
+        End Sub
+
+        ''' <summary>Notes that can be switched off with "Diese Meldung nicht mehr anzeigen".</summary>
+        Public Enum eMsgBoxCheckBox
+            <ComponentModel.Description("Das Bundesland wurde geändert. Listen und Karten zeigen jetzt die Daten dieses Bundeslandes.")> Info = 1
+            <ComponentModel.Description("Die Übersichtskarte wird im eigenen Dateiformat exportiert.")> OverView_ExportNativeFileFormat = 2
+        End Enum
+
+        ''' <summary>Shows the note (with Message after it) unless the user switched it off; the choice is kept in the registry.</summary>
+        Public Sub MsgBoxCheckBox(Note As eMsgBoxCheckBox, Message As String)
+            If NetObjects.Registry.Get34uFormSetting(Version.AppTitle, "MsgBoxCheckBox", Note.ToString(), "") = "1" Then Exit Sub
+            Using frm As New Form With {.Text = Version.AppTitle, .Width = 420, .Height = 180, .StartPosition = FormStartPosition.CenterParent}
+                Dim chk As New CheckBox With {.Text = "Diese Meldung nicht mehr anzeigen", .Dock = DockStyle.Top, .Name = "chkNichtMehrAnzeigen"}
+                frm.Controls.AddRange({chk, New Label With {.Text = (clsEnums.GetEnumDescription(Note) & " " & Message).Trim(), .Dock = DockStyle.Top, .Height = 60}})
+                Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
+                frm.Controls.Add(ok)
+                frm.AcceptButton = ok
+                frm.ShowDialog(System.MainWindow)
+                If chk.Checked Then NetObjects.Registry.Save34uAppSetting(Version.AppTitle, "Forms\MsgBoxCheckBox", Note.ToString(), "1")
+            End Using
         End Sub
 
         Public Sub ShowMsgBox_Error(Message As String)

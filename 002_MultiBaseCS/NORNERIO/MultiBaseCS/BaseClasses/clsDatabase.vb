@@ -67,7 +67,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             End Get
         End Property
 
-        Friend Sub Load(Database As clsDatabase)
+        Public Sub Load(Database As clsDatabase)
             Using cmd As DbCommand = Database.OLEDBConnection.CreateCommand()
                 cmd.CommandText = "SELECT current_user, b.Benutzername, b.Benutzergruppe FROM (SELECT 1) AS x " &
                                   "LEFT JOIN tblBenutzer AS b ON lower(b.Login) = lower(current_user)"

@@ -14,6 +14,9 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Menu_NavBar_Position = 5
             Menu_NavBar_Zoomfaktor = 6
             Menu_Card_Template = 7
+            ComboRef_Tabelle = 8
+            ComboRef_Biotop_Flaechen = 9
+            ComboRef_LFU_UserFields = 10
             mnuHerzlichWillkommen = 1001
             WelcomeHTML = mnuHerzlichWillkommen
             OpenHomepageMultiBaseCS = 1002
@@ -145,6 +148,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         End Enum
 
         Public Enum eKategorie
+            <Description("Keine")> NONE = 0
             <Description("Säugetiere")> Saeugetiere = 1
             <Description("Vögel")> Voegel = 2
             <Description("Reptilien")> Reptilien = 3

@@ -13,3 +13,15 @@ Namespace NORNERIO.MultiBaseCS.Interfaces
         Public Event CloseWaitBar()
     End Class
 End Namespace
+
+Namespace NORNERIO.MultiBaseCS.BaseClasses
+    ''' <summary>A job for the background worker (comes with the export issues).</summary>
+    Public Class clsWorkerItem
+        Public Property Application As clsApplication
+        Public Property ID_WorkerTyp As Integer
+        Public Property FileName As String = ""
+        Public Sub New(Application As clsApplication)
+            Me.Application = Application
+        End Sub
+    End Class
+End Namespace

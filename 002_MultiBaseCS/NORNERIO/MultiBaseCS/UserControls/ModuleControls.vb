@@ -51,6 +51,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
         Public Sub RefreshList(Reload As Boolean, MaxCount As Integer, ShowWait As Boolean)
         End Sub
+        Public Sub SetFilter(Modus As clsBeobachtungenList.eFilterModus, FilterText As String, Optional NoMessage As Boolean = False)
+            Me.FilterText = FilterText
+        End Sub
         Public Sub RefreshDesign()
         End Sub
     End Class
@@ -84,13 +87,24 @@ Namespace NORNERIO.MultiBaseCS.UserControls
     Public Class ctlReferenzEditor
         Inherits ctlModul
         Public Enum eDisplayType
+            Manipulate_Values = 0
             HistorieReferenzliste = 1
         End Enum
         Public Property MustCheckDataBaseStructure As Boolean
         Public Property DisplayType As eDisplayType
+        Public Property ReferenzEditor As clsReferenzEditor
+        Public Property ID_UF As Integer
+        Public Property ID_Biotop As Integer
+        Public Property Table As Tables.clsTable
+        Public Property ID_Bundesland As NORNERIO.Standard.BaseClasses.Enums.eBundeslaender
+        Public Property Kategorie As clsEnums.eKategorie
         Public Sub New(Application As clsApplication)
             MyBase.New("Referenzlistenpflege")
             Me.Application = Application
+            ReferenzEditor = New clsReferenzEditor(Application)
+        End Sub
+        Public Sub SearchArt(Kategorie As clsEnums.eKategorie)
+            Me.Kategorie = Kategorie
         End Sub
         Public Sub CheckDataBaseStructure()
         End Sub
@@ -133,8 +147,13 @@ Namespace NORNERIO.MultiBaseCS.UserControls
     Public Class GMapMap
         Inherits ctlModul
         Public Property ToolBarVisible As Boolean
+        Public Property IdentifyLayerKey As String = ""
         Public Sub New()
             MyBase.New("WebTile-Karte")
+        End Sub
+        Public Sub ZoomToLayer(LayerKey As String)
+        End Sub
+        Public Sub ShowTable(LayerKey As String)
         End Sub
         Public Sub RefreshWMSServices()
         End Sub
@@ -156,6 +175,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub Navigate(Navigation As clsEnums.eNavigation, IsExcludeAddInData As Boolean)
         End Sub
         Public Sub ReloadData(Reload As Boolean)
+        End Sub
+        Public Sub Daten_Details_RefreshButtons()
         End Sub
     End Class
 
@@ -331,6 +352,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
     ''' <summary>A progress bar inside the window.</summary>
     Public Class ctlProgress
         Inherits UserControl
+        Public Property Value As Integer
+        Public Property ValueMaster As Integer
     End Class
 End Namespace
 
@@ -363,6 +386,18 @@ Namespace NORNERIO.MultiBaseCS.Forms
     ''' <summary>Edits a place (content comes with its module issue).</summary>
     Public Class frmEditOrt
         Inherits Form
+        Public Property Application As clsApplication
+        Public Property GUID_Ort As String
+        Public Sub New(Application As clsApplication, GUID_Ort As String)
+            Me.Application = Application
+            Me.GUID_Ort = GUID_Ort
+        End Sub
+    End Class
+
+    ''' <summary>Creates species that the reference lists lack (content comes with its module issue).</summary>
+    Public Class frmCreateMissingSpecies
+        Inherits Form
+        Public Property Application As clsApplication
     End Class
 
     ''' <summary>The start screen.</summary>

@@ -1,9 +1,75 @@
+Imports System.Data
 Imports System.Data.Common
 Imports NORNERIO.Standard.BaseClasses.Enums
 
 Namespace NORNERIO.Standard.Components
     ''' <summary>Database helper functions.</summary>
     Public Class clsAccess
+        ''' <summary>The program's open database connection, which gDS and gRunDelete use.</summary>
+        Public Property Connection As DbConnection
+
+        ''' <summary>The rows a query returns, on the program's connection.</summary>
+        Public Function gDS(SQL As String) As DataSet
+            Dim ds As New DataSet
+            Using cmd As DbCommand = Connection.CreateCommand()
+                cmd.CommandText = SQL
+                Using reader As DbDataReader = cmd.ExecuteReader()
+                    ds.Load(reader, LoadOption.OverwriteChanges, "Table")
+                End Using
+            End Using
+            Return ds
+        End Function
+
+        ''' <summary>Runs a statement that changes data on the program's connection; returns the number of rows changed.</summary>
+        Public Function gRunDelete(SQL As String) As Integer
+            Using cmd As DbCommand = Connection.CreateCommand()
+                cmd.CommandText = SQL
+                Return cmd.ExecuteNonQuery()
+            End Using
+        End Function
+
+        ''' <summary>
+        ''' A new, closed connection for a connection string that names its provider the OLE DB way: Npgsql
+        ''' (PostgreSQL), OraOLEDB (Oracle) or else SQL Server; the Provider part itself is left out.
+        ''' </summary>
+        Public Function ConnectDataBase_ConnectionString(ConnectionString As String, Open As Boolean) As DbConnection
+            Dim builder As New DbConnectionStringBuilder With {.ConnectionString = ConnectionString}
+            Dim provider As String = If(builder.ContainsKey("Provider"), CStr(builder("Provider")), "")
+            builder.Remove("Provider")
+            Dim conn As DbConnection
+            If provider.StartsWith("Npgsql", StringComparison.OrdinalIgnoreCase) Then
+                conn = New Npgsql.NpgsqlConnection(builder.ConnectionString)
+            ElseIf provider.StartsWith("OraOLEDB", StringComparison.OrdinalIgnoreCase) Then
+                conn = New Oracle.ManagedDataAccess.Client.OracleConnection(builder.ConnectionString)
+            Else
+                conn = New System.Data.SqlClient.SqlConnection(builder.ConnectionString)
+            End If
+            If Open Then conn.Open()
+            Return conn
+        End Function
+
+        ''' <summary>True where the table can be read on the connection.</summary>
+        Public Function ExistTable(Connection As DbConnection, TableName As String, Schema As String, Transaction As DbTransaction) As Boolean
+            Using cmd As DbCommand = Connection.CreateCommand()
+                cmd.Transaction = Transaction
+                cmd.CommandText = "SELECT * FROM " & If(String.IsNullOrEmpty(Schema), "", Schema & ".") & TableName & " WHERE 1=0"
+                Try
+                    cmd.ExecuteReader().Close()
+                    Return True
+                Catch ex As DbException
+                    Return False
+                End Try
+            End Using
+        End Function
+
+        Public Sub DeleteTable(Connection As DbConnection, TableName As String, CommandTimeout As Integer, Transaction As DbTransaction)
+            Using cmd As DbCommand = Connection.CreateCommand()
+                cmd.Transaction = Transaction
+                cmd.CommandTimeout = CommandTimeout
+                cmd.CommandText = "DROP TABLE " & TableName
+                cmd.ExecuteNonQuery()
+            End Using
+        End Sub
         ''' <summary>
         ''' Gives the text of a database error for the user. Oracle errors are not to be had with the
         ''' PostgreSQL database used here, so every message is returned as it is.

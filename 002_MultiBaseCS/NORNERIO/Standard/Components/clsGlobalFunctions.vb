@@ -52,5 +52,33 @@ Namespace NORNERIO.Standard.Components
             Dim d As Double
             Return Value IsNot Nothing AndAlso Double.TryParse(Value.ToString(), d)
         End Function
+
+        ''' <summary>The first Length characters of a text (the text before a position found with IndexOf).</summary>
+        Public Shared Function Substring(Value As String, Length As Integer) As String
+            Return Value.Substring(0, Length)
+        End Function
+
+        ''' <summary>The SHA-1 hash of a text as hex digits; Codepage 0 takes UTF-8.</summary>
+        Public Shared Function SHA1StringHash(Value As String, UpperCase As Boolean, Optional Codepage As Integer = 0) As String
+            Using sha As New Security.Cryptography.SHA1Managed
+                Return HexString(sha.ComputeHash(TextEncoding(Codepage).GetBytes(Value)), UpperCase)
+            End Using
+        End Function
+
+        ''' <summary>The MD5 hash of a text as hex digits.</summary>
+        Public Shared Function MD5StringHash(Value As String, UpperCase As Boolean) As String
+            Using md5 As Security.Cryptography.MD5 = Security.Cryptography.MD5.Create()
+                Return HexString(md5.ComputeHash(Text.Encoding.UTF8.GetBytes(Value)), UpperCase)
+            End Using
+        End Function
+
+        Private Shared Function TextEncoding(Codepage As Integer) As Text.Encoding
+            Return If(Codepage = 0, Text.Encoding.UTF8, Text.Encoding.GetEncoding(Codepage))
+        End Function
+
+        Private Shared Function HexString(Bytes As Byte(), UpperCase As Boolean) As String
+            Dim hex As String = String.Concat(Bytes.Select(Function(b) b.ToString("x2")))
+            Return If(UpperCase, hex.ToUpperInvariant(), hex)
+        End Function
     End Class
 End Namespace

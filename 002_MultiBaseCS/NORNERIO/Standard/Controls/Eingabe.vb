@@ -1,0 +1,40 @@
+Namespace NORNERIO.Standard.Controls
+    ''' <summary>A choice list whose entries stand for numbers; Value is the number of the chosen entry as text.</summary>
+    Public Class Eingabe
+        Inherits UserControl
+
+        Private ReadOnly _Combo As New ComboBox With {.Dock = DockStyle.Fill, .DropDownStyle = ComboBoxStyle.DropDownList}
+        Private ReadOnly _IDs As New List(Of Integer)
+
+        ''' <summary>While True, choosing an entry raises no ValueChanged.</summary>
+        Public Property IsDisableEvents As Boolean
+        Public Event ValueChanged(sender As Object, e As EventArgs)
+
+        Public Sub New()
+            Controls.Add(_Combo)
+            Height = _Combo.Height
+            AddHandler _Combo.SelectedIndexChanged, Sub()
+                                                        If Not IsDisableEvents Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
+                                                    End Sub
+        End Sub
+
+        Public Sub Clear()
+            _Combo.Items.Clear()
+            _IDs.Clear()
+        End Sub
+
+        Public Sub AddItem(ID As Integer, Text As String, ToolTip As String, Image As Image)
+            _IDs.Add(ID)
+            _Combo.Items.Add(Text)
+        End Sub
+
+        Public Property Value As String
+            Get
+                Return If(_Combo.SelectedIndex < 0, "", CStr(_IDs(_Combo.SelectedIndex)))
+            End Get
+            Set(value As String)
+                _Combo.SelectedIndex = _IDs.IndexOf(CInt(Val(value)))
+            End Set
+        End Property
+    End Class
+End Namespace

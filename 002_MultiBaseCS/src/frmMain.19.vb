@@ -1,0 +1,72 @@
+Imports NORNERIO.MultiBaseCS.BaseClasses
+Imports NORNERIO.MultiBaseCS.UserControls
+
+Partial Public Class frmMain
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
+
+    Private Sub SplashClose()
+
+        If _Splash IsNot Nothing Then
+            _Splash.Close()
+            _Splash = Nothing
+        End If
+
+    End Sub
+
+    Private Sub RefreshButtonsMinimum()
+
+        RefreshButtons()
+
+    End Sub
+
+    ''' <summary>
+    ''' Reference lists for the other database systems come as Access files, which cannot be read here;
+    ''' a PostgreSQL database holds its own (_App_DataBaseUpdated does not call this for one).
+    ''' </summary>
+    Private Sub ImportReferenzData(NoMessage As Boolean)
+
+        If Not NoMessage Then _App.ShowMsgBox_Error("Die Referenzlisten können nur in eine PostgreSQL-Datenbank übernommen werden.")
+
+    End Sub
+
+    ''' <summary>This window shows no list of recently used databases.</summary>
+    Private Sub RefreshLastDataBases()
+
+    End Sub
+
+    Friend Sub CloseConnections()
+
+        _App.Database.OLEDBConnection?.Close()
+
+    End Sub
+
+    ''' <summary>
+    ''' Switches the program to another database. The connection string may name its provider the OLE DB
+    ''' way (Provider=Npgsql); only PostgreSQL databases can be used here.
+    ''' </summary>
+    Friend Function ChangeDataBasePath(ConnectionString As String, Optional NoMessage As Boolean = False) As Boolean
+
+        Try
+            Dim Connection As Common.DbConnection = _App.NetObjects.Access.ConnectDataBase_ConnectionString(ConnectionString, False)
+            If Not TypeOf Connection Is Npgsql.NpgsqlConnection Then Throw New NotSupportedException("Es können nur PostgreSQL-Datenbanken verwendet werden.")
+            CloseConnections()
+            _App.Database.Connect(Connection.ConnectionString)
+            _App.NetObjects.Access.Connection = _App.Database.OLEDBConnection
+            _App.User.Load(_App.Database)
+            RefreshStatusBar("")
+            Return True
+        Catch ex As Exception
+            If Not NoMessage Then _App.ShowMsgBox_Error("Die Datenbank konnte nicht gewechselt werden." & vbNewLine & ex.Message)
+            Return False
+        End Try
+
+    End Function
+
+    ''' <summary>Opens the master data module; the master data table comes with that module.</summary>
+    Friend Sub ShowStammdaten(Stammdatei As clsEnums.eMasterData, ID As Integer, Filter As String)
+
+        Select_Modul(ShortcutBar.eModule.Stammdaten)
+
+    End Sub
+
+End Class
