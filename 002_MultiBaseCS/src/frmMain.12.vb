@@ -53,7 +53,7 @@ Partial Public Class frmMain
                     _BatBase = Nothing
                     ' The pane stays in the shortcut bar when the add-in settings show this module
                     ' permanently; only otherwise is it hidden.
-                    If Not _Optionen.AddInSettings.IsShowModul_BatBase Then
+                    If Not Optionen.AddInSettings.IsShowModul_BatBase Then
                         _ShortcutBar.HidePane(eModule.BatBase)
                     End If
                 End If
@@ -91,7 +91,7 @@ Partial Public Class frmMain
                     Remove_Modul(eModule.Erweiterungen, _Zusatzmodule)
                     _Zusatzmodule?.Dispose()
                     _Zusatzmodule = Nothing
-                    If Not _Optionen.AddInSettings.IsShowModul_Erweiterungen Then
+                    If Not Optionen.AddInSettings.IsShowModul_Erweiterungen Then
                         _ShortcutBar.HidePane(eModule.Erweiterungen)
                     End If
                 End If
@@ -110,7 +110,7 @@ Partial Public Class frmMain
                 If _FFHMonitoring IsNot Nothing Then
                     CType(_FFHMonitoring, IDisposable).Dispose()
                     _FFHMonitoring = Nothing
-                    If Not _Optionen.AddInSettings.IsShowModul_Monitoring Then
+                    If Not Optionen.AddInSettings.IsShowModul_Monitoring Then
                         _ShortcutBar.HidePane(eModule.FfH_Monitoring)
                     End If
                 End If
@@ -127,7 +127,7 @@ Partial Public Class frmMain
                     Remove_Modul(eModule.Fischkataster, _Fischkataster)
                     _Fischkataster?.Dispose()
                     _Fischkataster = Nothing
-                    If Not _Optionen.AddInSettings.IsShowModul_Fischkataster Then
+                    If Not Optionen.AddInSettings.IsShowModul_Fischkataster Then
                         _ShortcutBar.HidePane(eModule.Fischkataster)
                     End If
                 End If
@@ -139,7 +139,7 @@ Partial Public Class frmMain
                     Remove_Modul(eModule.Gruppe, _Gruppe)
                     CType(_Gruppe, IDisposable).Dispose()
                     _Gruppe = Nothing
-                    If Not _Optionen.AddInSettings.IsShowModul_Gruppenansicht Then
+                    If Not Optionen.AddInSettings.IsShowModul_Gruppenansicht Then
                         _ShortcutBar.HidePane(eModule.Gruppe)
                     End If
                 End If
@@ -162,7 +162,7 @@ Partial Public Class frmMain
                 If _Karte IsNot Nothing Then
                     CType(_Karte, IDisposable).Dispose()
                     _Karte = Nothing
-                    If Not _Optionen.AddInSettings.IsShowModul_Karte Then
+                    If Not Optionen.AddInSettings.IsShowModul_Karte Then
                         _ShortcutBar.HidePane(eModule.Karte)
                     End If
                 End If
@@ -185,7 +185,7 @@ Partial Public Class frmMain
                     Remove_Modul(eModule.MonitoringWolf, _MonitoringWolf)
                     CType(_MonitoringWolf, IDisposable)?.Dispose()
                     _MonitoringWolf = Nothing
-                    If Not _Optionen.AddInSettings.IsShowModul_MonitoringWolf Then
+                    If Not Optionen.AddInSettings.IsShowModul_MonitoringWolf Then
                         _ShortcutBar.HidePane(eModule.MonitoringWolf)
                     End If
                 End If
@@ -196,7 +196,7 @@ Partial Public Class frmMain
                 If _OrteUndGebiete IsNot Nothing Then
                     _OrteUndGebiete?.Dispose()
                     _OrteUndGebiete = Nothing
-                    If Not _Optionen.AddInSettings.IsShowModul_OrteUndGebiete Then
+                    If Not Optionen.AddInSettings.IsShowModul_OrteUndGebiete Then
                         _ShortcutBar.HidePane(eModule.OrteUndGebiete)
                     End If
                 End If

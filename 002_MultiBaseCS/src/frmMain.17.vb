@@ -286,7 +286,7 @@ Partial Class frmMain
     Private Sub _ShortcutBar_Layer_SelectedLayerChanged()
 
         ' The identify layer of the map follows the layer selected in the map page.
-        If _WebTileKarte IsNot Nothing Then _WebTileKarte.IdentifyLayerKey = NavBarControlEx.SelectedLayerKey(ShortcutBar.eModule.Karte)
+        If _WebTileKarte IsNot Nothing Then _WebTileKarte.IdentifyLayerKey = _ShortcutBar.SelectedLayerKey(ShortcutBar.eModule.Karte)
         RefreshButtons()
 
     End Sub
@@ -500,7 +500,7 @@ Partial Class frmMain
 
         ' These four modules are switched to no module when an import starts; other pages stay
         ' open.
-        Select Case NavBarControlEx.SelectedPage
+        Select Case _ShortcutBar.SelectedPage
             Case ShortcutBar.eModule.Eingabe
                 StoreAndSelect_Modul(ShortcutBar.eModule.none)
             Case ShortcutBar.eModule.Liste

@@ -62,6 +62,29 @@ Partial Public Class frmMain
 
     End Function
 
+    ''' <summary>The modules keep no unsaved state that would stop them closing.</summary>
+    Private Function Get_ModulCanClose(Modul As ShortcutBar.eModule) As Boolean
+
+        Return True
+
+    End Function
+
+    ''' <summary>The modules save their data as it is entered, so nothing is left to store on closing.</summary>
+    Private Function StoreModulData(Modul As ShortcutBar.eModule) As Boolean
+
+        Return True
+
+    End Function
+
+    ''' <summary>Takes a module's control out of its panel.</summary>
+    Private Sub Remove_Modul(Modul As ShortcutBar.eModule, ModulControl As Control)
+
+        For Each Panel As Control In PanelControlModule.Controls.Find("Panel_Modul_" & CInt(Modul).ToString, True)
+            Panel.Controls.Remove(ModulControl)
+        Next
+
+    End Sub
+
     ''' <summary>Opens the master data module; the master data table comes with that module.</summary>
     Friend Sub ShowStammdaten(Stammdatei As clsEnums.eMasterData, ID As Integer, Filter As String)
 

@@ -53,7 +53,7 @@ Partial Public Class frmMain
 
 		' In the reference-editor module the state goes only to the editor; the form's Bundesland
 		' stays unchanged and no message is shown.
-		Select Case NavBarControlEx.SelectedPage
+		Select Case _ShortcutBar.SelectedPage
 			Case ShortcutBar.eModule.ReferenzPflege
 
 				If Not _Referenzpflege Is Nothing Then

@@ -215,7 +215,7 @@ Partial Public Class frmMain
     ''' Private, unlike the other designer fields, so only this class can reach the shortcut
     ''' bar.
     ''' </summary>
-    Private WithEvents _ShortcutBar As NORNERIO.MultiBaseCS.UserControls.ShortcutBar
+    Private WithEvents _ShortcutBar As DevEx.NavBar
     Friend WithEvents Tab_Gruppenansicht As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
     Friend WithEvents Tab_Erweiterungen As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
     Friend WithEvents Tab_MonitoringWolf As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab

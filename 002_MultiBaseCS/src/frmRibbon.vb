@@ -987,6 +987,7 @@ Partial Public Class frmMain
         ' Wraps the designer's nav bar control; the wrapper is what raises SelectedChanged,
         ' NavigateURL and RefreshStatusBar.
         NavBarControlEx = New DevEx.NavBar(NavBarControl)
+        _ShortcutBar = NavBarControlEx
         NavBarControl.Dock = DockStyle.Fill
         NavBarControlEx.Application = _App
         NavBarControlEx.Create_ModulPages()

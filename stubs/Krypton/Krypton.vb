@@ -11,8 +11,17 @@ Namespace ComponentFactory.Krypton.Toolkit
     End Class
 
     ''' <summary>A header line: its heading and description, shown one after the other.</summary>
+    Public Enum PaletteModeManager
+        ProfessionalSystem = 0
+        Office2010Blue = 1
+    End Enum
+
+    ''' <summary>Keeps the look chosen for all Krypton windows.</summary>
     Public Class KryptonManager
         Inherits Component
+        Public Property GlobalPaletteMode As PaletteModeManager
+        Public Property GlobalApplyToolstrips As Boolean
+        Public Property GlobalAllowFormChrome As Boolean
     End Class
 
     Public Class KryptonHeader
@@ -75,9 +84,6 @@ Namespace ComponentFactory.Krypton.Ribbon
     End Class
 
     Public Class KryptonRibbonGroupComboBox
-        Inherits ComponentModel.Component
-        Public ReadOnly Property Items As New List(Of Object)
-        Public Property Text As String = ""
-        Public Property SelectedItem As Object
+        Inherits ComboBox
     End Class
 End Namespace

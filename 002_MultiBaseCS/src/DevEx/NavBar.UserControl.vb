@@ -144,6 +144,12 @@ Namespace DevEx
       End Set
     End Property
 
+    ''' <summary>Hides the module's group, for example when its module is closed.</summary>
+    Public Sub HidePane(ByVal Modul As ShortcutBar.eModule)
+      Dim nPage = Me._NavBarControl.Groups.Item(CInt(Modul).ToString)
+      If nPage IsNot Nothing Then nPage.Visible = False
+    End Sub
+
     Public ReadOnly Property LastShortcut() As ShortcutBar.eModule
       Get
         Return _LastShortcut

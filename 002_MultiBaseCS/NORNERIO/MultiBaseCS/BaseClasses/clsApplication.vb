@@ -34,6 +34,14 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         Public Property SumIDVersion As Integer
         Public Property Session_ExclusiveUserName As String = ""
         Public Property TestLauf As Boolean
+        ''' <summary>Master data picked for the next export, by kind.</summary>
+        Public Property GUID_Beobachter_Export As New List(Of String)
+        Public Property GUID_Atlas_Export As New List(Of String)
+        Public Property GUID_Orte_Export As New List(Of String)
+        Public Property GUID_Herkunft_Export As New List(Of String)
+        Public Property GUID_Sammlung_Export As New List(Of String)
+        Public Property GUID_Regionen_Export As New List(Of String)
+        Public Property GUID_Literatur_Export As New List(Of String)
 
         ''' <summary>Connects to the MultiBaseCS database of the INI file, where it names one.</summary>
         Public Sub New()
@@ -154,6 +162,9 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         Public ReadOnly Property Registry As New clsRegistry
         Public ReadOnly Property Access As New clsAccess
         Public ReadOnly Property RessourcenFiles As New clsRessourcen
+        Public ReadOnly Property Functions As New clsFunctions
+        Public ReadOnly Property Projection As New NORNERIO.Standard.GIS.clsProjection
+        Public ReadOnly Property ComboBoxDatasets As New clsComboBoxDatasets
     End Class
 
     Public Class clsVersion

@@ -60,6 +60,15 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         Public Property Login As String = ""
         Public Property UserName As String = ""
         Public Property UserGroup As clsEnums.eUserGroup = clsEnums.eUserGroup.Anwender
+        ''' <summary>The most rows a list shows this user; 0 sets no limit.</summary>
+        Public Property MaxListe As Integer
+
+        ''' <summary>Exports and backups are for group leaders and administrators; ErrorMessage says why a user may not.</summary>
+        Public Function HasRights(Right As clsEnums.eUserRights, Item As String, ByRef ErrorMessage As String, Info As String) As Boolean
+            If UserGroup <> clsEnums.eUserGroup.Anwender Then Return True
+            ErrorMessage = "Sie besitzen keine Berechtigung für diese Funktion (" & Right.ToString() & ")."
+            Return False
+        End Function
 
         Public ReadOnly Property CurrentUserName As String
             Get

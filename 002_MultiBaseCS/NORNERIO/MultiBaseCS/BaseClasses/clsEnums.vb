@@ -87,6 +87,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Stammdaten = 18
             WebTileKarte = 19
             Kartenexport = 20
+            Tab_Orte_Gebiete = 21
             Eingabe = 41
         End Enum
 
@@ -109,6 +110,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             MultiBaseCS = Multi_Base_CS
             MultiMapCS = 2
             Profi_Artenschutz = 3
+            ConAllOO = 4
         End Enum
 
         Public Enum eUserGroup
@@ -124,12 +126,16 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         End Enum
 
         Public Enum eAddInType
+            <Description("Keine")> None = 0
             <Description("Monitoring Wolf")> Monitoring_Wolf = 1
             <Description("Fischkataster")> Fischkataster = 2
         End Enum
 
         Public Enum eDataSourceMode
             Standard = 0
+            FilterItems = 1
+            ListeAusgewaehlteEintraege = 2
+            KompletteTabelle = 3
         End Enum
 
         Public Enum eOrteDisplayType
@@ -180,6 +186,67 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         Public Enum eExportTypes
             Export_Rest_Batlas = 1
             Export_XML_MBCE = 2
+            MBCS = 3
+            CSV_OBS = 4
+            PosEx5 = 5
+            OBST_MDB = 6
+            SAC_MDB = 7
+            IbisMonitoring = 8
+            IbisMonitoring_Patch = 9
+            Excel = 10
+            Excel_Anhaenge = 11
+            Excel_Tabelle = 12
+            Excel_Projekte = 13
+            GeoDBTable = 14
+            Shape_Covenio = 15
+            Shape_Covenio_Anhaenge = 16
+            Shape_Projekte = 17
+            Alb = 18
+            SQLSkript = 19
+            CSV_ORNITH_BW = 20
+            CSV_ORNITH_RP = 21
+            Kartenausschnitt = 22
+            BirdBase = 23
+            TableData = 24
+            DirAls = 25
+            PGS_Ornith_SN = 26
+            CSV_BatBase = 27
+            Insectis = 28
+            REST_Werbeo = 29
+            XML = 30
+        End Enum
+
+        Public Enum eDataStatus
+            Active = 0
+            Deleted = 1
+            Recyclebin = 2
+            NotFound = 3
+        End Enum
+
+        ''' <summary>How exactly a find spot was located.</summary>
+        Public Enum eToleranz
+            NoTolerance = 0
+        End Enum
+
+        Public Enum eMapTypes
+            Google = 1
+            OStreetMap = 2
+            DeLorme = 3
+        End Enum
+
+        Public Enum eUserRights
+            ExportObs = 1
+            Backup = 2
+        End Enum
+
+        ''' <summary>The jobs of the background worker.</summary>
+        Public Enum eWorkerItemType
+            Export_MBCS_MultiBaseCS = 1
+            Export_Excel = 2
+            Export_Excel_Beobachtungen = 3
+            Export_shape = 4
+            Export_Shape_Beobachtungen = 5
+            Universal_XML = 6
         End Enum
 
         Public Enum eExport_XML_Beobachtungen_Type

@@ -7,9 +7,12 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         Public ReadOnly Property AppSettings As New clsAppSettings
         Public ReadOnly Property MapViewSettings As New clsMapViewSettings
         Public ReadOnly Property AddInSettings As New clsAddInSettings
+        Public ReadOnly Property LocalizationSettings As New clsLocalizationSettings
 
         Public Class clsOptions
             Public Property IsOpenDataBaseWithWriteProtection As Boolean
+            ''' <summary>Records per background job of an export.</summary>
+            Public Property WorkerItem_SplitterRows As Integer = 50000
         End Class
 
         ''' <summary>What the database administrator switches off.</summary>
@@ -33,6 +36,8 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
 
         Public Class clsViewSettings
             Public Property IsExcludeAddInData As Boolean
+            Public Property VisualTheme As ComponentFactory.Krypton.Toolkit.PaletteModeManager = ComponentFactory.Krypton.Toolkit.PaletteModeManager.Office2010Blue
+            Public Property DevExSkinStyle As New DevExpress.LookAndFeel.SkinStyle("Office 2019 Colorful")
         End Class
 
         Public Class clsAppSettings
@@ -56,6 +61,15 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Public Property IsShowModul_Fischkataster As Boolean = True
             Public Property IsShowModul_Monitoring As Boolean = True
             Public Property IsShowModul_TaxaPflege As Boolean = True
+        End Class
+
+        ''' <summary>Where the user works: the map type of the map dialogs.</summary>
+        Public Class clsLocalizationSettings
+            Public Property MapType As clsEnums.eMapTypes = clsEnums.eMapTypes.OStreetMap
+
+            Public Sub Store()
+                Call New NORNERIO.Standard.BaseClasses.clsRegistry().Save34uAppSetting("MultiBaseCS", "Settings", "MapType", CStr(CInt(MapType)))
+            End Sub
         End Class
     End Class
 End Namespace

@@ -8,6 +8,7 @@ Namespace NORNERIO.MultiBaseCS.Tables
             <Description("Benutzer")> tblBenutzer = 1
             <Description("Fehlerprotokoll")> tblFehlerprotokoll = 2
             <Description("Benutzerdefinierte Referenzlisten")> tblUserRefList = 3
+            <Description("Beobachtungen")> BBeobachtungen = 4
         End Enum
 
         Private ReadOnly _Tables As List(Of clsTable) = [Enum].GetValues(GetType(eTables)).Cast(Of eTables)().Select(Function(t) New clsTable(t)).ToList()

@@ -51,6 +51,14 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
         Public Sub RefreshList(Reload As Boolean, MaxCount As Integer, ShowWait As Boolean)
         End Sub
+        ''' <summary>The observations the filter lets through, and those the user selected.</summary>
+        Public Property FilterItems As New List(Of clsBeobachtungData)
+        Public Property SelectedListItems As New List(Of clsBeobachtungData)
+        Public ReadOnly Property FilterItems_List As List(Of String)
+            Get
+                Return FilterItems.Select(Function(i) i.GUID_Daten).ToList()
+            End Get
+        End Property
         Public Sub SetFilter(Modus As clsBeobachtungenList.eFilterModus, FilterText As String, Optional NoMessage As Boolean = False)
             Me.FilterText = FilterText
         End Sub
@@ -63,6 +71,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Property IsWriteProtected As Boolean
         Public Sub New()
             MyBase.New("Erweiterungen")
+        End Sub
+        Public Sub RefreshEnabled()
         End Sub
         Public Sub Navigate(Navigation As clsEnums.eNavigation)
         End Sub
@@ -121,6 +131,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("Auswertung")
         End Sub
+        Public Property CountSeries As Integer
         Public Sub RefreshStatusBarEx()
         End Sub
     End Class
@@ -178,6 +189,23 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
         Public Sub Daten_Details_RefreshButtons()
         End Sub
+        Public Property GUID_Daten As String = ""
+        Public Property ID_Daten As Integer
+        Public Property Beobachtung_IsNew As Boolean
+        Public Sub Set_Fundpunkt(X As Double, Y As Double, Toleranz As clsEnums.eToleranz, Genauigkeit As Integer)
+        End Sub
+        Public Sub RefreshMap()
+        End Sub
+        Public Sub RefreshDesign()
+        End Sub
+        Public Sub RefreshDataFundpunkt(X As Double, Y As Double)
+        End Sub
+        Public Sub RefreshData(Reload As Boolean)
+        End Sub
+        Public Sub RefreshCombo_Arten()
+        End Sub
+        Public Sub ReLoadCombos()
+        End Sub
     End Class
 
     Public Class ctlGruppe
@@ -185,6 +213,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Property IsWriteProtected As Boolean
         Public Sub New()
             MyBase.New("Gruppenansicht")
+        End Sub
+        Public Sub Set_Fundpunkt(X As Double, Y As Double, Toleranz As clsEnums.eToleranz, Genauigkeit As Integer)
+        End Sub
+        Public Sub RefreshDesign()
         End Sub
         Public Sub Navigate(Navigation As clsEnums.eNavigation, IsExcludeAddInData As Boolean)
         End Sub
@@ -215,6 +247,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("BatBase")
         End Sub
+        Public Property Ringnummer As String = ""
+        Public Sub RefreshForm(Reload As Boolean)
+        End Sub
     End Class
 
     Public Class ctlBirdBase
@@ -224,6 +259,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("BirdBase")
         End Sub
+        ''' <summary>Finds an entry by its text; the entries come with the BirdBase issue, so none is found yet.</summary>
+        Public Function SearchItem(Text As String) As Boolean
+            Return False
+        End Function
     End Class
 
     Public Class Briefe_List
@@ -239,6 +278,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("Importe")
         End Sub
+        Public Property List_Filter_Jahr As Integer
+        Public Property List_Filter_ID_Importtyp As Integer
     End Class
 
     Public Class ctlImportBirdBase
@@ -248,6 +289,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("Import Bewegungsdaten")
         End Sub
+        ''' <summary>True while an import runs.</summary>
+        Public Property IsDoWork As Boolean
     End Class
 
     Public Class ctlMonitoring
@@ -292,6 +335,11 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Property List_NumSelected As Integer
         Public Property LastServerResponseTime As Double
         Public Property DisplayType As clsEnums.eOrteDisplayType
+        Public Property List_Filter_ID_Ortstyp As Integer
+        Public Property List_Filter_ID_Geometrietyp As Integer
+        Public Property MaxListCount As Integer
+        Public Sub RefreshList(Reload As Boolean)
+        End Sub
         Public Sub New()
             MyBase.New("Orte und Gebiete")
         End Sub
@@ -327,6 +375,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("Stammdaten")
         End Sub
+        Public Property MaxListCount As Integer
+        Public Sub RefreshGrid(Reload As Boolean, KeepPosition As Boolean)
+        End Sub
     End Class
 
     ''' <summary>The layers of a map, for the nav bar.</summary>
@@ -347,6 +398,59 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     ''' <summary>The map shared by the map modules.</summary>
     Public Class clsMap
+        Implements IDisposable
+        Public Enum eGeometrieTypes
+            Fundpunkte = 1
+            Orte = 2
+            Gruppenfunde = 3
+            Flächen = 4
+        End Enum
+        Public Property Application As clsApplication
+        ''' <summary>Whether the user may move the find spot in the dialog.</summary>
+        Public Property AllowEdit As Boolean
+        Public Property Fundpunkt_X As Double
+        Public Property Fundpunkt_Y As Double
+        Public Property Fundpunkt_EPSG As Integer
+        Private ReadOnly _Geometries As New List(Of NetTopologySuite.Geometries.Geometry)
+
+        Public Sub ClearGeometries(Typ As eGeometrieTypes)
+            If Typ = eGeometrieTypes.Fundpunkte Then
+                Fundpunkt_X = 0
+                Fundpunkt_Y = 0
+            Else
+                _Geometries.Clear()
+            End If
+        End Sub
+
+        Public Sub SetFundpunkt(X As Double, Y As Double, EPSG As Integer)
+            Fundpunkt_X = X
+            Fundpunkt_Y = Y
+            Fundpunkt_EPSG = EPSG
+        End Sub
+
+        Public Sub AddGeometrie(Geometry As NetTopologySuite.Geometries.Geometry, Transparency As Integer, IsZoomTo As Boolean, IsEditable As Boolean)
+            If Geometry IsNot Nothing Then _Geometries.Add(Geometry)
+        End Sub
+
+        ''' <summary>Shows the find spot and the geometries (the map itself comes with the map issue); True on OK.</summary>
+        Public Function ShowDialog(Owner As IWin32Window) As Boolean
+            Using frm As New Form With {.Text = "Karte", .Width = 480, .Height = 320, .StartPosition = FormStartPosition.CenterParent}
+                Dim x As New NumericUpDown With {.DecimalPlaces = 6, .Minimum = -100000000, .Maximum = 100000000, .Value = CDec(Fundpunkt_X), .Enabled = AllowEdit, .Dock = DockStyle.Top}
+                Dim y As New NumericUpDown With {.DecimalPlaces = 6, .Minimum = -100000000, .Maximum = 100000000, .Value = CDec(Fundpunkt_Y), .Enabled = AllowEdit, .Dock = DockStyle.Top}
+                Dim list As New TextBox With {.Multiline = True, .ReadOnly = True, .Dock = DockStyle.Fill, .Text = String.Join(vbNewLine, _Geometries.Select(Function(g) g.AsText()))}
+                Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
+                frm.Controls.AddRange({list, y, x, ok})
+                frm.AcceptButton = ok
+                If frm.ShowDialog(Owner) <> DialogResult.OK Then Return False
+                Fundpunkt_X = x.Value
+                Fundpunkt_Y = y.Value
+                Return True
+            End Using
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _Geometries.Clear()
+        End Sub
     End Class
 
     ''' <summary>A progress bar inside the window.</summary>

@@ -15,14 +15,20 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             frmStartup = Browser
             <Description("Explorer")> Explorer = 2
             <Description("Eingabe")> Eingabe = 3
+            Fledermaus = Eingabe
             <Description("Gruppenansicht")> Gruppenansicht = 4
             Gruppe = Gruppenansicht
+            Gruppenfunde = Gruppenansicht
             <Description("Liste")> Liste = 5
             Beobachtungen = Liste
             mObservations = Liste
+            Movebank = Liste
             <Description("Karte")> Karte = 6
             <Description("BatBase")> BatBase = 7
+            FledermausMonitoring = BatBase
             <Description("BirdBase")> BirdBase = 8
+            BiologischeDatenbank = BirdBase
+            BioDat = BirdBase
             <Description("Stammdaten")> Stammdaten = 9
             mMasterdata = Stammdaten
             <Description("Orte und Gebiete")> OrteUndGebiete = 10
@@ -51,11 +57,19 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Import = Importe
             <Description("Import Bewegungsdaten")> Import_Bewegungsdaten = 23
             ImportÖffentlich = Import_Bewegungsdaten
+            ImportBirdBase = Import_Bewegungsdaten
             <Description("Kartenexport")> Kartenexport = 24
+            ExportKarte = Kartenexport
             <Description("Korrekturliste")> Korrekturliste = 25
+            KorrekturElemente = Korrekturliste
             <Description("Fortschritt")> Progress = 26
+            ExportLogUserControl = Progress
             <Description("Dieses Programm")> DiesesProgramm = 27
             <Description("Support")> Support = 28
+            <Description("Analyse Wolf")> AnalyseWolf = 29
+            <Description("Eine Überlassung")> Eine_Überlassung = 30
+            <Description("Erfassungstool")> Erfassungstool = 31
+            <Description("Export Access")> ExportAccess = 32
         End Enum
 
         Public Shared Function GetEnumDescription(Modul As eModule) As String

@@ -7,6 +7,7 @@ Namespace NORNERIO.Standard.BaseClasses.Enums
         <Description("SQL Server Compact")> SqlServerCompact = 2
         <Description("SQL Server")> SQLServer = 3
         <Description("Oracle")> Oracle = 4
+        OracleDBMS = Oracle
         <Description("PostgreSQL")> PostgreSQL = 5
     End Enum
 

@@ -42,6 +42,19 @@ Namespace NORNERIO.Standard.Components
             Return ""
         End Function
 
+        ''' <summary>True where the text holds no GUID: empty, blank or all zeros.</summary>
+        Public Shared Function GUID_Empty(Value As String) As Boolean
+            Dim g As Guid
+            Return Not Guid.TryParse(If(Value, "").Trim(), g) OrElse g = Guid.Empty
+        End Function
+
+        ''' <summary>A GUID as an SQL literal for the database system, in quotes where WithQuotes is set.</summary>
+        Public Shared Function FormatGUID(Value As String, DBMS As BaseClasses.Enums.eDBMS, Delimiter As String, WithQuotes As Boolean) As String
+            Dim g As String = Guid.Parse(Value.Trim()).ToString()
+            If DBMS = BaseClasses.Enums.eDBMS.Access Then g = "{" & g & "}"
+            Return If(WithQuotes, "'" & g & "'", g)
+        End Function
+
         Public Shared Function IsGUID(Value As String) As Boolean
             Dim g As Guid
             Return Value IsNot Nothing AndAlso Guid.TryParse(Value.Trim(), g)

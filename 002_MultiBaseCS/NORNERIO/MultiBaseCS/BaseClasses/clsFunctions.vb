@@ -1,0 +1,120 @@
+Imports System.Data
+Imports NORNERIO.MultiBaseCS.Tables
+
+Namespace NORNERIO.MultiBaseCS.BaseClasses
+    ''' <summary>A list of record GUIDs, as exports and worker jobs take them.</summary>
+    Public Class clsGUIDCollection
+        Public Property GUIDs As New List(Of String)
+
+        ''' <summary>Adds the GUIDs of one column of a table.</summary>
+        Public Sub AddDataTable(Table As DataTable, ColumnName As String)
+            For Each Row As DataRow In Table.Rows
+                GUIDs.Add(Row(ColumnName).ToString())
+            Next
+        End Sub
+    End Class
+
+    ''' <summary>One observation of a list: its GUID and its number.</summary>
+    Public Class clsBeobachtungData
+        Public Property GUID_Daten As String = ""
+        Public Property ID_Daten As Integer
+
+        Public Overrides Function ToString() As String
+            Return GUID_Daten
+        End Function
+
+        Public Function ToInteger() As Integer
+            Return ID_Daten
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Functions on the observations and places of the database. The observation tables come with the
+    ''' observation and place issues; until then these functions say that they cannot run.
+    ''' </summary>
+    Public Class clsFunctions
+        Private Shared Function NotYet() As Exception
+            Return New NotSupportedException("Die Beobachtungsdaten stehen in dieser Version noch nicht zur Verfügung.")
+        End Function
+
+        Public Function AllIDsToListOfInteger(App As clsApplication, Progress As Object) As List(Of Integer)
+            Throw NotYet()
+        End Function
+
+        Public Function AllGUIDsToGUIDCollection(App As clsApplication, Progress As Object) As clsGUIDCollection
+            Throw NotYet()
+        End Function
+
+        Public Function GetStatus_Daten(GUID_Daten As String, App As clsApplication) As clsEnums.eDataStatus
+            Throw NotYet()
+        End Function
+
+        Public Function GetStatus_Daten(ID_Daten As Integer, App As clsApplication) As clsEnums.eDataStatus
+            Throw NotYet()
+        End Function
+
+        Public Function GetFundpunktFromGUID_Daten(App As clsApplication, GUID_Daten As String) As NetTopologySuite.Geometries.Coordinate
+            Throw NotYet()
+        End Function
+
+        Public Function GetGeometryFromGUID_Ort(Database As clsDatabase, GUID_Ort As String) As NetTopologySuite.Geometries.Geometry
+            Throw NotYet()
+        End Function
+    End Class
+
+    ''' <summary>The tables that fill the program's choice lists.</summary>
+    Public Class clsComboBoxDatasets
+        Public Enum eComboDatasetTyp
+            Orte_Ortstypen = 1
+        End Enum
+
+        Public Function DisplayMember(Typ As eComboDatasetTyp) As String
+            Return "Bezeichnung"
+        End Function
+
+        Public Function ValueMember(Typ As eComboDatasetTyp) As String
+            Return "ID"
+        End Function
+
+        ''' <summary>The entries of a choice list; the place types come with the place issue, so the list is still empty.</summary>
+        Public Function StdDataTable(Typ As eComboDatasetTyp, WithEmptyEntry As Boolean, ID_Kategorie As Integer, AddInType As clsEnums.eAddInType,
+                                     Optional Where As String = "", Optional OrderBy As String = "") As DataTable
+            Dim Table As New DataTable
+            Table.Columns.Add(ValueMember(Typ), GetType(Integer))
+            Table.Columns.Add(DisplayMember(Typ), GetType(String))
+            If WithEmptyEntry Then Table.Rows.Add(0, "- Keine Auswahl -")
+            Return Table
+        End Function
+    End Class
+
+    ''' <summary>A job for the background worker: its type, file, settings and records.</summary>
+    Public Class clsWorkerItem
+        Public Property Application As clsApplication
+        Public Property ID_WorkerTyp As Integer
+        Public Property FileName As String = ""
+        Public ReadOnly Property Properties As New Dictionary(Of String, String)
+        Public ReadOnly Property GUIDs As New Dictionary(Of clsTables.eTables, List(Of String))
+        Public ReadOnly Property IDs As New Dictionary(Of clsTables.eTables, List(Of Integer))
+
+        Public Sub New(Application As clsApplication)
+            Me.Application = Application
+        End Sub
+
+        Public Sub AddPropertyItem(Key As String, Value As Object)
+            Properties(Key) = If(Value, "").ToString()
+        End Sub
+
+        Public Sub AddGUIDs(Table As clsTables.eTables, List As List(Of String))
+            GUIDs(Table) = List
+        End Sub
+
+        Public Sub AddIDs(Table As clsTables.eTables, List As List(Of Integer))
+            IDs(Table) = List
+        End Sub
+
+        ''' <summary>The background worker comes with the export issues; until then no job can be stored.</summary>
+        Public Function Store() As Boolean
+            Throw New NotSupportedException("Hintergrundaufträge stehen in dieser Version nicht zur Verfügung.")
+        End Function
+    End Class
+End Namespace
