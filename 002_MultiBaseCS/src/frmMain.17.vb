@@ -461,19 +461,19 @@ Partial Class frmMain
 
     End Sub
 
-    Private Sub _Browser_WebMessageReceived(sender As Object, e As CoreWebView2WebMessageReceivedEventArgs)
+    Private Sub _Browser_WebMessageReceived(sender As Object, e As CoreWebView2WebMessageReceivedEventArgs) Handles _Browser.WebMessageReceived
 
         RefreshStatusBar("")
 
     End Sub
 
-    Private Sub _Browser_NavigationStarting(sender As Object, e As CoreWebView2NavigationStartingEventArgs)
+    Private Sub _Browser_NavigationStarting(sender As Object, e As CoreWebView2NavigationStartingEventArgs) Handles _Browser.NavigationStarting
 
         RefreshStatusBar("")
 
     End Sub
 
-    Private Sub _Browser_CoreWebView2InitializationCompleted(sender As Object, e As CoreWebView2InitializationCompletedEventArgs)
+    Private Sub _Browser_CoreWebView2InitializationCompleted(sender As Object, e As CoreWebView2InitializationCompletedEventArgs) Handles _Browser.CoreWebView2InitializationCompleted
 
         ' CoreWebView2 exists only after initialization, so the handler and settings are applied
         ' here. The built-in status bubble is switched off.
