@@ -50,9 +50,7 @@ Partial Public Class frmMain
             Dim Connection As Common.DbConnection = _App.NetObjects.Access.ConnectDataBase_ConnectionString(ConnectionString, False)
             If Not TypeOf Connection Is Npgsql.NpgsqlConnection Then Throw New NotSupportedException("Es können nur PostgreSQL-Datenbanken verwendet werden.")
             CloseConnections()
-            _App.Database.Connect(Connection.ConnectionString)
-            _App.NetObjects.Access.Connection = _App.Database.OLEDBConnection
-            _App.User.Load(_App.Database)
+            _App.Connect(Connection.ConnectionString)
             RefreshStatusBar("")
             Return True
         Catch ex As Exception

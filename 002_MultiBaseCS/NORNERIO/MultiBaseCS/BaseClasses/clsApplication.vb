@@ -48,12 +48,17 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Dim ConnectionString As String = Version.INIFileData.Default_ConnectionString
             If ConnectionString = "" Then Exit Sub
             Try
-                Database.Connect(ConnectionString)
-                NetObjects.Access.Connection = Database.OLEDBConnection
-                User.Load(Database)
+                Connect(ConnectionString)
             Catch ex As Exception
                 AddErrorLog(ex.Message, "NORNERIO.MultiBaseCS.BaseClasses.clsApplication", "New", "", "", "", 0, False)
             End Try
+        End Sub
+
+        ''' <summary>Connects the program to a MultiBaseCS database: the database helpers work on it and the user is read from it.</summary>
+        Public Sub Connect(ConnectionString As String)
+            Database.Connect(ConnectionString)
+            NetObjects.Access.Connection = Database.OLEDBConnection
+            User.Load(Database)
         End Sub
 
         ''' <summary>This program has no timers of its own; the windows start theirs.</summary>

@@ -47,11 +47,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         End Property
 
         Public Function GetDataset(SQL As String) As DataSet
-            Dim ds As New DataSet
-            Using adapter As New NpgsqlDataAdapter(SQL, DirectCast(OLEDBConnection, NpgsqlConnection))
-                adapter.Fill(ds)
-            End Using
-            Return ds
+            Return New NORNERIO.Standard.Components.clsAccess With {.Connection = OLEDBConnection}.gDS(SQL)
         End Function
     End Class
 
@@ -76,7 +72,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             End Get
         End Property
 
-        Public Sub Load(Database As clsDatabase)
+        Friend Sub Load(Database As clsDatabase)
             Using cmd As DbCommand = Database.OLEDBConnection.CreateCommand()
                 cmd.CommandText = "SELECT current_user, b.Benutzername, b.Benutzergruppe FROM (SELECT 1) AS x " &
                                   "LEFT JOIN tblBenutzer AS b ON lower(b.Login) = lower(current_user)"

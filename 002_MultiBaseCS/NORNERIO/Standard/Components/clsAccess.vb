@@ -11,11 +11,10 @@ Namespace NORNERIO.Standard.Components
         ''' <summary>The rows a query returns, on the program's connection.</summary>
         Public Function gDS(SQL As String) As DataSet
             Dim ds As New DataSet
-            Using cmd As DbCommand = Connection.CreateCommand()
+            Using cmd As DbCommand = Connection.CreateCommand(), adapter As DbDataAdapter = DbProviderFactories.GetFactory(Connection).CreateDataAdapter()
                 cmd.CommandText = SQL
-                Using reader As DbDataReader = cmd.ExecuteReader()
-                    ds.Load(reader, LoadOption.OverwriteChanges, "Table")
-                End Using
+                adapter.SelectCommand = cmd
+                adapter.Fill(ds)
             End Using
             Return ds
         End Function
