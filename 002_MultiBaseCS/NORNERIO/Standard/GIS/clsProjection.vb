@@ -33,11 +33,11 @@ Namespace NORNERIO.Standard.GIS
             Return Nothing
         End Function
 
-        Private Shared Function Transformation(FromEPSG As Integer, ToEPSG As Integer) As MathTransform
+        Private Shared Function Transformation(FromEPSG As Integer, ToEPSG As Integer) As ICoordinateTransformation
             Dim source As CoordinateSystem = CoordinateSystem(FromEPSG)
             Dim target As CoordinateSystem = CoordinateSystem(ToEPSG)
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
-            Return New CoordinateTransformationFactory().CreateFromCoordinateSystems(source, target).MathTransform
+            Return New CoordinateTransformationFactory().CreateFromCoordinateSystems(source, target)
         End Function
 
         ''' <summary>
@@ -46,10 +46,10 @@ Namespace NORNERIO.Standard.GIS
         ''' </summary>
         Public Function ProjectPoint(ByRef X As Double, ByRef Y As Double, FromEPSG As Integer, ToEPSG As Integer) As Boolean
             Try
-                Dim transform As MathTransform = Transformation(FromEPSG, ToEPSG)
+                Dim transform As ICoordinateTransformation = Transformation(FromEPSG, ToEPSG)
                 If transform Is Nothing Then Return False
-                Dim result As Double() = transform.Transform(New Double() {X, Y})
-                Dim digits As Integer = If(TypeOf CoordinateSystem(ToEPSG) Is GeographicCoordinateSystem, 8, 0)
+                Dim result As Double() = transform.MathTransform.Transform(New Double() {X, Y})
+                Dim digits As Integer = If(TypeOf transform.TargetCS Is GeographicCoordinateSystem, 8, 0)
                 X = Math.Round(result(0), digits)
                 Y = Math.Round(result(1), digits)
                 Return True
@@ -60,11 +60,11 @@ Namespace NORNERIO.Standard.GIS
 
         ''' <summary>Converts every coordinate of a geometry in place.</summary>
         Public Function ProjectGeometry(ByRef Geometry As NetTopologySuite.Geometries.Geometry, FromEPSG As Integer, ToEPSG As Integer) As Boolean
-            Dim transform As MathTransform = Transformation(FromEPSG, ToEPSG)
+            Dim transform As ICoordinateTransformation = Transformation(FromEPSG, ToEPSG)
             If transform Is Nothing OrElse Geometry Is Nothing Then Return False
             Geometry = Geometry.Copy()
             For Each c As NetTopologySuite.Geometries.Coordinate In Geometry.Coordinates
-                Dim result As Double() = transform.Transform(New Double() {c.X, c.Y})
+                Dim result As Double() = transform.MathTransform.Transform(New Double() {c.X, c.Y})
                 c.X = result(0)
                 c.Y = result(1)
             Next
