@@ -312,8 +312,6 @@ Namespace DevExpress.XtraBars.Ribbon
                 If page Is selected Then _Tabs.SelectedTab = tp
             Next
             _Tabs.ResumeLayout()
-            ' Mono's TabControl fails to paint with no pages.
-            _Tabs.Visible = _Tabs.TabPages.Count > 0
             Height = 160
         End Sub
 
