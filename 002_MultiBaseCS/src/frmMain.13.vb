@@ -1,7 +1,7 @@
 Imports ComponentFactory.Krypton.Toolkit
-Imports AK.Standard.Components
-Imports AK.Standard.BaseClasses
-Imports AK.Standard.BaseClasses.Enums
+Imports NORNERIO.Standard.Components
+Imports NORNERIO.Standard.BaseClasses
+Imports NORNERIO.Standard.BaseClasses.Enums
 
 Partial Public Class frmMain
     Inherits DevExpress.XtraBars.Ribbon.RibbonForm

@@ -97,7 +97,7 @@ Partial Public Class frmMain
                         'Suche
                     Case Keys.D
                         'Dublette hinzufügen
-                        objButton = _Ribbon.GetRibbonGroupButtonFromTag(KryptonRibbon, clsEnums.eMenuConstants.DublettenHinzufügen)
+                        objButton = _KryptonRibbonTools.GetRibbonGroupButtonFromTag(KryptonRibbon, clsEnums.eMenuConstants.DublettenHinzufügen)
                         ' If the duplicate button is not on the ribbon, Ctrl+D falls through
                         ' without an action.
                         If objButton IsNot Nothing Then
@@ -152,7 +152,7 @@ Partial Public Class frmMain
                         Eingabe_New(0, 0, 0)
                         Exit Sub
                     Case Keys.D
-                        objButton = _Ribbon.GetRibbonGroupButtonFromTag(KryptonRibbon, clsEnums.eMenuConstants.Etikett_Hinzufügen)
+                        objButton = _KryptonRibbonTools.GetRibbonGroupButtonFromTag(KryptonRibbon, clsEnums.eMenuConstants.Etikett_Hinzufügen)
                         If objButton IsNot Nothing Then
                             Menu_Clicked(objButton, Nothing)
                             Exit Sub
@@ -233,7 +233,7 @@ Partial Public Class frmMain
             ' The general shortcuts compare KeyData, the key plus its modifiers, exactly.
             ' Ctrl+Shift+E or Ctrl+Alt+E do not match, and each combination matches at most one
             ' block.
-            objButton = _Ribbon.GetRibbonGroupButtonFromTag(KryptonRibbon, clsEnums.eMenuConstants.ExportAssistent)
+            objButton = _KryptonRibbonTools.GetRibbonGroupButtonFromTag(KryptonRibbon, clsEnums.eMenuConstants.ExportAssistent)
             If objButton IsNot Nothing Then
                 Menu_Clicked(objButton, Nothing)
             End If
@@ -252,14 +252,14 @@ Partial Public Class frmMain
         End If
 
         If KeyData = (Keys.O Or Keys.Control) Then 'O
-            objButton = _Ribbon.GetRibbonGroupButtonFromTag(KryptonRibbon, clsEnums.eMenuConstants.ImportAssistent)
+            objButton = _KryptonRibbonTools.GetRibbonGroupButtonFromTag(KryptonRibbon, clsEnums.eMenuConstants.ImportAssistent)
             If objButton IsNot Nothing Then
                 Menu_Clicked(objButton, Nothing)
             End If
         End If
 
         If KeyData = (Keys.R Or Keys.Control) Then 'R
-            objButton = _Ribbon.GetRibbonGroupButtonFromTag(KryptonRibbon, clsEnums.eMenuConstants.ReportAssist)
+            objButton = _KryptonRibbonTools.GetRibbonGroupButtonFromTag(KryptonRibbon, clsEnums.eMenuConstants.ReportAssist)
             If objButton IsNot Nothing Then
                 Menu_Clicked(objButton, Nothing)
             End If

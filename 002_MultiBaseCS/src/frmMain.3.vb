@@ -18,6 +18,7 @@ Imports NORNERIO
 Imports NORNERIO.MultiBaseCS.UserControls
 Imports NORNERIO.MultiBaseCS.BaseClasses
 Imports NORNERIO.MultiBaseCS.Interfaces
+Imports clsEnums = NORNERIO.MultiBaseCS.BaseClasses.clsEnums
 Imports NORNERIO.MultiBaseCS.Assistents.clsFilter
 Imports NORNERIO.MultiBaseCS.Tables.clsEnums
 

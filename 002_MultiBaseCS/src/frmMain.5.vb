@@ -55,7 +55,7 @@ Partial Public Class frmMain
 			' Explorer is offered only in editions above Light. The same rule gates Räumliche
 			' Einheiten, Importe, Etikettendruck, Fischkataster, Monitoring Wolf and
 			' Referenzlistenpflege.
-			If _App.Version.AppType > Base.eAppType.Light Then
+			If _App.Version.AppType > clsEnums.eAppType.Light Then
 				clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._Explorer.ToString, "Explorer", eMenuConstants._Explorer, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Package), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.None)
 			End If
 
@@ -65,11 +65,11 @@ Partial Public Class frmMain
 
 			clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._Orte_Und_Gebiete.ToString, "Orte und Gebiete", eMenuConstants._Orte_Und_Gebiete, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Shape), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.O Or Keys.Control)
 
-			If _App.Version.AppType > Base.eAppType.Light Then
+			If _App.Version.AppType > clsEnums.eAppType.Light Then
 				clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._Region.ToString, "Räumliche Einheiten", eMenuConstants._Region, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Region), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.R Or Keys.Control)
 			End If
 			clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants.Filemanager.ToString, "Bilder und Dokumente", eMenuConstants.Filemanager, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Folder), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.None)
-			If _App.Version.AppType > Base.eAppType.Light Then
+			If _App.Version.AppType > clsEnums.eAppType.Light Then
 				clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._Importe.ToString, "Importe", eMenuConstants._Importe, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Import), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.None)
 			End If
 			clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants.Briefe.ToString, "Briefe", eMenuConstants.Briefe, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Brief), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.None)
@@ -82,17 +82,17 @@ Partial Public Class frmMain
 			clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._Karte.ToString, "Karte", eMenuConstants._Karte, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Karte), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.None)
 			clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants.Kartenexport.ToString, "Kartenexport", eMenuConstants.Kartenexport, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Export), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.None)
 			clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._Auswertung.ToString, "Auswertung", eMenuConstants._Auswertung, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Auswertung), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.None)
-			If _App.Version.AppType > Base.eAppType.Light Then
+			If _App.Version.AppType > clsEnums.eAppType.Light Then
 				clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._Etikettendruck.ToString, "Etikettendruck", eMenuConstants._Etikettendruck, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Label), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.None)
 			End If
 			clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._WebTileKarte.ToString, "WebTile-Karte", eMenuConstants._WebTileKarte, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.WebTileWorld), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.None)
 			clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._Extensions.ToString, "Erweiterungen", eMenuConstants._Extensions, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Extension), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.None)
 
-			If _App.Version.AppType > Base.eAppType.Light Then
+			If _App.Version.AppType > clsEnums.eAppType.Light Then
 				clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._Fischkataster.ToString, "Fischkataster", eMenuConstants._Fischkataster, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Fisch), "Öffnet das Modul «Fischkataster».", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.None)
 			End If
 
-			If _App.Version.AppType > Base.eAppType.Light Then
+			If _App.Version.AppType > clsEnums.eAppType.Light Then
 				clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._MonitoringWolf.ToString, "Monitoring Wolf", eMenuConstants._MonitoringWolf, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Wolf), "Öffnet das Modul «Monitoring Wolf»." & vbNewLine & "Strg + W", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.W Or Keys.Control)
 			End If
 
@@ -100,10 +100,10 @@ Partial Public Class frmMain
 
 			' The named separator and the Referenzlistenpflege item are added under the same
 			' edition rule, so the separator never appears without the item after it.
-			If _App.Version.AppType > Base.eAppType.Light Then
+			If _App.Version.AppType > clsEnums.eAppType.Light Then
 				clsControls.AddToolStripSeparator(_ContextMenuModulauswahl, eMenuConstants._Separator_Referenzpflege.ToString)
 			End If
-			If _App.Version.AppType > Base.eAppType.Light Then
+			If _App.Version.AppType > clsEnums.eAppType.Light Then
 				clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._Referenzpflege.ToString, "Referenzlistenpflege", eMenuConstants._Referenzpflege, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Tool), "", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.T Or Keys.Control)
 			End If
 

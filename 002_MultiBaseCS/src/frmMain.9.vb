@@ -2,6 +2,7 @@ Imports NORNERIO.MultiBaseCS.BaseClasses
 Imports NORNERIO.Standard.Components
 Imports DevExpress.XtraNavBar
 Imports NORNERIO.MultiBaseCS.Interfaces
+Imports clsEnums = NORNERIO.MultiBaseCS.BaseClasses.clsEnums
 Imports DevExpress.XtraBars
 Imports DevExpress.XtraGrid.Views.Grid
 Imports DevExpress.XtraEditors

@@ -27,6 +27,7 @@ Namespace ComponentFactory.Krypton.Toolkit
     Public Class KryptonHeader
         Inherits Label
         Public ReadOnly Property Values As New HeaderValues(Me)
+        Public ReadOnly Property ButtonSpecs As New List(Of ButtonSpecAny)
     End Class
 
     Public Class HeaderValues
@@ -71,19 +72,124 @@ Namespace ComponentFactory.Krypton.Toolkit
         Inherits Button
     End Class
 
-    Public Class ButtonSpecAny
+    Public Class ButtonSpec
         Inherits ComponentModel.Component
+        Public Property Tag As Object
+        Public Property Visible As Boolean = True
+        Public Property ToolTipTitle As String = ""
+    End Class
+
+    Public Class ButtonSpecAny
+        Inherits ButtonSpec
+    End Class
+
+    ''' <summary>A combo box with its colours per state.</summary>
+    Public Class KryptonComboBox
+        Inherits ComboBox
+        Public ReadOnly Property StateNormal As New PaletteComboBoxStates
+    End Class
+
+    Public Class PaletteComboBoxStates
+        Public ReadOnly Property ComboBox As New PaletteComboBoxState
+    End Class
+
+    Public Class PaletteComboBoxState
+        Public ReadOnly Property Back As New PaletteBack
+    End Class
+
+    Public Class PaletteBack
+        Public Property Color1 As Color
     End Class
 End Namespace
 
 Namespace ComponentFactory.Krypton.Ribbon
+    Public Enum GroupItemSize
+        Small = 0
+        Medium = 1
+        Large = 2
+    End Enum
+
+    Public Enum GroupButtonType
+        Push = 0
+        Check = 1
+        DropDown = 2
+        Split = 3
+    End Enum
+
+    ''' <summary>The ribbon: its tabs, each holding groups of items.</summary>
+    Public Class KryptonRibbon
+        Inherits ComponentModel.Component
+        Public ReadOnly Property RibbonTabs As New List(Of KryptonRibbonTab)
+        Public Property InKeyboardMode As Boolean
+        Public Sub ToggleKeyboardMode()
+            InKeyboardMode = Not InKeyboardMode
+        End Sub
+    End Class
+
     Public Class KryptonRibbonTab
         Inherits ComponentModel.Component
         Public Property Text As String = ""
         Public Property Visible As Boolean = True
+        Public ReadOnly Property Groups As New List(Of KryptonRibbonGroup)
     End Class
 
+    Public Class KryptonRibbonGroup
+        Inherits ComponentModel.Component
+        Public Property Tag As Object
+        Public Property TextLine1 As String = ""
+        Public Property Image As Image
+        Public Property Visible As Boolean = True
+        Public Property AllowCollapsed As Boolean
+        Public Property DialogBoxLauncher As Boolean
+        Public Property MinimumWidth As Integer
+        Public ReadOnly Property Items As New List(Of ComponentModel.Component)
+    End Class
+
+    Public Class KryptonRibbonGroupTriple
+        Inherits ComponentModel.Component
+        Public Property MaximumSize As GroupItemSize = GroupItemSize.Large
+        Public Property MinimumSize As GroupItemSize = GroupItemSize.Small
+        Public Property Visible As Boolean = True
+        Public ReadOnly Property Items As New List(Of Object)
+    End Class
+
+    ''' <summary>A ribbon button; PerformClick raises Click as a press of the button does.</summary>
+    Public Class KryptonRibbonGroupButton
+        Inherits ComponentModel.Component
+        Public Property Tag As Object
+        Public Property TextLine1 As String = ""
+        Public Property TextLine2 As String = ""
+        Public Property ImageLarge As Image
+        Public Property ImageSmall As Image
+        Public Property ButtonType As GroupButtonType
+        Public Property ToolTipTitle As String = ""
+        Public Property ToolTipBody As String = ""
+        Public Property ShortcutKeys As Keys
+        Public Property Visible As Boolean = True
+        Public Property Enabled As Boolean = True
+        Public Property Checked As Boolean
+        Public Property ContextMenuStrip As ContextMenuStrip
+        Public Event Click As EventHandler
+        Public Sub PerformClick()
+            If ButtonType = GroupButtonType.Check Then Checked = Not Checked
+            RaiseEvent Click(Me, EventArgs.Empty)
+        End Sub
+    End Class
+
+    Public Class KryptonRibbonGroupLabel
+        Inherits ComponentModel.Component
+        Public Property TextLine1 As String = ""
+    End Class
+
+    Public Class KryptonRibbonGroupCustomControl
+        Inherits ComponentModel.Component
+        Public Property Tag As Object
+        Public Property CustomControl As Control
+    End Class
+
+    ''' <summary>A ribbon combo box; ComboBox is the box itself.</summary>
     Public Class KryptonRibbonGroupComboBox
         Inherits ComboBox
+        Public ReadOnly Property ComboBox As New Toolkit.KryptonComboBox
     End Class
 End Namespace

@@ -53,6 +53,131 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Menu_Importe = 575
             Menu_Korrekturliste = 576
             Menu_KartenFischkataster = 577
+            _Modulauswahl_Anzeigen = 550
+            _Browser = Menu_Startseite
+            _Explorer = Menu_Explorer
+            _Stammdaten = Menu_Stammdaten
+            _Orte_Und_Gebiete = Menu_OrteUndGebiete
+            _Eingabe = Menu_Eingabe
+            Kartenexport = Menu_Kartenexport
+            _Gruppenansicht = Menu_Gruppe
+            _Liste = Menu_Liste
+            _Karte = Menu_Karte
+            _Auswertung = Menu_KATIS
+            _Etikettendruck = Menu_Etikettendruck
+            _WebTileKarte = Menu_WebTileKarte
+            _BatBase = Menu_BatBase_Table
+            _BirdBase = Menu_BirdBase_Table
+            _Extensions = Menu_Erweiterungen
+            _MonitoringWolf = Menu_KartenMonitoringWolf
+            _FFHMonitoring = Menu_FFHMonitoring
+            _Referenzpflege = Menu_Referenzlistenpflege
+            _Anpassenneu = 570
+            _Region = Menu_Regionen
+            Filemanager = Menu_Dateimanager
+            Briefe = Menu_Briefe
+            _Importe = Menu_Importe
+            _KorrekturElemente = Menu_Korrekturliste
+            _Fischkataster = Menu_KartenFischkataster
+            _Separator_Referenzpflege = 571
+            m590 = 590
+            m591 = 591
+            m592 = 592
+            m593 = 593
+            m595 = 595
+            m596 = 596
+            Tool_IdSuche = 117
+            frmKarte = 122
+            cmdViewModeFilter = 124
+            frmOrteUndGebiete_Filter = 125
+            cmdClassVVK = 155
+            Stammdaten_Tiere = 160
+            Einstellungen = 161
+            DublettenHinzufügen = 162
+            Etikett_Hinzufügen = 163
+            ExportAssistent = 164
+            ImportAssistent = 165
+            ReportAssist = 166
+            Log = 167
+            Tool_GUID_Suche = 168
+            Tool_Ringnummern_Suche = 169
+            LISTE_FILTER = 170
+            Importe_Gemischt = 171
+            cmdViewModeReportFilter = 172
+            cmdViewModeReportFilterArea = 173
+            cmdViewModeReportFilterData = 174
+            cmdReportFilter_ShowReportFilterRow = 175
+            cmdReportFilter_ResetReportFliterData = 176
+            cmdReportFilter_ShowSQLFilterText = 177
+            BU_Zurueck = 178
+            BB9510 = 180
+            MB_BIEValidator = 181
+            MB_Localizer = 182
+            MB_LocImpOrt = 183
+            Map_ShowOccurrencePoint = 2208
+            frmTools_BeringungsObs_Karten_Auswahl = 2215
+            Map_FileBased = 2217
+            Map_WebTileServer_EPSG3857 = 2219
+            Map_WMS_MapServer = 2220
+            Map_FactoryReset = 2221
+            Map_ReferenceSystem = 2223
+            CONTROL_SEARCHBOX = 2225
+            cmdVVK_ShowReportFilterRow = 3114
+            cmdVVK_ResetReportFliterData = 3115
+            cmdVVK_ResetFilter = 3116
+            cmdVVK_ShowSQLFilterText = 3117
+            cmdVVK_OpenFilterAssistent = 3118
+            cmdResetFilter = 4007
+            cmdOpenFilterAssistent = 4009
+            cmdShowReportFilterRow = 4013
+            cmdResetReportFliterData = 4014
+            cmdShowSQLFilterText = 4015
+            FPM_Farbe_Rot = 5001
+            FPM_Farbe_Schwarz = 5002
+            FPM_Farbe_Gelb = 5003
+            FPM_Farbe_Grau = 5004
+            FPM_Farbe_Violett = 5005
+            FPM_Farbe_Gruen = 5006
+            FPM_Farbe_Blau = 5007
+            FPM_Farbe_Gelbgruen = 5008
+            FPM_Farbe_Natur = 5009
+            FPM_Farbe_Hellgruen = 5010
+            FPM_Farbe_Pistazin = 5011
+            TKM_Rasterfeinheit_10m = 5101
+            TKM_Rasterfeinheit_10m_UserBased = 5102
+            TKM_Rasterfeinheit_50m = 5103
+            TKM_Rasterfeinheit_50m_UserBased = 5104
+            MQM_Rasterfeinheit_10m = 5201
+            MQM_Rasterfeinheit_50m = 5202
+            MQM_Rasterfeinheit_100 = 5203
+            ACM_Rasterfeinheit_10m = 5301
+            ACM_Rasterfeinheit_50m = 5302
+            ACM_Rasterfeinheit_100 = 5303
+            ACM_Rasterfeinheit_Punktlayer = 5304
+            KM_Rasterfeinheit_20m = 5401
+            KM_Rasterfeinheit_40m = 5402
+            KM_Rasterfeinheit_60m = 5403
+            KM_Rasterfeinheit_80m = 5404
+            KM_Rasterfeinheit_100m = 5405
+            KM_Rasterfeinheit_120m = 5406
+            KM_Rasterfeinheit_150m = 5407
+            m20001 = 20001
+            m20002 = 20002
+            m20003 = 20003
+            m20004 = 20004
+            m20005 = 20005
+            m20006 = 20006
+            m20007 = 20007
+            m20008 = 20008
+            m20009 = 20009
+            m20010 = 20010
+            m20011 = 20011
+            m20012 = 20012
+            m20013 = 20013
+            m20014 = 20014
+            m20015 = 20015
+            m20016 = 20016
+            m20017 = 20017
             cRibbon_Group_Config = 9001
             Reconnect_UDL = 9002
             Reconnect_Properties = 9003
@@ -96,7 +221,9 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Home = 1
             Ehrenamt_Artenschutz = 2
             BirdBase = 3
+            Kataster_Online = 5
             range_Advanced = 10
+            Light = range_Advanced
             Professional = 11
             Profi_Artenschutz = 12
             range_Professional = 20
@@ -111,6 +238,9 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             MultiMapCS = 2
             Profi_Artenschutz = 3
             ConAllOO = 4
+            BIRDBASE_FORM = 5
+            Demo = 6
+            Viewer = 7
         End Enum
 
         Public Enum eUserGroup
@@ -121,26 +251,48 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
 
         Public Enum eNavigation
             GoTo_Position = 0
-            GoTo_First = 1
-            GoTo_Last = 2
+            Up = 1
+            Down = 2
         End Enum
 
         Public Enum eAddInType
             <Description("Keine")> None = 0
             <Description("Monitoring Wolf")> Monitoring_Wolf = 1
             <Description("Fischkataster")> Fischkataster = 2
+            <Description("BatBase")> BatBase = 3
+            <Description("BirdBase")> BirdBase = 4
+            <Description("Fischkataster Aufnahme")> FischkatasterAufnahme = 5
+            <Description("Fischkataster Beobachtung")> FischkatasterBeobachtung = 6
+            <Description("Knallfrosch Tierbeobachtung")> Knalfroschtierbeobachtung = 7
+            <Description("Knallfrosch Laichzeitenkarte")> Knallfroschlaichzeitenkarte = 8
+            <Description("Monitoring Abschuss")> MonitoringAbschuss = 9
+            <Description("Monitoring alle Artnachweise")> MonitoringAlleArtnachweise = 10
+            <Description("Monitoring Datenpool")> MonitoringDatenpool = 11
+            <Description("Monitoring Details")> MonitoringDetails = 12
+            <Description("Monitoring sonstige Nachweise")> MonitoringKindofOther = 13
+            <Description("Monitoring Meldeportal")> MonitoringMeldeportal = 14
+            <Description("Monitoring Nestdaten")> MonitoringNestdaten = 15
+            <Description("Monitoring Revierinformationen")> MonitoringRevierInfo = 16
+            <Description("Monitoring Rissinformationen")> MonitoringRissinformationen = 17
+            <Description("Monitoring Rudel")> MonitoringRudel = 18
+            <Description("Monitoring Sonderarten")> MonitoringSonderarten = 19
+            <Description("Monitoring Terminauswertung")> MonitoringTerminauswertung = 20
+            <Description("Monitoring Totfund")> MonitoringTotfund = 21
         End Enum
 
         Public Enum eDataSourceMode
             Standard = 0
             FilterItems = 1
+            Filter = 1
             ListeAusgewaehlteEintraege = 2
+            AktuelleListe = 2
             KompletteTabelle = 3
         End Enum
 
         Public Enum eOrteDisplayType
             List = 0
             Treelist = 1
+            Orte_Liste = List
         End Enum
 
         Public Enum eArtDisplayModus
@@ -154,6 +306,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         End Enum
 
         Public Enum eKategorie
+            <Description("Alle")> Alle = -1
             <Description("Keine")> NONE = 0
             <Description("Säugetiere")> Saeugetiere = 1
             <Description("Vögel")> Voegel = 2
@@ -181,6 +334,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Import_REST_Naturgucker = 4
             Import_REST_Ornitho = 5
             Import_REST_Cloud = 6
+            FFHBw = 7
         End Enum
 
         Public Enum eExportTypes
@@ -214,6 +368,8 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Insectis = 28
             REST_Werbeo = 29
             XML = 30
+            LinearProj_Oekokartierung = 31
+            ohneVorgabe = 0
         End Enum
 
         Public Enum eDataStatus
@@ -228,6 +384,54 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             NoTolerance = 0
         End Enum
 
+        ''' <summary>How the points of a map are gathered: each point, or one per grid cell of the given width.</summary>
+        Public Enum eToleranz_Fundpunktkarte
+            NaheFundpunkte = 0
+            ClusterPoints = 1
+            Fein10m = 10
+            Raster20m = 20
+            Raster40m = 40
+            Grob50m = 50
+            Raster60m = 60
+            Raster80m = 80
+            Raster100m = 100
+            Raster120m = 120
+            Raster150m = 150
+        End Enum
+
+        ''' <summary>What the points of a map show: the find spots, their period, certainty or count, or a mapping grid.</summary>
+        Public Enum eMapType
+            Time = 1
+            TimeUserRef = 2
+            Quality = 3
+            Count = 4
+            Kartierkarte = 5
+        End Enum
+
+        Public Enum eDetailColumns
+            Verschwunden = 1
+            VerlustzeitpunktFFH_BfN = 2
+            VorgaengerID_FFH_BfN = 3
+        End Enum
+
+        Public Enum eKBSLRTGruppe
+            Bemerkungen = 1
+            Gebietsgroesse = 2
+            Kartierungen = 3
+        End Enum
+
+        Public Enum eSubSystems
+            ClpBW = 1
+        End Enum
+
+        Public Enum eBioGeogrRegion
+            Alpin_boreale = 1
+        End Enum
+
+        Public Enum eFilterEntity
+            Beobachter = 1
+        End Enum
+
         Public Enum eMapTypes
             Google = 1
             OStreetMap = 2
@@ -237,6 +441,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         Public Enum eUserRights
             ExportObs = 1
             Backup = 2
+            ArtListen_ExportHerausgabeassistent = 3
         End Enum
 
         ''' <summary>The jobs of the background worker.</summary>
@@ -251,6 +456,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
 
         Public Enum eExport_XML_Beobachtungen_Type
             Beobachtungen = 0
+            Komplett = 1
         End Enum
 
         Public Enum eInterfaceTableType
@@ -261,6 +467,10 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
 
         Public Enum eMasterData
             <Description("Netze")> Netze = 0
+            <Description("Artnamen")> Artnamen = 1
+            <Description("Artenbaum")> Artenbaum = 2
+            <Description("Biotope")> Biotope = 3
+            <Description("SQL-Funktionen")> SQLFunctions = 4
         End Enum
 
         ''' <summary>The text of an enum value's Description attribute, else its name.</summary>

@@ -14,6 +14,7 @@ Namespace NORNERIO.Standard.BaseClasses.Enums
     ''' <summary>The federal states, numbered as in the Bundesland menu.</summary>
     Public Enum eBundeslaender
         <Description("Baden-Württemberg")> Baden_Wuerttemberg = 20001
+        Baden_Württemberg = Baden_Wuerttemberg
         <Description("Bayern")> Bayern = 20002
         <Description("Brandenburg")> Brandenburg = 20003
         <Description("Bremen")> Bremen = 20004

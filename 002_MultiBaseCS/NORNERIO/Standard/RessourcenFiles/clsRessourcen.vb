@@ -149,6 +149,41 @@ Namespace NORNERIO.Standard.RessourcenFiles
         world_pin
         world_polygon
         xml_document_16x16
+        Auswertung
+        Brief
+        Browser
+        Edit
+        Einstellungen
+        Export
+        Extension
+        Eyefind
+        Fehler
+        Filter2
+        Fisch
+        Fledermaus
+        Folder
+        Globus
+        Gruppenansicht
+        Import
+        Karte
+        Label
+        Left
+        Liste
+        Package
+        Region
+        Shape
+        Shortcut_Bar
+        Stammdaten
+        Tool
+        WebTileWorld
+        en_Geo
+        imgBC_Document_Filter_Icon
+        imgFilter
+        imgFilterArea
+        imgFilterDelete
+        imgReportFilterData
+        imgReportFilterDataReset
+        weltweit
     End Enum
 
     Public Enum eIcons32
@@ -227,16 +262,38 @@ Namespace NORNERIO.Standard.RessourcenFiles
         user_comment
         user_man_Accessories
         xml_document_32x32
+        Flaeche
+        Shortcut_Bar
+        imgCSFilter
+        imgFilter
+        imgFilterAssistent
+        imgFilterReset
+        imgFilterResetReportFilterData
+        imgFilterShowReportFilterData
+        weltweit
+    End Enum
+
+    ''' <summary>Colours of the observation points on maps.</summary>
+    Public Enum eFundpunkte
+        IconRot = 0
+        IconSchwarz = 1
+        IconGelb = 2
+        IconGrau = 3
+        IconViolett = 4
+        IconGruen = 5
+        IconBlau = 6
+        IconGelbgruen = 7
+        IconNatur = 8
+        IconHellgruen = 9
+        IconPistazin = 10
+        kreisSchwarz = 11
+        kreisWeiss = 12
     End Enum
 
     ''' <summary>
     ''' The program's icons. The image files are not part of the sources; each icon is a blank
     ''' placeholder of its size.
     ''' </summary>
-    ''' <summary>Colours of the observation points on maps.</summary>
-    Public Enum eFundpunkte
-        Rot = 0
-    End Enum
 
     Public Class clsRessourcen
         Public Function GetImage(icon As eIcons16) As Image
