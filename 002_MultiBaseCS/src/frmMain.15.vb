@@ -632,7 +632,7 @@ Partial Public Class frmMain
 
         Using frm As New frmAssiQueryDatumsbereich(Application)
 
-            If frm.ShowDialog(Me) Then
+            If frm.ShowDialog(Me) = DialogResult.OK Then
                 _Liste.SetFilter(frm.FilterModus, frm.FilterText, "", "", False)
             End If
 

@@ -64,7 +64,7 @@ Partial Public Class frmMain
         Try
             ' The import record is stored first so its GUID_Import exists to tag every site and
             ' assessment created below.
-            Dim ImportBW As New clsImport(_App)
+            Dim ImportBW As New NORNERIO.MultiBaseCS.Interfaces.clsImport(_App)
             With ImportBW
                 .FileName = Database_File
                 .ID_Importtyp = clsEnums.eImportTypes.FFHBw

@@ -90,4 +90,37 @@ Partial Public Class frmMain
 
     End Sub
 
+    ''' <summary>Finds the buttons of the Krypton ribbon by their command (KeyDownExt).</summary>
+    Private ReadOnly _KryptonRibbonTools As New NORNERIO.Standard.KryptonEx.clsRibbon
+
+    ''' <summary>Ticks the entry of the map type in use (0 = file based maps) when the map menu opens.</summary>
+    Private Sub Handler_ContextMenu_MapType_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs)
+
+        Dim MapType As Integer = Optionen.MapViewSettings.MapType
+        If MapType = 0 Then MapType = clsEnums.eMenuConstants.Map_FileBased
+
+        For Each Item As ToolStripMenuItem In DirectCast(sender, ContextMenuStrip).Items.OfType(Of ToolStripMenuItem)()
+            Select Case CInt(Item.Tag)
+                Case clsEnums.eMenuConstants.Map_FileBased, clsEnums.eMenuConstants.Map_WebTileServer_EPSG3857, clsEnums.eMenuConstants.Map_WMS_MapServer
+                    Item.Checked = CInt(Item.Tag) = MapType
+            End Select
+        Next
+
+    End Sub
+
+    ''' <summary>The module title of the add-ins: the module, the add-in type shown and Zusatz.</summary>
+    Private Sub ModulBeschriftungZusatzmodule(Zusatz As String)
+
+        If _Zusatzmodule Is Nothing Then Exit Sub
+        HeaderText = NavBarControlEx.Get_ModulName(ShortcutBar.eModule.Erweiterungen) & ": " & clsEnums.GetEnumDescription(_Zusatzmodule.AddInType) & Zusatz
+
+    End Sub
+
+    ''' <summary>A new observation of the category (1 to 7, or 0) in the input module.</summary>
+    Private Sub Eingabe_New(ID_Kategorie As Integer, ID_Gruppe As Integer, ID_SpezielleGruppe As Integer) Handles NavBarControlEx.EingabeAddNew
+
+        If Select_Modul(ShortcutBar.eModule.Eingabe) Then _Eingabe?.AddNew(ID_Kategorie, ID_Gruppe, ID_SpezielleGruppe)
+
+    End Sub
+
 End Class

@@ -150,6 +150,24 @@ Namespace DevEx
       If nPage IsNot Nothing Then nPage.Visible = False
     End Sub
 
+    ''' <summary>The map's layer list, shown for the module's layer choice (Karte or WebTileKarte).</summary>
+    Public Sub SetMapLayers(ByVal Modul As ShortcutBar.eModule, ByVal Layers As UserControls.MapLayers)
+      If Layers IsNot Nothing Then Layers.Application = _App
+      Select Case Modul
+        Case ShortcutBar.eModule.Karte : _MapLayersKarte = Layers
+        Case ShortcutBar.eModule.WebTileKarte : _MapLayersWebTileKarte = Layers
+      End Select
+    End Sub
+
+    ''' <summary>Starts a new entry as the nav bar's new-entry links do: in a group, or in the input with the category Index (1 to 7).</summary>
+    Public Sub DoEingabeAddNew(ByVal Index As Integer, ByVal Modul As ShortcutBar.eModule)
+      If Modul = ShortcutBar.eModule.Gruppen Then
+        RaiseEvent GruppeAddNew()
+      Else
+        RaiseEvent EingabeAddNew(Index, 0, 0)
+      End If
+    End Sub
+
     Public ReadOnly Property LastShortcut() As ShortcutBar.eModule
       Get
         Return _LastShortcut

@@ -28,6 +28,8 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         Public ReadOnly Property User As New clsUser
         Public ReadOnly Property UserRights As New clsUserRights
         Public ReadOnly Property Optionen As New clsOptionen
+        ''' <summary>Forms that are made once and used again.</summary>
+        Public ReadOnly Property Objects As New clsApplication_Objects
         ''' <summary>Application and text logs of this run, newest last.</summary>
         Public ReadOnly Property Logs As New List(Of String)
         Public Property AppWindowExtraText As String = "MultiBaseCS"
@@ -148,6 +150,24 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             End Using
         End Sub
 
+        Public Sub ShowMsgBox_Info(Message As String)
+            MessageBox.Show(System.MainWindow, Message, Version.AppTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
+        End Sub
+
+        ''' <summary>
+        ''' Asks for a file to write; the folder of the last choice is kept under the form's name and Key.
+        ''' Returns the file, or "" where the user cancels.
+        ''' </summary>
+        Public Function ShowSaveFileDialog(Title As String, FormName As String, Key As String, Filter As String, FilterIndex As Integer,
+                                           DefaultExt As String, FileName As String) As String
+            Using dlg As New SaveFileDialog With {.Title = Title, .Filter = Filter, .FilterIndex = FilterIndex, .DefaultExt = DefaultExt, .FileName = FileName,
+                                                  .InitialDirectory = NetObjects.Registry.Get34uFormSetting(Version.AppTitle, FormName, Key, "")}
+                If dlg.ShowDialog(System.MainWindow) <> DialogResult.OK Then Return ""
+                NetObjects.Registry.Save34uFormSetting(Version.AppTitle, FormName, Key, IO.Path.GetDirectoryName(dlg.FileName))
+                Return dlg.FileName
+            End Using
+        End Function
+
         Public Sub ShowMsgBox_Error(Message As String)
             MessageBox.Show(System.MainWindow, Message, Version.AppTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Sub
@@ -161,6 +181,22 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         ''' <summary>The WebTile maps keep no context menus in this program.</summary>
         Public Sub UpdateWebTileMapsContextMenus()
         End Sub
+    End Class
+
+    Public Class clsApplication_Objects
+        Public Enum eObjects
+            frmSearchArt = 1
+        End Enum
+        Private ReadOnly _Objects As New Dictionary(Of eObjects, Object)
+        Public Function Exists(Item As eObjects) As Boolean
+            Return _Objects.ContainsKey(Item)
+        End Function
+        Public Sub AddObject(Item As eObjects, Value As Object)
+            _Objects(Item) = Value
+        End Sub
+        Public Function GetObject(Item As eObjects) As Object
+            Return _Objects(Item)
+        End Function
     End Class
 
     Public Class clsNetObjects
@@ -207,6 +243,13 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         Public ReadOnly Property INIFile As String
             Get
                 Return IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "MultiBaseCS", "MultiBaseCS.ini")
+            End Get
+        End Property
+
+        ''' <summary>The BirdBase letter settings, beside the settings file.</summary>
+        Public ReadOnly Property INIFile_BirdBase_Brief_Filename As String
+            Get
+                Return IO.Path.Combine(IO.Path.GetDirectoryName(INIFile), "BirdBase_Brief.ini")
             End Get
         End Property
 

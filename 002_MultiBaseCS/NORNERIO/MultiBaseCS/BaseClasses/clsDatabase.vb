@@ -46,6 +46,13 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             End Get
         End Property
 
+        ''' <summary>The longest condition text a query may carry here.</summary>
+        Public ReadOnly Property MaxQueryLength As Integer = 1000000
+
+        Public Function DLookup(Field As String, Table As String, Where As String) As Object
+            Return New NORNERIO.Standard.Components.clsAccess().DLookup(OLEDBConnection, Field, Table, Where, Nothing, OLEDBTransaction, True)
+        End Function
+
         Public Function GetDataset(SQL As String) As DataSet
             Return New NORNERIO.Standard.Components.clsAccess With {.Connection = OLEDBConnection}.gDS(SQL)
         End Function

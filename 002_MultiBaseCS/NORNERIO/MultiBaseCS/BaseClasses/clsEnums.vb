@@ -303,6 +303,11 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             <Description("Art, Name (W)")> NachArt_Name_W = 5
             <Description("Deutscher Name (V)")> NachDeutschenName_V = 6
             <Description("Deutscher Name (W)")> NachDeutschenName_W = 7
+            wissenschaftlicherName = NachArt
+            DeutscherName = NachDeutschenName_V
+            <Description("Art mit Autor")> wissenschaftlicherName_Autor = 8
+            <Description("Art mit Untergattung")> wissenschaftlicherName_Subgenus = 9
+            <Description("Art mit Untergattung und Autor")> wissenschaftlicherName_Subgenus_Autor = 10
         End Enum
 
         Public Enum eKategorie
@@ -406,6 +411,31 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Quality = 3
             Count = 4
             Kartierkarte = 5
+        End Enum
+
+        ''' <summary>Colours of the pie charts on maps.</summary>
+        Public Enum eTortendiagrammColor
+            schwarz = 0
+            multiBase = 1
+        End Enum
+
+        Public Enum eReferenzArtEditMode
+            Artenkombis = 1
+        End Enum
+
+        ''' <summary>The kind of value an FFH assessment criterion takes.</summary>
+        Public Enum eFFHDataType
+            [Double] = 1
+            Percent = 2
+            Temp = 3
+            [Long] = 4
+            Length = 5
+            Area = 6
+            [Date] = 7
+            RangeDouble = 8
+            Text = 9
+            DateBool = 10
+            IntegerList = 11
         End Enum
 
         Public Enum eDetailColumns

@@ -1,4 +1,5 @@
 Imports System.Data
+Imports System.Data.Common
 Imports NORNERIO.MultiBaseCS.Tables
 
 Namespace NORNERIO.MultiBaseCS.BaseClasses
@@ -33,6 +34,56 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
     ''' observation and place issues; until then these functions say that they cannot run.
     ''' </summary>
     Public Class clsFunctions
+        ''' <summary>Where an observation opens: its add-in, its group or the input.</summary>
+        Public Structure udtModulData
+            Public GUID_Daten As String
+            Public ID_AddIn As Integer
+            Public GUID_Group As String
+        End Structure
+
+        Public Function GetModulData(App As clsApplication, GUID_Daten As String) As udtModulData
+            Dim Data As New udtModulData With {.GUID_Daten = GUID_Daten, .GUID_Group = ""}
+            Using cmd As DbCommand = App.Database.OLEDBConnection.CreateCommand()
+                cmd.CommandText = "SELECT ID_AddIn, GUID_Group FROM tblDaten WHERE GUID_Daten = @GUID_Daten"
+                Dim param As DbParameter = cmd.CreateParameter()
+                param.ParameterName = "@GUID_Daten"
+                param.Value = GUID_Daten
+                cmd.Parameters.Add(param)
+                Using reader As DbDataReader = cmd.ExecuteReader()
+                    If reader.Read() Then
+                        Data.ID_AddIn = CInt(Standard.Components.NZ(reader("ID_AddIn"), 0))
+                        Data.GUID_Group = Standard.Components.NZ(reader("GUID_Group"), "").ToString()
+                    End If
+                End Using
+            End Using
+            Return Data
+        End Function
+
+        ''' <summary>Widens a combo box's list to its longest entry.</summary>
+        Public Shared Sub AdjustWidthComboBox(Combo As Object)
+            Dim box As ComboBox = If(TryCast(Combo, ComboBox), TryCast(Combo?.ComboBox, ComboBox))
+            If box Is Nothing Then Exit Sub
+            Dim width As Integer = box.Width
+            For Each item As Object In box.Items
+                width = Math.Max(width, TextRenderer.MeasureText(box.GetItemText(item), box.Font).Width + SystemInformation.VerticalScrollBarWidth)
+            Next
+            box.DropDownWidth = width
+        End Sub
+
+        ''' <summary>The FFH habitat assessment items (tables and content come with the FFH monitoring).</summary>
+        Public Function GetIDKBSLRT(Gruppe As clsEnums.eKBSLRTGruppe) As Integer
+            Return 0
+        End Function
+
+        Public Function GetFFHLRTArten(App As clsApplication, ID_LRT As Integer, ID_LRTArtenliste As Integer, Jahr As Integer,
+                                       Bundesland As NORNERIO.Standard.BaseClasses.Enums.eBundeslaender, Region As clsEnums.eBioGeogrRegion, Filter As String) As DataTable
+            Return New DataTable
+        End Function
+
+        Public Sub CheckFFHLRTBewertungen(App As clsApplication, ID_LRT As Integer, GUID_Ort As String, Jahr As Integer,
+                                          Bundesland As NORNERIO.Standard.BaseClasses.Enums.eBundeslaender, IsSilent As Boolean)
+        End Sub
+
         Private Shared Function NotYet() As Exception
             Return New NotSupportedException("Die Beobachtungsdaten stehen in dieser Version noch nicht zur Verfügung.")
         End Function

@@ -13,6 +13,10 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Public Property IsOpenDataBaseWithWriteProtection As Boolean
             ''' <summary>Records per background job of an export.</summary>
             Public Property WorkerItem_SplitterRows As Integer = 50000
+            Public Property ArtDisplayModus As clsEnums.eArtDisplayModus = clsEnums.eArtDisplayModus.NachArt
+            ''' <summary>The biotope list in use and its version; blank where none is chosen.</summary>
+            Public Property Biotopliste_Name As String = ""
+            Public Property Biotopliste_Version As String = ""
         End Class
 
         ''' <summary>What the database administrator switches off.</summary>
@@ -38,6 +42,12 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Public Property IsExcludeAddInData As Boolean
             Public Property VisualTheme As ComponentFactory.Krypton.Toolkit.PaletteModeManager = ComponentFactory.Krypton.Toolkit.PaletteModeManager.Office2010Blue
             Public Property DevExSkinStyle As New DevExpress.LookAndFeel.SkinStyle("Office 2019 Colorful")
+            ''' <summary>The coordinate system in which coordinates are shown; kept for the next start by Store.</summary>
+            Public Property EPSG As Integer = CInt(New NORNERIO.Standard.BaseClasses.clsRegistry().Get34uAppSetting("MultiBaseCS", "Settings", "EPSG", "4326"))
+
+            Public Sub Store()
+                Call New NORNERIO.Standard.BaseClasses.clsRegistry().Save34uAppSetting("MultiBaseCS", "Settings", "EPSG", CStr(EPSG))
+            End Sub
         End Class
 
         Public Class clsAppSettings
@@ -46,6 +56,23 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
 
         Public Class clsMapViewSettings
             Public Property MapType As Integer
+            ''' <summary>Whether a map takes the name of its layer as its caption.</summary>
+            Public Property IsAutoMapCaption As Boolean = True
+            Public Property MapDiagramColor As NORNERIO.Standard.RessourcenFiles.eFundpunkte = NORNERIO.Standard.RessourcenFiles.eFundpunkte.kreisSchwarz
+            ''' <summary>The periods of a period map: up to Jahr_1, to Jahr_2, to Jahr_3 and later; each with its colour and point size (0 = no year).</summary>
+            Public Property Zeitraum_Jahr_1 As Integer = 1990
+            Public Property Zeitraum_Jahr_2 As Integer = 2000
+            Public Property Zeitraum_Jahr_3 As Integer = 2010
+            Public Property Zeitraum_Color_0 As NORNERIO.Standard.RessourcenFiles.eFundpunkte = NORNERIO.Standard.RessourcenFiles.eFundpunkte.IconGrau
+            Public Property Zeitraum_Color_1 As NORNERIO.Standard.RessourcenFiles.eFundpunkte = NORNERIO.Standard.RessourcenFiles.eFundpunkte.IconGelb
+            Public Property Zeitraum_Color_2 As NORNERIO.Standard.RessourcenFiles.eFundpunkte = NORNERIO.Standard.RessourcenFiles.eFundpunkte.IconGruen
+            Public Property Zeitraum_Color_3 As NORNERIO.Standard.RessourcenFiles.eFundpunkte = NORNERIO.Standard.RessourcenFiles.eFundpunkte.IconBlau
+            Public Property Zeitraum_Color_4 As NORNERIO.Standard.RessourcenFiles.eFundpunkte = NORNERIO.Standard.RessourcenFiles.eFundpunkte.IconRot
+            Public Property Zeitraum_PointSize_0 As Integer = 8
+            Public Property Zeitraum_PointSize_1 As Integer = 8
+            Public Property Zeitraum_PointSize_2 As Integer = 8
+            Public Property Zeitraum_PointSize_3 As Integer = 8
+            Public Property Zeitraum_PointSize_4 As Integer = 8
         End Class
 
         ''' <summary>Which modules the nav bar shows.</summary>

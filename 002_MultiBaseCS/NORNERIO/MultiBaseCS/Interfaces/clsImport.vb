@@ -10,6 +10,32 @@ Namespace NORNERIO.MultiBaseCS.Interfaces
         Public Event CloseWaitBar()
         Public Property Application As clsApplication
         Public Property Type As BaseClasses.clsEnums.eImportTypes
+        ''' <summary>The import's record in tblImporte: its key, type, date and whether it was taken over.</summary>
+        Public Property GUID_Import As String = Guid.NewGuid().ToString()
+        Public Property ID_Importtyp As Integer
+        Public Property DateImport As Date
+        Public Property Flag_Commit As Boolean
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(Application As clsApplication)
+            Me.Application = Application
+        End Sub
+
+        Public Sub Store()
+            Using cmd As Data.Common.DbCommand = Application.Database.OLEDBConnection.CreateCommand()
+                cmd.CommandText = "INSERT INTO tblImporte (GUID_Import, FileName, ID_Importtyp, DateImport, Flag_Commit) VALUES (@GUID_Import, @FileName, @ID_Importtyp, @DateImport, @Flag_Commit)"
+                For Each p In {({"@GUID_Import", CObj(GUID_Import)}), ({"@FileName", CObj(FileName)}), ({"@ID_Importtyp", CObj(ID_Importtyp)}),
+                               ({"@DateImport", CObj(DateImport)}), ({"@Flag_Commit", CObj(Flag_Commit)})}
+                    Dim param As Data.Common.DbParameter = cmd.CreateParameter()
+                    param.ParameterName = CStr(p(0))
+                    param.Value = p(1)
+                    cmd.Parameters.Add(param)
+                Next
+                cmd.ExecuteNonQuery()
+            End Using
+        End Sub
         Public Property FileName As String = ""
         Public Property ShowImportErrors As Boolean
         Public Property ShowImportStat As Boolean

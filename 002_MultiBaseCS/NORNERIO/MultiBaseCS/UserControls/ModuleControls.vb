@@ -59,7 +59,15 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Return FilterItems.Select(Function(i) i.GUID_Daten).ToList()
             End Get
         End Property
-        Public Sub SetFilter(Modus As clsBeobachtungenList.eFilterModus, FilterText As String, Optional NoMessage As Boolean = False)
+        Public Property IsShowSQLFilter As Boolean
+        Public Property NumRecordsAll As Integer
+        ''' <summary>The value of a column in the selected row (Nothing where no row is selected).</summary>
+        Public ReadOnly Property SelectedValues(Column As String) As Object
+            Get
+                Return Nothing
+            End Get
+        End Property
+        Public Sub SetFilter(Modus As clsBeobachtungenList.eFilterModus, FilterText As String, Optional Description As String = "", Optional BackCommand As String = "", Optional NoMessage As Boolean = False)
             Me.FilterText = FilterText
         End Sub
         Public Sub RefreshDesign()
@@ -72,6 +80,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("Erweiterungen")
         End Sub
+        Public Property AddInType As clsEnums.eAddInType
+        Public Property GUID_Aufnahme As String = ""
+        Public Property GUID_Ort As String = ""
         Public Sub RefreshEnabled()
         End Sub
         Public Sub Navigate(Navigation As clsEnums.eNavigation)
@@ -99,6 +110,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Enum eDisplayType
             Manipulate_Values = 0
             HistorieReferenzliste = 1
+            Referenz = 2
+            Flora = 3
         End Enum
         Public Property MustCheckDataBaseStructure As Boolean
         Public Property DisplayType As eDisplayType
@@ -112,6 +125,13 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             MyBase.New("Referenzlistenpflege")
             Me.Application = Application
             ReferenzEditor = New clsReferenzEditor(Application)
+        End Sub
+        Public Property EditMode As Integer
+        Public Property ID_ArtenDetailGruppe As Integer
+        ''' <summary>Shows a reference list: its table, biotope and user reference list (0 = unchanged).</summary>
+        Public Sub SetList(Optional Table As Object = Nothing, Optional ID_UF As Integer = 0, Optional ID_Biotop As Integer = 0)
+            If ID_UF <> 0 Then Me.ID_UF = ID_UF
+            If ID_Biotop <> 0 Then Me.ID_Biotop = ID_Biotop
         End Sub
         Public Sub SearchArt(Kategorie As clsEnums.eKategorie)
             Me.Kategorie = Kategorie
@@ -142,6 +162,19 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             MyBase.New("Kartenexport")
             Me.Application = Application
         End Sub
+        Public Property Caption_Text As String = ""
+        Public ReadOnly Property Beobachtungen As New List(Of clsBeobachtungData)
+        Public Sub ClearData()
+            Beobachtungen.Clear()
+        End Sub
+        ''' <summary>Takes the observations for the map; Count is how many there are.</summary>
+        Public Function Add_Beobachtungen(Items As List(Of clsBeobachtungData), ByRef Count As Integer) As Boolean
+            If Items IsNot Nothing Then Beobachtungen.AddRange(Items)
+            Count = Beobachtungen.Count
+            Return True
+        End Function
+        Public Sub CreateMap(Reload As Boolean)
+        End Sub
     End Class
 
     Public Class ctlEtiketten
@@ -149,18 +182,111 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("Etikettendruck")
         End Sub
+        ''' <summary>The observations chosen for labels.</summary>
+        Public ReadOnly Property GUIDs_Daten As New List(Of String)
+        Public Sub Add_GUID_Daten(GUID_Daten As String)
+            If Not GUIDs_Daten.Contains(GUID_Daten) Then GUIDs_Daten.Add(GUID_Daten)
+        End Sub
         Public Sub InitControl()
         End Sub
         Public Sub RefreshGrid()
         End Sub
     End Class
 
-    Public Class GMapMap
+    ''' <summary>A map module: its layers of observations, each with its drawing properties.</summary>
+    Public MustInherit Class ctlMapModul
         Inherits ctlModul
+        Protected ReadOnly _Layers As New Dictionary(Of String, List(Of clsBeobachtungData))
+        Private ReadOnly _LayerProperties As New Dictionary(Of String, clsLayerProperties)
+        Public Property MapLayers As New Global.NORNERIO.MultiBaseCS.UserControls.MapLayers
+        Protected Sub New(ModulName As String)
+            MyBase.New(ModulName)
+        End Sub
+        Public ReadOnly Property LayerCount As Integer
+            Get
+                Return _Layers.Count
+            End Get
+        End Property
+        Public Function ExistLayer(LayerKey As String) As Boolean
+            Return _Layers.ContainsKey(LayerKey)
+        End Function
+        Public ReadOnly Property LayerProperties(LayerKey As String) As clsLayerProperties
+            Get
+                If Not _LayerProperties.ContainsKey(LayerKey) Then _LayerProperties(LayerKey) = New clsLayerProperties
+                Return _LayerProperties(LayerKey)
+            End Get
+        End Property
+        ''' <summary>Adds the observations to the layer; Count is how many the layer holds.</summary>
+        Public Function Add_Beobachtungen(LayerKey As String, Items As List(Of clsBeobachtungData), ByRef Count As Integer) As Boolean
+            If Not _Layers.ContainsKey(LayerKey) Then _Layers(LayerKey) = New List(Of clsBeobachtungData)
+            If Items IsNot Nothing Then _Layers(LayerKey).AddRange(Items)
+            Count = _Layers(LayerKey).Count
+            Return True
+        End Function
+        Public Sub Clear_Layer(LayerKey As String)
+            _Layers.Remove(LayerKey)
+            _LayerProperties.Remove(LayerKey)
+        End Sub
+    End Class
+
+    ''' <summary>How a layer is drawn.</summary>
+    Public Class clsLayerProperties
+        Public Property Bezeichnung As String = ""
+        Public Property Caption As String = ""
+        Public Property Icon_Farbe As NORNERIO.Standard.RessourcenFiles.eFundpunkte
+        Public Property IconSize As Integer = 10
+        ''' <summary>Whether the points are drawn with a colour gradient.</summary>
+        Public Property Icon_Verlauf As Boolean
+        Public Property Diagramm_Farbe As clsEnums.eTortendiagrammColor
+        Public Property IconFundpunkt As NORNERIO.Standard.RessourcenFiles.eFundpunkte
+            Get
+                Return Icon_Farbe
+            End Get
+            Set(value As NORNERIO.Standard.RessourcenFiles.eFundpunkte)
+                Icon_Farbe = value
+            End Set
+        End Property
+        Public Property IconVerlauf As Boolean
+            Get
+                Return Icon_Verlauf
+            End Get
+            Set(value As Boolean)
+                Icon_Verlauf = value
+            End Set
+        End Property
+        Public ReadOnly Property ZeitraumList As New Dictionary(Of Integer, Integer)
+        Public Property Zeitraum_0_Icon As NORNERIO.Standard.RessourcenFiles.eFundpunkte
+        Public Property Zeitraum_1_Icon As NORNERIO.Standard.RessourcenFiles.eFundpunkte
+        Public Property Zeitraum_2_Icon As NORNERIO.Standard.RessourcenFiles.eFundpunkte
+        Public Property Zeitraum_3_Icon As NORNERIO.Standard.RessourcenFiles.eFundpunkte
+        Public Property Zeitraum_4_Icon As NORNERIO.Standard.RessourcenFiles.eFundpunkte
+        Public Property Zeitraum_0_Icon_Groesse As Integer
+        Public Property Zeitraum_1_Icon_Groesse As Integer
+        Public Property Zeitraum_2_Icon_Groesse As Integer
+        Public Property Zeitraum_3_Icon_Groesse As Integer
+        Public Property Zeitraum_4_Icon_Groesse As Integer
+    End Class
+
+    Public Class GMapMap
+        Inherits ctlMapModul
         Public Property ToolBarVisible As Boolean
         Public Property IdentifyLayerKey As String = ""
         Public Sub New()
             MyBase.New("WebTile-Karte")
+        End Sub
+        ''' <summary>The tile provider chosen; tiles cannot be fetched here, the points are drawn on a blank map.</summary>
+        Public Property MapProvider As GMap.NET.MapProviders.GMapProvider
+        Public Sub SetMapProvider(Provider As GMap.NET.MapProviders.GMapProvider)
+            MapProvider = Provider
+        End Sub
+        Public Sub ClearOverlay(LayerKey As String)
+            Clear_Layer(LayerKey)
+        End Sub
+        Public Sub ZoomToGeometries()
+        End Sub
+        Public Sub Add_Orte(ItemsKey As String, Caption As String)
+        End Sub
+        Public Sub Add_GeographicItems(IDs As Object)
         End Sub
         Public Sub ZoomToLayer(LayerKey As String)
         End Sub
@@ -186,6 +312,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub Navigate(Navigation As clsEnums.eNavigation, IsExcludeAddInData As Boolean)
         End Sub
         Public Sub ReloadData(Reload As Boolean)
+        End Sub
+        ''' <summary>Starts a new observation of the category, group and special group.</summary>
+        Public Sub AddNew(ID_Kategorie As Integer, ID_Gruppe As Integer, ID_SpezielleGruppe As Integer)
         End Sub
         Public Sub Daten_Details_RefreshButtons()
         End Sub
@@ -214,6 +343,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("Gruppenansicht")
         End Sub
+        Public Property GUID_Group As String = ""
         Public Sub Set_Fundpunkt(X As Double, Y As Double, Toleranz As clsEnums.eToleranz, Genauigkeit As Integer)
         End Sub
         Public Sub RefreshDesign()
@@ -225,7 +355,11 @@ Namespace NORNERIO.MultiBaseCS.UserControls
     End Class
 
     Public Class OverViewMap
-        Inherits ctlModul
+        Inherits ctlMapModul
+        Public Property Caption_Text As String = ""
+        Public Property FileName As String = ""
+        Public Property Genauigkeit As clsEnums.eToleranz_Fundpunktkarte
+        Public Property MapType As clsEnums.eMapType
         Public Property IsShowContextMenu As Boolean
         Public Property AllowUserMaps As Boolean
         Public Property AllowUserSelectBox As Boolean
@@ -250,6 +384,12 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Property Ringnummer As String = ""
         Public Sub RefreshForm(Reload As Boolean)
         End Sub
+        Public Sub Beringung_Add()
+        End Sub
+        Public Sub Wiederfund_Add(Ringnummer As String, X As Double, Y As Double)
+        End Sub
+        Public Sub Navigate(Navigation As clsEnums.eNavigation)
+        End Sub
     End Class
 
     Public Class ctlBirdBase
@@ -258,6 +398,12 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Property NumSelected As Integer
         Public Sub New()
             MyBase.New("BirdBase")
+        End Sub
+        Public Sub LoadBeobachtung(GUID_Daten As String, ID_Daten As Integer)
+        End Sub
+        Public Sub Beringung_Create(IsNewForm As Boolean)
+        End Sub
+        Public Sub Wiederfund_Create(IsNewForm As Boolean, X As Double, Y As Double)
         End Sub
         ''' <summary>Finds an entry by its text; the entries come with the BirdBase issue, so none is found yet.</summary>
         Public Function SearchItem(Text As String) As Boolean
@@ -300,6 +446,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("Monitoring Wolf")
         End Sub
+        Public Sub LoadData(GUID_Daten As String)
+        End Sub
         Public Sub Navigate(Navigation As clsEnums.eNavigation, AddIn As clsEnums.eAddInType)
         End Sub
         Public Sub RefreshData(Reload As Boolean)
@@ -311,6 +459,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Property IsWriteProtected As Boolean
         Public Sub New()
             MyBase.New("Fischkataster")
+        End Sub
+        Public Sub LoadBeobachtung(GUID_Daten As String)
         End Sub
         Public Sub Navigate(Navigation As clsEnums.eNavigation)
         End Sub
@@ -343,6 +493,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("Orte und Gebiete")
         End Sub
+        Public Property GUID_SelectedOrt As String = ""
         Public Sub RefreshList()
         End Sub
         Public Sub RefreshTreeList()
@@ -366,6 +517,11 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("Bilder und Dokumente")
         End Sub
+        Public Property WhereClause As String = ""
+        Public Sub SetFilter(WhereClause As String, Caption As String)
+            Me.WhereClause = WhereClause
+            WhereClauseCaption = Caption
+        End Sub
     End Class
 
     Public Class ctlMasterData
@@ -375,9 +531,20 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub New()
             MyBase.New("Stammdaten")
         End Sub
+        Public ReadOnly Property Data As New clsMasterDataInfo
         Public Property MaxListCount As Integer
         Public Sub RefreshGrid(Reload As Boolean, KeepPosition As Boolean)
         End Sub
+    End Class
+
+    ''' <summary>The master data list shown.</summary>
+    Public Class clsMasterDataInfo
+        Public Property MasterData As clsEnums.eMasterData
+        Public ReadOnly Property MasterDataNameEx As String
+            Get
+                Return clsEnums.GetEnumDescription(MasterData)
+            End Get
+        End Property
     End Class
 
     ''' <summary>The layers of a map, for the nav bar.</summary>
@@ -456,14 +623,104 @@ Namespace NORNERIO.MultiBaseCS.UserControls
     ''' <summary>A progress bar inside the window.</summary>
     Public Class ctlProgress
         Inherits UserControl
+        Private ReadOnly _Bar As New ProgressBar With {.Dock = DockStyle.Top}
+        Private ReadOnly _Master As New ProgressBar With {.Dock = DockStyle.Top, .Visible = False}
+        Private ReadOnly _Info As New Label With {.Dock = DockStyle.Top, .AutoSize = False, .Height = 40}
+        Public Property IsWithLogs As Boolean
+        Public Property IsShowStatusImage As Boolean
+        Public Property AllowCancel As Boolean
+        Public Property Increment As Integer = 1
+        Public Property IncrementMaster As Integer = 1
+        Public Sub New()
+            Controls.AddRange({_Bar, _Master, _Info})
+        End Sub
         Public Property Value As Integer
+            Get
+                Return _Bar.Value
+            End Get
+            Set(value As Integer)
+                _Bar.Value = Math.Max(_Bar.Minimum, Math.Min(_Bar.Maximum, value))
+            End Set
+        End Property
         Public Property ValueMaster As Integer
+            Get
+                Return _Master.Value
+            End Get
+            Set(value As Integer)
+                _Master.Value = Math.Max(_Master.Minimum, Math.Min(_Master.Maximum, value))
+            End Set
+        End Property
+        Public Property MinValue As Integer
+            Get
+                Return _Bar.Minimum
+            End Get
+            Set(value As Integer)
+                _Bar.Minimum = value
+            End Set
+        End Property
+        Public Property MaxValue As Integer
+            Get
+                Return _Bar.Maximum
+            End Get
+            Set(value As Integer)
+                _Bar.Maximum = value
+            End Set
+        End Property
+        Public Property MinValueMaster As Integer
+            Get
+                Return _Master.Minimum
+            End Get
+            Set(value As Integer)
+                _Master.Minimum = value
+            End Set
+        End Property
+        Public Property MaxValueMaster As Integer
+            Get
+                Return _Master.Maximum
+            End Get
+            Set(value As Integer)
+                _Master.Maximum = value
+            End Set
+        End Property
+        ''' <summary>A second bar above, for the steps of the whole job.</summary>
+        Public Property IsWithMaster As Boolean
+            Get
+                Return _Master.Visible
+            End Get
+            Set(value As Boolean)
+                _Master.Visible = value
+            End Set
+        End Property
+        Public Property IsShowMarquee As Boolean
+            Get
+                Return _Bar.Style = ProgressBarStyle.Marquee
+            End Get
+            Set(value As Boolean)
+                _Bar.Style = If(value, ProgressBarStyle.Marquee, ProgressBarStyle.Blocks)
+            End Set
+        End Property
+        Public Property InfoText As String
+            Get
+                Return _Info.Text
+            End Get
+            Set(value As String)
+                _Info.Text = value
+            End Set
+        End Property
     End Class
 End Namespace
 
 Namespace NORNERIO.MultiBaseCS.Interfaces
     ''' <summary>Hands out data to others (content comes with the export issues).</summary>
     Public Class clsHerausgabe
+        Public Property Application As BaseClasses.clsApplication
+        Public Sub New(Application As BaseClasses.clsApplication)
+            Me.Application = Application
+        End Sub
+        ''' <summary>Runs the hand-out; True where it ran to its end.</summary>
+        Public Function Start() As Boolean
+            Return False
+        End Function
     End Class
 End Namespace
 
@@ -477,6 +734,14 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
     Public Class clsBeobachtungenList
         Public Enum eFilterModus
             mFilterText = 0
+            ADOFilter = 1
+            Query = 2
+            ArtenSQL = 3
+            ArtSQLChilds = 4
+            BeobachtungenImport = 5
+            BeobachtungenRingnummern = 6
+            KorrekturElementeNachImport = 7
+            KorrekturInformationenNachImport = 8
         End Enum
     End Class
 End Namespace

@@ -41,9 +41,17 @@ Namespace NORNERIO.Standard.BaseClasses
             SaveSetting(eRegistryType.HKEY_CURRENT_USER, AppKey(AppTitle, Section), Key, Value)
         End Sub
 
+        Public Function Get34uAppSetting(AppTitle As String, Section As String, Key As String, DefaultValue As String) As String
+            Return GetSetting(eRegistryType.HKEY_CURRENT_USER, AppKey(AppTitle, Section), Key, DefaultValue)
+        End Function
+
         ''' <summary>A setting of a form or control, kept under its name below "Forms".</summary>
         Public Function Get34uFormSetting(AppTitle As String, FormName As String, Key As String, DefaultValue As String) As String
             Return GetSetting(eRegistryType.HKEY_CURRENT_USER, AppKey(AppTitle, "Forms\" & FormName), Key, DefaultValue)
         End Function
+
+        Public Sub Save34uFormSetting(AppTitle As String, FormName As String, Key As String, Value As String)
+            SaveSetting(eRegistryType.HKEY_CURRENT_USER, AppKey(AppTitle, "Forms\" & FormName), Key, Value)
+        End Sub
     End Class
 End Namespace

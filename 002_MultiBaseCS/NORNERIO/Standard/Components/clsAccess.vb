@@ -19,6 +19,54 @@ Namespace NORNERIO.Standard.Components
             Return ds
         End Function
 
+        ''' <summary>The rows a query returns, on the given connection.</summary>
+        Public Function GetDataSet(Connection As DbConnection, SQL As String, CommandTimeout As Integer, WithSchema As Boolean,
+                                   Transaction As DbTransaction, IsShowError As Boolean, MaxRecords As Integer) As DataSet
+            Dim ds As New DataSet
+            Using cmd As DbCommand = Connection.CreateCommand(), adapter As DbDataAdapter = DbProviderFactories.GetFactory(Connection).CreateDataAdapter()
+                cmd.CommandText = SQL
+                cmd.Transaction = Transaction
+                If CommandTimeout > 0 Then cmd.CommandTimeout = CommandTimeout
+                adapter.SelectCommand = cmd
+                If WithSchema Then adapter.FillSchema(ds, SchemaType.Source)
+                If MaxRecords > 0 Then adapter.Fill(ds, 0, MaxRecords, "Table") Else adapter.Fill(ds)
+            End Using
+            Return ds
+        End Function
+
+        ''' <summary>Runs a statement on the given connection; returns the number of rows changed.</summary>
+        Public Function Execute(Connection As DbConnection, SQL As String, CommandTimeout As Integer, Transaction As DbTransaction, IsShowError As Boolean) As Integer
+            Using cmd As DbCommand = Connection.CreateCommand()
+                cmd.CommandText = SQL
+                cmd.Transaction = Transaction
+                If CommandTimeout > 0 Then cmd.CommandTimeout = CommandTimeout
+                Return cmd.ExecuteNonQuery()
+            End Using
+        End Function
+
+        ''' <summary>True where the table has the column.</summary>
+        Public Function ExistField(Connection As DbConnection, TableName As String, FieldName As String, Transaction As DbTransaction) As Boolean
+            Using cmd As DbCommand = Connection.CreateCommand()
+                cmd.CommandText = "SELECT " & FieldName & " FROM " & TableName & " WHERE 1=0"
+                cmd.Transaction = Transaction
+                Try
+                    cmd.ExecuteReader().Close()
+                    Return True
+                Catch ex As DbException
+                    Return False
+                End Try
+            End Using
+        End Function
+
+        ''' <summary>An open connection to an Access database file (through the OLE DB provider for Access).</summary>
+        Public Function ConnectDataBase_File(FileName As String, Password As String, IsReadOnly As Boolean, IsExclusive As Boolean) As DbConnection
+            Dim conn As New OleDb.OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & FileName &
+                                                  If(Password <> "", ";Jet OLEDB:Database Password=" & Password, "") &
+                                                  ";Mode=" & If(IsReadOnly, "Read", "ReadWrite") & If(IsExclusive, "|Share Exclusive", ""))
+            conn.Open()
+            Return conn
+        End Function
+
         ''' <summary>Runs a statement that changes data on the program's connection; returns the number of rows changed.</summary>
         Public Function gRunDelete(SQL As String) As Integer
             Using cmd As DbCommand = Connection.CreateCommand()

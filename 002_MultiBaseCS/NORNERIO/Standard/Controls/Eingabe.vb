@@ -9,10 +9,27 @@ Namespace NORNERIO.Standard.Controls
         ''' <summary>While True, choosing an entry raises no ValueChanged.</summary>
         Public Property IsDisableEvents As Boolean
         Public Event ValueChanged(sender As Object, e As EventArgs)
+        Public Event ControlKeyDown(sender As Object, e As KeyEventArgs)
+        Public Event ControlMouseDoubleClick(sender As Object, e As MouseEventArgs)
+        ''' <summary>Whether the caption and the button beside the box are shown (this box has neither).</summary>
+        Public Property IsLabelVisible As Boolean
+        Public Property IsButtonVisible As Boolean
+        Public Property CharacterCasing As CharacterCasing
+
+        Public Property TextBackColor As Color
+            Get
+                Return _Combo.BackColor
+            End Get
+            Set(value As Color)
+                _Combo.BackColor = value
+            End Set
+        End Property
 
         Public Sub New()
             Controls.Add(_Combo)
             Height = _Combo.Height
+            AddHandler _Combo.KeyDown, Sub(sender, e) RaiseEvent ControlKeyDown(Me, e)
+            AddHandler _Combo.MouseDoubleClick, Sub(sender, e) RaiseEvent ControlMouseDoubleClick(Me, e)
             AddHandler _Combo.SelectedIndexChanged, Sub()
                                                         If Not IsDisableEvents Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
                                                     End Sub

@@ -30,3 +30,16 @@ Namespace NORNERIO.Standard.GIS
         End Function
     End Class
 End Namespace
+
+Namespace NORNERIO.Standard.GIS
+    ''' <summary>One coordinate reference system; Name stays blank for a code the program does not know.</summary>
+    Public Class clsCoordinateSystem
+        Public Property EPSG As Integer
+        Public Property Name As String = ""
+
+        Public Sub FromEPSG(EPSG As Integer)
+            Me.EPSG = EPSG
+            Name = If([Enum].IsDefined(GetType(clsCoordinateSystems.eKnownEPSGSystems), EPSG) AndAlso EPSG <> 0, New clsCoordinateSystems().GetName(EPSG), "")
+        End Sub
+    End Class
+End Namespace

@@ -18,7 +18,16 @@ Namespace NORNERIO.Standard.Components.Forms
         Public Property IsWithMaster As Boolean
         Public Property IsShowStatusImage As Boolean
 
-        Public Sub New(IsWithMaster As Boolean, Title As String)
+        Public Property Title As String
+            Get
+                Return Text
+            End Get
+            Set(value As String)
+                Text = value
+            End Set
+        End Property
+
+        Public Sub New(IsWithMaster As Boolean, Optional Title As String = "")
             Me.IsWithMaster = IsWithMaster
             Text = Title
             StartPosition = FormStartPosition.CenterParent

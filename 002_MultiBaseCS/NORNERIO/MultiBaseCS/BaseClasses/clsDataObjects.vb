@@ -1,0 +1,137 @@
+Imports System.Data.Common
+
+Namespace NORNERIO.MultiBaseCS.BaseClasses
+    ''' <summary>A species of tblArten, read by its ID_Art.</summary>
+    Public Class clsArt
+        Public Property ID_Art As Integer
+        Public Property Art_Deutsch As String = ""
+        Public Property Art_Wissenschaftlich As String = ""
+        Public Property Art_Wissenschaftlich_Autor As String = ""
+        Public Property Art_Subgenus As String = ""
+        Public Property Art_Subgenus_Autor As String = ""
+
+        Public Sub New(App As clsApplication, ID_Art As Integer)
+            Me.ID_Art = ID_Art
+            Using cmd As DbCommand = App.Database.OLEDBConnection.CreateCommand()
+                cmd.CommandText = "SELECT * FROM tblArten WHERE ID_Art = @ID_Art"
+                Dim param As DbParameter = cmd.CreateParameter()
+                param.ParameterName = "@ID_Art"
+                param.Value = ID_Art
+                cmd.Parameters.Add(param)
+                Using reader As DbDataReader = cmd.ExecuteReader()
+                    If Not reader.Read() Then Exit Sub
+                    For i As Integer = 0 To reader.FieldCount - 1
+                        Dim value As String = Standard.Components.NZ(reader(i), "").ToString()
+                        Select Case reader.GetName(i).ToLowerInvariant()
+                            Case "art_deutsch" : Art_Deutsch = value
+                            Case "art_wissenschaftlich" : Art_Wissenschaftlich = value
+                            Case "art_wissenschaftlich_autor" : Art_Wissenschaftlich_Autor = value
+                            Case "art_subgenus" : Art_Subgenus = value
+                            Case "art_subgenus_autor" : Art_Subgenus_Autor = value
+                        End Select
+                    Next
+                End Using
+            End Using
+        End Sub
+    End Class
+
+    ''' <summary>A place and its details (storing comes with the places module).</summary>
+    Public Class clsOrt
+        Public Property Application As clsApplication
+        Public Property GUID_Ort As String
+        Public Property GUID_Parent As String = ""
+        Public Property GUID_Import As String = ""
+        Public Property Ortsbezeichnung As String = ""
+        Public Property Synonyme As String = ""
+        Public Property Nummer As String = ""
+        Public Property ID_Ort_FFH_BfN As String = ""
+        Public Property ID_Ort_FFH_Land As String = ""
+        Public Property ID_LRT_FFH_BfN As Integer
+        Public Property ID_LageFFHGebiet As Integer
+        Public Property Flag_FFHZeitraum_5 As Boolean
+        Public Property Geometry As NetTopologySuite.Geometries.Geometry
+        Public ReadOnly Property Ortstypen As New List(Of Integer)
+        Public ReadOnly Property Details As New clsDetails
+
+        Public Sub New(Application As clsApplication, GUID_Ort As String, IsReadOnly As Boolean)
+            Me.Application = Application
+            Me.GUID_Ort = If(GUID_Ort = "", Guid.NewGuid().ToString(), GUID_Ort)
+        End Sub
+
+        ''' <summary>Places the point at X, Y in the coordinate system EPSG.</summary>
+        Public Sub SetNewOrt(X As Double, Y As Double, EPSG As Integer, Geometry As NetTopologySuite.Geometries.Geometry)
+            Me.Geometry = If(Geometry, New NetTopologySuite.Geometries.Point(X, Y) With {.SRID = EPSG})
+        End Sub
+
+        Public Sub Mapping_ID_Ortstyp_Add(ID_Ortstyp As Integer)
+            If Not Ortstypen.Contains(ID_Ortstyp) Then Ortstypen.Add(ID_Ortstyp)
+        End Sub
+
+        Public Sub Store()
+        End Sub
+    End Class
+
+    ''' <summary>The detail values of a place, by column.</summary>
+    Public Class clsDetails
+        Private ReadOnly _Values As New Dictionary(Of clsEnums.eDetailColumns, String)
+        Public Sub Add(Column As clsEnums.eDetailColumns, Value As String, ID As Integer)
+            _Values(Column) = Value
+        End Sub
+        Public Sub Delete(Column As clsEnums.eDetailColumns)
+            _Values.Remove(Column)
+        End Sub
+    End Class
+
+    ''' <summary>An FFH habitat assessment of a place (tables and storing come with the FFH monitoring).</summary>
+    Public Class clsFFHLRTBewertung
+        Public Property Application As clsApplication
+        Public Property GUID_Bewertung As String
+        Public Property ID_KBSLRT As Integer
+        Public Property ID_LRT As Integer
+        Public Property GUID_Import As String = ""
+        Public Property GUID_Ort As String = ""
+        Public Property Jahr As Integer
+        Public Property Bewertung As Integer
+        Public Property Bewertung_Gutachterlich As Integer
+        Public Property Gutachterlich_Begruendung As String = ""
+        Public Property Wert_String As String = ""
+        Public Property Wert As String
+            Get
+                Return Wert_String
+            End Get
+            Set(value As String)
+                Wert_String = value
+            End Set
+        End Property
+        Public Property Wert_Double As Double
+        Public Property Wert_Long As Long
+        Public ReadOnly Property Arten As New List(Of Integer)
+
+        Public Sub New(Application As clsApplication, GUID_Bewertung As String)
+            Me.Application = Application
+            Me.GUID_Bewertung = If(GUID_Bewertung = "", Guid.NewGuid().ToString(), GUID_Bewertung)
+        End Sub
+
+        Public Sub Mapping_Arten_Add(ID_LRTArt As Integer)
+            If Not Arten.Contains(ID_LRTArt) Then Arten.Add(ID_LRTArt)
+        End Sub
+
+        Public Sub Store()
+        End Sub
+
+        Public Sub RealodData()
+        End Sub
+    End Class
+
+    ''' <summary>An item of the FFH habitat assessment scheme.</summary>
+    Public Class clsFFHKBSLRTItem
+        Public Property ID_KBSLRT As Integer
+        Public Property ID_LRT As Integer
+        Public Property ID_LRTArtenliste As Integer
+        Public Property ID_DataType As Integer
+
+        Public Sub New(Application As clsApplication, ID_KBSLRT As Integer)
+            Me.ID_KBSLRT = ID_KBSLRT
+        End Sub
+    End Class
+End Namespace
