@@ -142,7 +142,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub _Liste_ListLoaded(Title As String, BackCommand As String)
+    Private Sub _Liste_ListLoaded(Title As String, BackCommand As String) Handles _Liste.ListLoaded
         Dim btnBack As ButtonSpecAny = Nothing
         Header_Modul.Values.Heading = Title
 
@@ -170,14 +170,14 @@ Partial Public Class frmMain
         _RefreshFundpunkte = True
     End Sub
 
-    Private Sub _Liste_SelectionChanged()
+    Private Sub _Liste_SelectionChanged() Handles _Liste.SelectionChanged
         Me.RefreshStatusBar()
 
         _App?.AddApplicationLog(cRegistryName, "_Liste.SelectionChanged", "Do: RefreshButtons")
         Call RefreshButtons()
     End Sub
 
-    Private Sub _Liste_ShowAddIn(GUID_Daten As String, ID_AddIn As Integer)
+    Private Sub _Liste_ShowAddIn(GUID_Daten As String, ID_AddIn As Integer) Handles _Liste.ShowAddIn
         Me.ShowAddIn(GUID_Daten, ID_AddIn)
     End Sub
 
@@ -355,7 +355,7 @@ Partial Public Class frmMain
         End Select
     End Sub
 
-    Private Sub _Karte_ShowBeobachtung(GUID_Daten As String)
+    Private Sub _Karte_ShowBeobachtung(GUID_Daten As String) Handles _Karte.ShowBeobachtung
         If GUID_Daten.Trim = "" Then Exit Sub
 
         Dim Data As clsFunctions.udtModulData
@@ -381,15 +381,15 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub _Liste_ShowEingabe(GUID_Daten As String)
+    Private Sub _Liste_ShowEingabe(GUID_Daten As String) Handles _Liste.ShowEingabe
         ShowEingabe(GUID_Daten)
     End Sub
 
-    Private Sub _Liste_ShowOrt(GUID_Ort As String)
+    Private Sub _Liste_ShowOrt(GUID_Ort As String) Handles _Liste.ShowOrt
         ShowOrt(GUID_Ort)
     End Sub
 
-    Private Sub _Liste_ShowInOverViewMap(Beobachtungen As List(Of clsBeobachtungData))
+    Private Sub _Liste_ShowInOverViewMap(Beobachtungen As List(Of clsBeobachtungData)) Handles _Liste.ShowInOverViewMap
         ' An existing frmProgress means a process is still running. The map is refused until
         ' CloseProgressBar has cleared it.
         If Not _ProgressBar Is Nothing Then

@@ -466,7 +466,7 @@ Partial Public Class frmMain
 
 #Region "WebTileKarte"
 
-    Private Sub _WebTileKarte_MapRefreshed()
+    Private Sub _WebTileKarte_MapRefreshed() Handles _WebTileKarte.MapRefreshed
         _ShortcutBar.SetMapLayers(ShortcutBar.eModule.WebTileKarte, _WebTileKarte.MapLayers)
         RefreshButtons()
     End Sub
@@ -476,7 +476,7 @@ Partial Public Class frmMain
 
 #Region "Overview Karte"
 
-    Private Sub _Karte_MapRefreshed()
+    Private Sub _Karte_MapRefreshed() Handles _Karte.MapRefreshed
         _ShortcutBar.SetMapLayers(ShortcutBar.eModule.Fundortkarte, _Karte.MapLayers)
         RefreshButtons()
     End Sub
@@ -485,7 +485,7 @@ Partial Public Class frmMain
 
 #Region "Liste"
 
-    Private Sub _Liste_ShowMasterDataSQL()
+    Private Sub _Liste_ShowMasterDataSQL() Handles _Liste.ShowMasterDataSQL
         ShowStammdaten(clsEnums.eMasterData.SQLFunctions, 0, "")
     End Sub
 
@@ -559,7 +559,7 @@ Partial Public Class frmMain
 
 #Region "Zusatzmodule"
 
-    Private Sub _Zusatzmodule_AddInTypeChanged()
+    Private Sub _Zusatzmodule_AddInTypeChanged() Handles _Zusatzmodule.AddInTypeChanged
         ModulBeschriftungZusatzmodule("")
         _App?.AddApplicationLog(cRegistryName, "_Zusatzmodule.AddInTypeChanged", "Do: RefreshButtons", "")
         RefreshButtons()
@@ -569,25 +569,25 @@ Partial Public Class frmMain
 
 #Region "_OrteUndGebiete"
 
-    Private Sub _OrteUndGebiete_DatasetChanged()
+    Private Sub _OrteUndGebiete_DatasetChanged() Handles _OrteUndGebiete.DatasetChanged
         _App?.AddApplicationLog(cRegistryName, "_OrteUndGebiete.DatasetChanged", "Do: RefreshButtons", "")
         RefreshButtons()
         RefreshStatusBar("")
     End Sub
 
-    Private Sub _OrteUndGebiete_DisplayTypeChanged()
+    Private Sub _OrteUndGebiete_DisplayTypeChanged() Handles _OrteUndGebiete.DisplayTypeChanged
         _App?.AddApplicationLog(cRegistryName, "_OrteUndGebiete.DisplayTypeChanged", "Do: RefreshButtons", "")
         RefreshButtons()
         RefreshStatusBar("")
     End Sub
 
-    Private Sub _OrteUndGebiete_OrtSelected(GUID_Ort As String)
+    Private Sub _OrteUndGebiete_OrtSelected(GUID_Ort As String) Handles _OrteUndGebiete.OrtSelected
         _App?.AddApplicationLog(cRegistryName, "_OrteUndGebiete.OrtSelected", "Do: RefreshButtons", "")
         RefreshButtons()
         RefreshStatusBar("")
     End Sub
 
-    Private Sub _OrteUndGebiete_RefreshButtons()
+    Private Sub _OrteUndGebiete_RefreshButtons() Handles _OrteUndGebiete.RefreshButtons
         _App?.AddApplicationLog(cRegistryName, "_OrteUndGebiete.RefreshButtons", "Do: RefreshButtons", "")
         RefreshButtons()
         RefreshStatusBar("")
@@ -605,7 +605,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub _OrteUndGebiete_ShowInGMapMap(ItemsKey As String, LayerCaption As String)
+    Private Sub _OrteUndGebiete_ShowInGMapMap(ItemsKey As String, LayerCaption As String) Handles _OrteUndGebiete.ShowInGMapMap
 
         Select_Modul(ShortcutBar.eModule.WebTileKarte, Nothing, "")
         _WebTileKarte?.Add_Orte(ItemsKey, LayerCaption)
@@ -617,7 +617,7 @@ Partial Public Class frmMain
 
 #Region "_Stammdaten"
 
-    Private Sub _Stammdaten_ShowInGMapMap(IDs_GeographicItems As List(Of String))
+    Private Sub _Stammdaten_ShowInGMapMap(IDs_GeographicItems As List(Of String)) Handles _Stammdaten.ShowInGMapMap
 
         Select_Modul(ShortcutBar.eModule.WebTileKarte, Nothing, "")
         _WebTileKarte?.Add_GeographicItems(IDs_GeographicItems)

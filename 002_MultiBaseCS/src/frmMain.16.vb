@@ -320,7 +320,7 @@ Partial Public Class frmMain
 
 #Region "Eventbehandlungen"
 
-    Private Sub _Liste_AddToEtikettendruck(ByVal GUIDs_Daten As System.Collections.Generic.List(Of String))
+    Private Sub _Liste_AddToEtikettendruck(ByVal GUIDs_Daten As System.Collections.Generic.List(Of String)) Handles _Liste.AddToEtikettendruck
         ' Zu Etikettendruck hinzufügen
         Me.Cursor = Cursors.WaitCursor
         Me.UseWaitCursor = True
@@ -340,15 +340,15 @@ Partial Public Class frmMain
         Me.UseWaitCursor = False
     End Sub
 
-    Private Sub _Liste_ShowInMap(GUID_Daten As String, GUID_Ort As String)
+    Private Sub _Liste_ShowInMap(GUID_Daten As String, GUID_Ort As String) Handles _Liste.ShowInMap
         ShowPointInMap(GUID_Ort, gcStringEmpty, GUID_Daten, 0, 0, 4326, False)
     End Sub
 
-    Private Sub _Karte_ShowInMap(ByVal GUID_Daten As String)
+    Private Sub _Karte_ShowInMap(ByVal GUID_Daten As String) Handles _Karte.ShowInMap
         ShowPointInMap(gcStringEmpty, gcStringEmpty, GUID_Daten, 0, 0, 4326, False)
     End Sub
 
-    Private Sub _WebTileKarte_ShowInMap(ByVal GUID_Daten As String)
+    Private Sub _WebTileKarte_ShowInMap(ByVal GUID_Daten As String) Handles _WebTileKarte.ShowInMap
         ShowPointInMap(gcStringEmpty, gcStringEmpty, GUID_Daten, 0, 0, 4326, False)
     End Sub
 
@@ -357,7 +357,7 @@ Partial Public Class frmMain
 
 #Region "Stammdaten"
 
-    Private Sub _Stammdaten_ItemDeleted(ByVal GUIDItem As String, ByVal IDItem As Integer)
+    Private Sub _Stammdaten_ItemDeleted(ByVal GUIDItem As String, ByVal IDItem As Integer) Handles _Stammdaten.ItemDeleted
         _App?.AddApplicationLog(cRegistryName, "_Stammdaten.ItemDeleted", "Do: RefreshButtons", "")
         RefreshButtons()
     End Sub
@@ -367,7 +367,7 @@ Partial Public Class frmMain
 #Region "Korrekturelemente"
 
 
-    Private Sub _Importe_SearchBeobachtungenWithKorrekturElemente(GUIDs_Import As System.Collections.Generic.List(Of String))
+    Private Sub _Importe_SearchBeobachtungenWithKorrekturElemente(GUIDs_Import As System.Collections.Generic.List(Of String)) Handles _Importe.SearchBeobachtungenWithKorrekturElemente
         Dim strFilter As New StringBuilder
         Dim strImpGUID As String = ""
 
@@ -396,7 +396,7 @@ Partial Public Class frmMain
         System.Windows.Forms.Application.DoEvents()
     End Sub
 
-    Private Sub _Importe_SearchBeobachtungenWithKorrekturInformationen(GUIDs_Import As System.Collections.Generic.List(Of String))
+    Private Sub _Importe_SearchBeobachtungenWithKorrekturInformationen(GUIDs_Import As System.Collections.Generic.List(Of String)) Handles _Importe.SearchBeobachtungenWithKorrekturInformationen
         Dim strFilter As New StringBuilder
         Dim strImpGUID As String = ""
 
@@ -425,7 +425,7 @@ Partial Public Class frmMain
 
 #Region "Ringnummernliste"
 
-    Private Sub _Importe_SearchBeobachtungenRingnummern(ByVal GUIDs_Import As System.Collections.Generic.List(Of String))
+    Private Sub _Importe_SearchBeobachtungenRingnummern(ByVal GUIDs_Import As System.Collections.Generic.List(Of String)) Handles _Importe.SearchBeobachtungenRingnummern
 
         Dim strFilter As New StringBuilder
 
@@ -455,7 +455,7 @@ Partial Public Class frmMain
 
 #Region "Dateimanager"
 
-    Private Sub _Importe_SearchFiles(ByVal GUIDs_Import As System.Collections.Generic.List(Of String))
+    Private Sub _Importe_SearchFiles(ByVal GUIDs_Import As System.Collections.Generic.List(Of String)) Handles _Importe.SearchFiles
 
         Dim strfilter As New StringBuilder
 
@@ -483,7 +483,7 @@ Partial Public Class frmMain
         System.Windows.Forms.Application.DoEvents()
     End Sub
 
-    Private Sub _Importe_SearchFilesExtended(ByVal GUIDs_Import As System.Collections.Generic.List(Of String))
+    Private Sub _Importe_SearchFilesExtended(ByVal GUIDs_Import As System.Collections.Generic.List(Of String)) Handles _Importe.SearchFilesExtended
         Dim strfilterImport As String = ""
         Dim strfilter As New StringBuilder
 
@@ -537,7 +537,7 @@ Partial Public Class frmMain
         System.Windows.Forms.Application.DoEvents()
     End Sub
 
-    Private Sub _Stammdaten_SearchFiles(ByVal GUIDs_Import As System.Collections.Generic.List(Of String))
+    Private Sub _Stammdaten_SearchFiles(ByVal GUIDs_Import As System.Collections.Generic.List(Of String)) Handles _Stammdaten.SearchFiles
         Dim strfilter As New StringBuilder
         Dim strfilterHerkunft As String = ""
 
@@ -574,7 +574,7 @@ Partial Public Class frmMain
 
 #Region "Beobachtungen"
 
-    Private Sub _Importe_SearchBeobachtungen(ByVal GUIDs_Import As System.Collections.Generic.List(Of String))
+    Private Sub _Importe_SearchBeobachtungen(ByVal GUIDs_Import As System.Collections.Generic.List(Of String)) Handles _Importe.SearchBeobachtungen
 
         Dim strFilter As New StringBuilder
 
@@ -599,7 +599,7 @@ Partial Public Class frmMain
         System.Windows.Forms.Application.DoEvents()
     End Sub
 
-    Private Sub _Stammdaten_SearchBeobachtungen(ByVal WhereClause As String)
+    Private Sub _Stammdaten_SearchBeobachtungen(ByVal WhereClause As String) Handles _Stammdaten.SearchBeobachtungen
 
         Select_Modul(ShortcutBar.eModule.Liste, Nothing, "")
 
@@ -620,7 +620,7 @@ Partial Public Class frmMain
 
 #Region "Menüereignismethoden"
 
-    Private Sub _Auswertungen_SearchBeobachtungen(ByVal GUIDs_Daten As System.Collections.Generic.List(Of String))
+    Private Sub _Auswertungen_SearchBeobachtungen(ByVal GUIDs_Daten As System.Collections.Generic.List(Of String)) Handles _Auswertungen.SearchBeobachtungen
 
         Dim dstDaten As DataSet
         Dim strfilterGUID As New StringBuilder

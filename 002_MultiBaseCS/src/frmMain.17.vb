@@ -260,7 +260,7 @@ Partial Class frmMain
 
     End Sub
 
-    Private Sub _Testlauf_SetFilter(FilterText As String, NoMessage As Boolean)
+    Private Sub _Testlauf_SetFilter(FilterText As String, NoMessage As Boolean) Handles _Testlauf.SetFilter
 
         Select_Modul(ShortcutBar.eModule.Korrekturliste)
         _Liste?.SetFilter(clsBeobachtungenList.eFilterModus.mFilterText, FilterText, NoMessage:=NoMessage)
@@ -271,19 +271,19 @@ Partial Class frmMain
 
 #Region "_Auswertungen, _FFHMonitoring, ..."
 
-    Private Sub _Auswertungen_RefreshStatusBar(sStatusText As String)
+    Private Sub _Auswertungen_RefreshStatusBar(sStatusText As String) Handles _Auswertungen.RefreshStatusBar
 
         RefreshStatusBar(sStatusText)
 
     End Sub
 
-    Private Sub _FFHMonitoring_MonitoringTypeChanged()
+    Private Sub _FFHMonitoring_MonitoringTypeChanged() Handles _FFHMonitoring.MonitoringTypeChanged
 
         RefreshButtons()
 
     End Sub
 
-    Private Sub _ShortcutBar_Layer_SelectedLayerChanged()
+    Private Sub _ShortcutBar_Layer_SelectedLayerChanged() Handles _ShortcutBar.Layer_SelectedLayerChanged
 
         ' The identify layer of the map follows the layer selected in the map page.
         If _WebTileKarte IsNot Nothing Then _WebTileKarte.IdentifyLayerKey = _ShortcutBar.SelectedLayerKey(ShortcutBar.eModule.Karte)
@@ -291,44 +291,44 @@ Partial Class frmMain
 
     End Sub
 
-    Private Sub _ShortcutBar_Layer_Zoom(LayerKey As String)
+    Private Sub _ShortcutBar_Layer_Zoom(LayerKey As String) Handles _ShortcutBar.Layer_Zoom
 
         _WebTileKarte?.ZoomToLayer(LayerKey)
 
     End Sub
 
-    Private Sub _ShortcutBar_Layer_ShowTable(LayerKey As String)
+    Private Sub _ShortcutBar_Layer_ShowTable(LayerKey As String) Handles _ShortcutBar.Layer_ShowTable
 
         _WebTileKarte?.ShowTable(LayerKey)
 
     End Sub
 
-    Private Sub _Eingabe_ShowDescriptionText()
+    Private Sub _Eingabe_ShowDescriptionText() Handles _Eingabe.ShowDescriptionText
 
         RefreshStatusBar("")
 
     End Sub
 
-    Private Sub _KorrekturElemente_Grid_Refreshed()
+    Private Sub _KorrekturElemente_Grid_Refreshed() Handles _KorrekturElemente.Grid_Refreshed
 
         RefreshButtons()
         RefreshStatusBar("")
 
     End Sub
 
-    Private Sub _WebTileKarte_RefreshButtons()
+    Private Sub _WebTileKarte_RefreshButtons() Handles _WebTileKarte.RefreshButtons
 
         RefreshButtons()
 
     End Sub
 
-    Private Sub _Referenzpflege_RefreshButtonsMinimum()
+    Private Sub _Referenzpflege_RefreshButtonsMinimum() Handles _Referenzpflege.RefreshButtonsMinimum
 
         RefreshButtonsMinimum()
 
     End Sub
 
-    Private Sub _Timer_Description_Tick(sender As Object, e As EventArgs)
+    Private Sub _Timer_Description_Tick(sender As Object, e As EventArgs) Handles _Timer_Description.Tick
 
         ' One-shot timer: it stops itself and then clears the header description.
         With _Timer_Description
@@ -341,29 +341,29 @@ Partial Class frmMain
 
     End Sub
 
-    Private Sub _Liste_RunUserCode(Prozedur As String)
+    Private Sub _Liste_RunUserCode(Prozedur As String) Handles _Liste.RunUserCode
 
     End Sub
 
-    Private Sub _FFHMonitoring_BewertungenLoaded()
+    Private Sub _FFHMonitoring_BewertungenLoaded() Handles _FFHMonitoring.BewertungenLoaded
 
         RefreshButtons()
 
     End Sub
 
-    Private Sub _App_ShowLicenseMessage(Message As String)
+    Private Sub _App_ShowLicenseMessage(Message As String) Handles _App.ShowLicenseMessage
 
         _App.ShowTaskDialog(Me, _App.Version.AppTypeTextWithVersion, "Meldung aus der Lizenzverwaltung", TaskDialogIcon.Warning, Message, TaskDialogCommonButtons.Ok, "", 250, "", TaskDialogIcon.Information)
 
     End Sub
 
-    Private Sub _Eingabe_LockStatusChanged()
+    Private Sub _Eingabe_LockStatusChanged() Handles _Eingabe.LockStatusChanged
 
         _Eingabe.Daten_Details_RefreshButtons()
 
     End Sub
 
-    Private Sub _WebTileKarte_EditOrt(GUID_Ort As String)
+    Private Sub _WebTileKarte_EditOrt(GUID_Ort As String) Handles _WebTileKarte.EditOrt
 
         EditOrtIntern(GUID_Ort)
 
@@ -401,14 +401,14 @@ Partial Class frmMain
 
     End Sub
 
-    Private Sub _FFHMonitoring_SetBundesland(ByVal Bundesland As eBundeslaender)
+    Private Sub _FFHMonitoring_SetBundesland(ByVal Bundesland As eBundeslaender) Handles _FFHMonitoring.SetBundesland
 
         SetBundesland(Bundesland, False)
         System.Windows.Forms.Application.DoEvents()
 
     End Sub
 
-    Private Sub _App_DataBaseUpdated()
+    Private Sub _App_DataBaseUpdated() Handles _App.DataBaseUpdated
 
         ' Reference data is imported only into non-empty databases that are not PostgreSQL.
         If _App.Database.IsEmptyDataBase Then Exit Sub
@@ -418,13 +418,13 @@ Partial Class frmMain
 
     End Sub
 
-    Private Sub _App_DataMaintenanceDone()
+    Private Sub _App_DataMaintenanceDone() Handles _App.DataMaintenanceDone
 
         RefreshLastDataBases()
 
     End Sub
 
-    Private Sub _App_ImportDone()
+    Private Sub _App_ImportDone() Handles _App.ImportDone
 
         If _FFHMonitoring IsNot Nothing Then _FFHMonitoring.RefreshCombos()
 
@@ -496,7 +496,7 @@ Partial Class frmMain
 
 #End Region
 
-    Private Sub _App_ImportStarted()
+    Private Sub _App_ImportStarted() Handles _App.ImportStarted
 
         ' These four modules are switched to no module when an import starts; other pages stay
         ' open.

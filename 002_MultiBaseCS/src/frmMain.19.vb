@@ -123,4 +123,12 @@ Partial Public Class frmMain
 
     End Sub
 
+    ''' <summary>The module header of the pieces (Header_Modul) is the window's module caption: a heading replaces its title, the description its line below.</summary>
+    Private Sub Header_Modul_TextChanged(sender As Object, e As EventArgs) Handles Header_Modul.TextChanged
+
+        If Header_Modul.Values.Heading <> "" Then HeaderText = Header_Modul.Values.Heading
+        HeaderDescription = Header_Modul.Values.Description
+
+    End Sub
+
 End Class

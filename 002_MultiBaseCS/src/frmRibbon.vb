@@ -122,6 +122,7 @@ Partial Public Class frmMain
 
     Public Sub New()
         InitializeComponent()
+        Header_Modul = New ComponentFactory.Krypton.Toolkit.KryptonHeader
         ' Runs after InitializeComponent because the transition targets PanelControlModule and the
         ' manager is added to the designer's components container, which therefore disposes it
         ' with the form.

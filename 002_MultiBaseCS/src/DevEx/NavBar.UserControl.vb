@@ -56,6 +56,7 @@ Namespace DevEx
     Public Event Layer_ChangePosition(ByVal LayerKey As String, ByVal NewPosition As Integer)
     Public Event Layer_SelectedLayerChanged()
     Public Event Layer_Zoom(ByVal LayerKey As String)
+    Public Event Layer_ShowTable(ByVal LayerKey As String)
 
     Private WithEvents _NavBarControl As DevExpress.XtraNavBar.NavBarControl
     Private WithEvents _NavBarBrowser As NavBarBrowser

@@ -21,6 +21,11 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         Private ReadOnly _BusyItems As New List(Of String)
         Private ReadOnly _RefreshItems As New List(Of eRefreshItems)
 
+        Public Event DataBaseUpdated()
+        Public Event DataMaintenanceDone()
+        Public Event ImportStarted()
+        Public Event ImportDone()
+        Public Event ShowLicenseMessage(Message As String)
         Public ReadOnly Property Version As New clsVersion
         Public ReadOnly Property System As New clsSystem
         Public ReadOnly Property NetObjects As New clsNetObjects
@@ -61,6 +66,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Database.Connect(ConnectionString)
             NetObjects.Access.Connection = Database.OLEDBConnection
             User.Load(Database)
+            RaiseEvent DataBaseUpdated()
         End Sub
 
         ''' <summary>This program has no timers of its own; the windows start theirs.</summary>

@@ -32,6 +32,16 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     Public Class ctlListe
         Inherits ctlModul
+        Public Event ListLoaded(Title As String, BackCommand As String)
+        Public Event SelectionChanged()
+        Public Event ShowAddIn(GUID_Daten As String, ID_AddIn As Integer)
+        Public Event ShowEingabe(GUID_Daten As String)
+        Public Event ShowOrt(GUID_Ort As String)
+        Public Event ShowInOverViewMap(Beobachtungen As List(Of clsBeobachtungData))
+        Public Event ShowMasterDataSQL()
+        Public Event AddToEtikettendruck(GUIDs_Daten As List(Of String))
+        Public Event ShowInMap(GUID_Daten As String, GUID_Ort As String)
+        Public Event RunUserCode(Prozedur As String)
         Public Property CanShowFilterBar As Boolean
         Public Property MaxListCount As Integer
         Public Property FilterText As String = ""
@@ -76,6 +86,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     Public Class ctlZusatzmodule
         Inherits ctlModul
+        Public Event AddInTypeChanged()
         Public Property IsWriteProtected As Boolean
         Public Sub New()
             MyBase.New("Erweiterungen")
@@ -95,6 +106,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     Public Class ctlFFHMonitoring
         Inherits ctlModul
+        Public Event MonitoringTypeChanged()
+        Public Event BewertungenLoaded()
+        Public Event SetBundesland(Bundesland As NORNERIO.Standard.BaseClasses.Enums.eBundeslaender)
         Public Property IsWriteProtected As Boolean
         Public Sub New()
             MyBase.New("FFH-Monitoring")
@@ -107,6 +121,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     Public Class ctlReferenzEditor
         Inherits ctlModul
+        Public Event RefreshButtonsMinimum()
         Public Enum eDisplayType
             Manipulate_Values = 0
             HistorieReferenzliste = 1
@@ -148,6 +163,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     Public Class ctlAnalysis
         Inherits ctlModul
+        Public Event SearchBeobachtungen(GUIDs_Daten As List(Of String))
+        Public Event RefreshStatusBar(sStatusText As String)
         Public Sub New()
             MyBase.New("Auswertung")
         End Sub
@@ -269,6 +286,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     Public Class GMapMap
         Inherits ctlMapModul
+        Public Event MapRefreshed()
+        Public Event ShowInMap(GUID_Daten As String)
+        Public Event RefreshButtons()
+        Public Event EditOrt(GUID_Ort As String)
         Public Property ToolBarVisible As Boolean
         Public Property IdentifyLayerKey As String = ""
         Public Sub New()
@@ -304,6 +325,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     Public Class ctlEingabe
         Inherits ctlModul
+        Public Event ShowDescriptionText()
+        Public Event LockStatusChanged()
         Public Property IsWriteProtected As Boolean
         Public Property DescriptionText As String = ""
         Public Sub New()
@@ -356,6 +379,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     Public Class OverViewMap
         Inherits ctlMapModul
+        Public Event ShowBeobachtung(GUID_Daten As String)
+        Public Event MapRefreshed()
+        Public Event ShowInMap(GUID_Daten As String)
         Public Property Caption_Text As String = ""
         Public Property FileName As String = ""
         Public Property Genauigkeit As clsEnums.eToleranz_Fundpunktkarte
@@ -421,6 +447,12 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     Public Class Importe_List
         Inherits ctlListModul
+        Public Event SearchBeobachtungen(GUIDs_Import As List(Of String))
+        Public Event SearchBeobachtungenRingnummern(GUIDs_Import As List(Of String))
+        Public Event SearchBeobachtungenWithKorrekturElemente(GUIDs_Import As List(Of String))
+        Public Event SearchBeobachtungenWithKorrekturInformationen(GUIDs_Import As List(Of String))
+        Public Event SearchFiles(GUIDs_Import As List(Of String))
+        Public Event SearchFilesExtended(GUIDs_Import As List(Of String))
         Public Sub New()
             MyBase.New("Importe")
         End Sub
@@ -470,6 +502,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     Public Class KorrekturElemente_List
         Inherits ctlModul
+        Public Event Grid_Refreshed()
         Public Property NumRows As Integer
         Public Property NumSelected As Integer
         Public Sub New()
@@ -481,6 +514,11 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     Public Class ctlOrteUndGebiete
         Inherits ctlModul
+        Public Event DatasetChanged()
+        Public Event DisplayTypeChanged()
+        Public Event OrtSelected(GUID_Ort As String)
+        Public Event RefreshButtons()
+        Public Event ShowInGMapMap(ItemsKey As String, LayerCaption As String)
         Public Property List_NumFilteredRows As Integer
         Public Property List_NumSelected As Integer
         Public Property LastServerResponseTime As Double
@@ -526,6 +564,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
     Public Class ctlMasterData
         Inherits ctlModul
+        Public Event ShowInGMapMap(IDs_GeographicItems As List(Of String))
+        Public Event ItemDeleted(GUIDItem As String, IDItem As Integer)
+        Public Event SearchFiles(GUIDs As List(Of String))
+        Public Event SearchBeobachtungen(WhereClause As String)
         Public Property NumFilteredRows As Integer
         Public Property NumSelected As Integer
         Public Sub New()
