@@ -2,15 +2,10 @@ Imports System.ComponentModel
 ' Stand-in for the Krypton Toolkit (ComponentFactory.Krypton), which is not to be had here: the types the
 ' main window's Krypton-era declarations name, as their plain WinForms twins.
 Namespace ComponentFactory.Krypton.Toolkit
-    Public Class KryptonForm
-        Inherits Form
-    End Class
-
     Public Class KryptonPanel
         Inherits Panel
     End Class
 
-    ''' <summary>A header line: its heading and description, shown one after the other.</summary>
     Public Enum PaletteModeManager
         ProfessionalSystem = 0
         Office2010Blue = 1
@@ -24,6 +19,7 @@ Namespace ComponentFactory.Krypton.Toolkit
         Public Property GlobalAllowFormChrome As Boolean
     End Class
 
+    ''' <summary>A header line: its heading and description, shown one after the other.</summary>
     Public Class KryptonHeader
         Inherits Label
         Public ReadOnly Property Values As New HeaderValues(Me)

@@ -100,9 +100,7 @@ Namespace Microsoft.WindowsAPICodePack.Taskbar
 
     Public Class TaskbarManager
         Public Shared ReadOnly Property Instance As New TaskbarManager
-        Public ReadOnly Property ProgressStates As New Dictionary(Of IntPtr, TaskbarProgressBarState)
         Public Sub SetProgressState(state As TaskbarProgressBarState, windowHandle As IntPtr)
-            ProgressStates(windowHandle) = state
         End Sub
     End Class
 End Namespace

@@ -36,7 +36,6 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         ''' <summary>Forms that are made once and used again.</summary>
         Public ReadOnly Property Objects As New clsApplication_Objects
         ''' <summary>Application and text logs of this run, newest last.</summary>
-        Public ReadOnly Property Logs As New List(Of String)
         Public Property AppWindowExtraText As String = "MultiBaseCS"
         Public Property SumIDVersion As Integer
         Public Property Session_ExclusiveUserName As String = ""
@@ -102,12 +101,11 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             _RefreshItems.Remove(Item)
         End Sub
 
+        ''' <summary>Trace and text notes of the program; nothing in this program reads them, so they are not kept.</summary>
         Public Sub AddApplicationLog(Source As String, Method As String, Message As String, Optional Position As String = "")
-            Logs.Add(Now.ToString("G") & " " & Source & "." & Method & ": " & Message & If(Position <> "", " (" & Position & ")", ""))
         End Sub
 
         Public Sub AddTextLog(Source As String, Message As String, Details As String)
-            Logs.Add(Now.ToString("G") & " " & Source & ": " & Message & If(Details <> "", " " & Details, ""))
         End Sub
 
         ''' <summary>

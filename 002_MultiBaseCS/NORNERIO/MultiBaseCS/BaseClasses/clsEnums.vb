@@ -232,7 +232,6 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         End Enum
 
         Public Enum eAppEdition
-            NotSpecified = 0
             Multi_Base_CS = 1
             MultiBaseCS = Multi_Base_CS
             MultiMapCS = 2

@@ -619,7 +619,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Property AllowEdit As Boolean
         Public Property Fundpunkt_X As Double
         Public Property Fundpunkt_Y As Double
-        Public Property Fundpunkt_EPSG As Integer
         Private ReadOnly _Geometries As New List(Of NetTopologySuite.Geometries.Geometry)
 
         Public Sub ClearGeometries(Typ As eGeometrieTypes)
@@ -634,7 +633,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub SetFundpunkt(X As Double, Y As Double, EPSG As Integer)
             Fundpunkt_X = X
             Fundpunkt_Y = Y
-            Fundpunkt_EPSG = EPSG
         End Sub
 
         Public Sub AddGeometrie(Geometry As NetTopologySuite.Geometries.Geometry, Transparency As Integer, IsZoomTo As Boolean, IsEditable As Boolean)

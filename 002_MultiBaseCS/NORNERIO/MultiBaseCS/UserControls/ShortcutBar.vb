@@ -14,7 +14,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Einstellungen = none
             <Description("Browser")> Browser = 1
             Startseite = Browser
-            frmStartup = Browser
             <Description("Explorer")> Explorer = 2
             <Description("Eingabe")> Eingabe = 3
             Fledermaus = Eingabe
@@ -59,16 +58,13 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             <Description("Fischkataster")> Fischkataster = 17
             <Description("Referenzlistenpflege")> Referenzlistenpflege = 18
             ReferenzPflege = Referenzlistenpflege
-            Referenzdatenpflege = Referenzlistenpflege
             Artenschlüssel = Referenzlistenpflege
             <Description("Räumliche Einheiten")> Raeumliche_Einheiten = 19
             Regionen = Raeumliche_Einheiten
-            RaeumlicheEinheiten = Raeumliche_Einheiten
             <Description("Bilder und Dokumente")> Bilder_und_Dokumente = 20
             Dateimanager = Bilder_und_Dokumente
             FileManager = Bilder_und_Dokumente
             Dateiverwaltung = Bilder_und_Dokumente
-            BilderUndDokumente = Bilder_und_Dokumente
             <Description("Briefe")> Briefe = 21
             <Description("Importe")> Importe = 22
             Import = Importe

@@ -6,9 +6,8 @@ Namespace NORNERIO.Standard.Controls
         Private ReadOnly _Combo As New ComboBox With {.Dock = DockStyle.Fill, .DropDownStyle = ComboBoxStyle.DropDownList}
         Private ReadOnly _IDs As New List(Of Integer)
 
-        ''' <summary>While True, choosing an entry raises no ValueChanged.</summary>
+        ''' <summary>Set by the program while it fills the box.</summary>
         Public Property IsDisableEvents As Boolean
-        Public Event ValueChanged(sender As Object, e As EventArgs)
         Public Event ControlKeyDown(sender As Object, e As KeyEventArgs)
         Public Event ControlMouseDoubleClick(sender As Object, e As MouseEventArgs)
         ''' <summary>Whether the caption and the button beside the box are shown (this box has neither).</summary>
@@ -30,9 +29,6 @@ Namespace NORNERIO.Standard.Controls
             Height = _Combo.Height
             AddHandler _Combo.KeyDown, Sub(sender, e) RaiseEvent ControlKeyDown(Me, e)
             AddHandler _Combo.MouseDoubleClick, Sub(sender, e) RaiseEvent ControlMouseDoubleClick(Me, e)
-            AddHandler _Combo.SelectedIndexChanged, Sub()
-                                                        If Not IsDisableEvents Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
-                                                    End Sub
         End Sub
 
         Public Sub Clear()
