@@ -116,9 +116,8 @@ Namespace ComponentFactory.Krypton.Ribbon
     Public Class KryptonRibbon
         Inherits ComponentModel.Component
         Public ReadOnly Property RibbonTabs As New List(Of KryptonRibbonTab)
-        Public Property InKeyboardMode As Boolean
+        ''' <summary>The key tips of the keyboard mode have no display here.</summary>
         Public Sub ToggleKeyboardMode()
-            InKeyboardMode = Not InKeyboardMode
         End Sub
     End Class
 
@@ -149,7 +148,7 @@ Namespace ComponentFactory.Krypton.Ribbon
         Public ReadOnly Property Items As New List(Of Object)
     End Class
 
-    ''' <summary>A ribbon button; PerformClick raises Click as a press of the button does.</summary>
+    ''' <summary>A ribbon button.</summary>
     Public Class KryptonRibbonGroupButton
         Inherits ComponentModel.Component
         Public Property Tag As Object
@@ -163,13 +162,8 @@ Namespace ComponentFactory.Krypton.Ribbon
         Public Property ShortcutKeys As Keys
         Public Property Visible As Boolean = True
         Public Property Enabled As Boolean = True
-        Public Property Checked As Boolean
         Public Property ContextMenuStrip As ContextMenuStrip
         Public Event Click As EventHandler
-        Public Sub PerformClick()
-            If ButtonType = GroupButtonType.Check Then Checked = Not Checked
-            RaiseEvent Click(Me, EventArgs.Empty)
-        End Sub
     End Class
 
     Public Class KryptonRibbonGroupLabel
