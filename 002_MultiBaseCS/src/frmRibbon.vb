@@ -556,6 +556,26 @@ Partial Public Class frmMain
                     End If
                 Case eBundeslaender.Baden_Wuerttemberg To eBundeslaender.Berlin
                     SetBundesland(CType(Tag, eBundeslaender))
+                Case eMenuConstants.MultiBaseCSCloud
+                    Browser_Navigate(NavBarControlEx.GetBrowserLink(eMenuConstants.OpenWebsite))
+                Case eMenuConstants.Browser_Reload
+                    _Browser?.Reload()
+                Case eMenuConstants.Browser_GoBack
+                    If _Browser IsNot Nothing AndAlso _Browser.CanGoBack Then _Browser.GoBack()
+                Case eMenuConstants.Browser_GoForward
+                    If _Browser IsNot Nothing AndAlso _Browser.CanGoForward Then _Browser.GoForward()
+                Case eMenuConstants._Modulauswahl_Anzeigen
+                    layoutControlGroupNavBar.Visibility = If(layoutControlGroupNavBar.Visibility = DevExpress.XtraLayout.Utils.LayoutVisibility.Never,
+                                                             DevExpress.XtraLayout.Utils.LayoutVisibility.Always, DevExpress.XtraLayout.Utils.LayoutVisibility.Never)
+                    splitterItem.Visibility = layoutControlGroupNavBar.Visibility
+                Case eMenuConstants._Anpassenneu
+                    Using frm As New NORNERIO.MultiBaseCS.Forms.frmModulkonfiguration(Optionen.AddInSettings)
+                        If frm.ShowDialog(Me) = DialogResult.OK Then
+                            For Each Group As DevExpress.XtraNavBar.NavBarGroup In NavBarControl.Groups
+                                Group.Visible = NavBarControlEx.Get_ModulVisible(CType(Group.Tag, eModule))
+                            Next
+                        End If
+                    End Using
                 Case eMenuConstants.Menu_NavBar_Position
                 Case eMenuConstants.Menu_NavBar_Zoomfaktor
                 Case eMenuConstants.Menu_Card_Template

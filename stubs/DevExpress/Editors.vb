@@ -171,6 +171,11 @@ Namespace DevExpress.XtraEditors
 End Namespace
 
 Namespace DevExpress.XtraLayout.Utils
+    Public Enum LayoutVisibility
+        Always = 0
+        Never = 1
+    End Enum
+
     Public Structure Padding
         Public Property Left As Integer
         Public Property Right As Integer
@@ -209,6 +214,20 @@ Namespace DevExpress.XtraLayout
         Public Property Enabled As Boolean = True
         Public Property BestFitWeight As Integer = 100
         Public Overridable Property Text As String
+        ''' <summary>Raised when an item is shown or hidden, so that the layouts place their items again.</summary>
+        Friend Shared Event VisibilityChanged As EventHandler
+        Private _Visibility As Utils.LayoutVisibility
+
+        Public Property Visibility As Utils.LayoutVisibility
+            Get
+                Return _Visibility
+            End Get
+            Set(value As Utils.LayoutVisibility)
+                _Visibility = value
+                RaiseEvent VisibilityChanged(Me, EventArgs.Empty)
+            End Set
+        End Property
+
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
         Public Sub EndInit() Implements ISupportInitialize.EndInit
@@ -289,17 +308,32 @@ Namespace DevExpress.XtraLayout
         Public Property AllowCustomization As Boolean
         Public ReadOnly Property OptionsCustomizationForm As New OptionsCustomizationForm
 
+        Public Sub New()
+            AddHandler BaseLayoutItem.VisibilityChanged, AddressOf Relayout
+        End Sub
+
+        Private Sub Relayout(sender As Object, e As EventArgs)
+            If Not IsDisposed Then PerformLayout()
+        End Sub
+
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            RemoveHandler BaseLayoutItem.VisibilityChanged, AddressOf Relayout
+            MyBase.Dispose(disposing)
+        End Sub
+
         Protected Overrides Sub OnLayout(e As LayoutEventArgs)
             MyBase.OnLayout(e)
             If Root IsNot Nothing Then Arrange(Root, ClientRectangle)
         End Sub
 
-        Private Sub Arrange(item As BaseLayoutItem, r As Rectangle)
+        Private Sub Arrange(item As BaseLayoutItem, r As Rectangle, Optional Hidden As Boolean = False)
+            Hidden = Hidden OrElse item.Visibility = Utils.LayoutVisibility.Never
             If TypeOf item Is LayoutControlItem Then
                 Dim c As Control = DirectCast(item, LayoutControlItem).Control
                 If c IsNot Nothing Then
                     c.Dock = DockStyle.None
                     c.Bounds = r
+                    c.Visible = Not Hidden
                 End If
                 Exit Sub
             End If
@@ -310,9 +344,21 @@ Namespace DevExpress.XtraLayout
                 g.Header.Bounds = New Rectangle(r.X, r.Y, r.Width, g.Header.Height)
                 r = New Rectangle(r.X, r.Y + g.Header.Height, r.Width, Math.Max(0, r.Height - g.Header.Height))
             End If
-            If g.Items.Count = 0 Then Exit Sub
-            Dim horizontal As Boolean = g.Items.Select(Function(i) i.Location.Y).Distinct().Count() = 1 AndAlso g.Items.Count > 1
-            Dim ordered = g.Items.OrderBy(Function(i) If(horizontal, i.Location.X, i.Location.Y)).ToList()
+            If Hidden Then
+                g.Header.Visible = False
+                For Each it In g.Items
+                    Arrange(it, Rectangle.Empty, True)
+                Next
+                Exit Sub
+            End If
+            g.Header.Visible = g.ShowsHeader
+            For Each it In g.Items.Where(Function(i) i.Visibility = Utils.LayoutVisibility.Never)
+                Arrange(it, Rectangle.Empty, True)
+            Next
+            Dim shown = g.Items.Where(Function(i) i.Visibility <> Utils.LayoutVisibility.Never).ToList()
+            If shown.Count = 0 Then Exit Sub
+            Dim horizontal As Boolean = shown.Select(Function(i) i.Location.Y).Distinct().Count() = 1 AndAlso shown.Count > 1
+            Dim ordered = shown.OrderBy(Function(i) If(horizontal, i.Location.X, i.Location.Y)).ToList()
             Dim pos As Integer = If(horizontal, r.X, r.Y)
             For n As Integer = 0 To ordered.Count - 1
                 Dim it As BaseLayoutItem = ordered(n)

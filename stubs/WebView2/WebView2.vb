@@ -54,6 +54,8 @@ Namespace Microsoft.Web.WebView2.WinForms
         Private ReadOnly _Address As New Label With {.Dock = DockStyle.Top, .Height = 22, .Name = "Address"}
         Private ReadOnly _Page As New TextBox With {.Dock = DockStyle.Fill, .Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .Name = "Page"}
         Private _Source As Uri
+        Private ReadOnly _Back As New Stack(Of Uri)
+        Private ReadOnly _Forward As New Stack(Of Uri)
 
         Public Property CreationProperties As CoreWebView2CreationProperties
         Public ReadOnly Property CoreWebView2 As Core.CoreWebView2
@@ -67,31 +69,75 @@ Namespace Microsoft.Web.WebView2.WinForms
             Controls.Add(_Address)
         End Sub
 
-        ''' <summary>Setting it navigates: the first time it also creates CoreWebView2.</summary>
+        ''' <summary>Setting it navigates: the first time it also creates CoreWebView2; the page left goes to the back history.</summary>
         Public Property Source As Uri
             Get
                 Return _Source
             End Get
             Set(value As Uri)
-                If _CoreWebView2 Is Nothing Then
-                    _CoreWebView2 = New Core.CoreWebView2
-                    RaiseEvent CoreWebView2InitializationCompleted(Me, New Core.CoreWebView2InitializationCompletedEventArgs)
+                Dim previous As Uri = _Source
+                If Navigate(value) AndAlso previous IsNot Nothing Then
+                    _Back.Push(previous)
+                    _Forward.Clear()
                 End If
-                Dim starting As New Core.CoreWebView2NavigationStartingEventArgs(value.AbsoluteUri)
-                RaiseEvent NavigationStarting(Me, starting)
-                If starting.Cancel Then Exit Property
-                _Source = value
-                _Address.Text = value.AbsoluteUri
-                Dim ok As Boolean = True
-                If value.IsFile Then
-                    ok = IO.File.Exists(value.LocalPath)
-                    _Page.Text = If(ok, IO.File.ReadAllText(value.LocalPath), "Datei nicht gefunden: " & value.LocalPath)
-                Else
-                    _Page.Text = ""
-                End If
-                _CoreWebView2.SetStatusBarText("")
-                RaiseEvent NavigationCompleted(Me, New Core.CoreWebView2NavigationCompletedEventArgs(ok))
             End Set
         End Property
+
+        Public ReadOnly Property CanGoBack As Boolean
+            Get
+                Return _Back.Count > 0
+            End Get
+        End Property
+
+        Public ReadOnly Property CanGoForward As Boolean
+            Get
+                Return _Forward.Count > 0
+            End Get
+        End Property
+
+        Public Sub GoBack()
+            If Not CanGoBack Then Exit Sub
+            Dim current As Uri = _Source
+            If Navigate(_Back.Peek()) Then
+                _Back.Pop()
+                _Forward.Push(current)
+            End If
+        End Sub
+
+        Public Sub GoForward()
+            If Not CanGoForward Then Exit Sub
+            Dim current As Uri = _Source
+            If Navigate(_Forward.Peek()) Then
+                _Forward.Pop()
+                _Back.Push(current)
+            End If
+        End Sub
+
+        Public Sub Reload()
+            If _Source IsNot Nothing Then Navigate(_Source)
+        End Sub
+
+        ''' <summary>Shows the address; False where the navigation was cancelled.</summary>
+        Private Function Navigate(value As Uri) As Boolean
+            If _CoreWebView2 Is Nothing Then
+                _CoreWebView2 = New Core.CoreWebView2
+                RaiseEvent CoreWebView2InitializationCompleted(Me, New Core.CoreWebView2InitializationCompletedEventArgs)
+            End If
+            Dim starting As New Core.CoreWebView2NavigationStartingEventArgs(value.AbsoluteUri)
+            RaiseEvent NavigationStarting(Me, starting)
+            If starting.Cancel Then Return False
+            _Source = value
+            _Address.Text = value.AbsoluteUri
+            Dim ok As Boolean = True
+            If value.IsFile Then
+                ok = IO.File.Exists(value.LocalPath)
+                _Page.Text = If(ok, IO.File.ReadAllText(value.LocalPath), "Datei nicht gefunden: " & value.LocalPath)
+            Else
+                _Page.Text = ""
+            End If
+            _CoreWebView2.SetStatusBarText("")
+            RaiseEvent NavigationCompleted(Me, New Core.CoreWebView2NavigationCompletedEventArgs(ok))
+            Return True
+        End Function
     End Class
 End Namespace

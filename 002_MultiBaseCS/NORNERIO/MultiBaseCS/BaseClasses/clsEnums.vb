@@ -28,7 +28,11 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             OnlineHelpHTML = OpenOnlineHelp
             OpenBeringungszentraleHiddensee = 1006
             BirdMigrationGIF = OpenBeringungszentraleHiddensee
+            MultiBaseCSCloud = 1007
             OptionsAccess = 1008
+            Browser_Reload = 1021
+            Browser_GoBack = 1022
+            Browser_GoForward = 1023
             Menu_Startseite = 551
             Menu_Explorer = 552
             Menu_Stammdaten = 553

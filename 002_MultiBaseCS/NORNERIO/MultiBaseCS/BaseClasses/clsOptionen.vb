@@ -88,6 +88,21 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Public Property IsShowModul_Fischkataster As Boolean = True
             Public Property IsShowModul_Monitoring As Boolean = True
             Public Property IsShowModul_TaxaPflege As Boolean = True
+
+            ''' <summary>The choice kept for the next start (registry, Settings\Module).</summary>
+            Public Sub New()
+                Dim Registry As New NORNERIO.Standard.BaseClasses.clsRegistry
+                For Each p In [GetType]().GetProperties()
+                    p.SetValue(Me, Registry.Get34uAppSetting("MultiBaseCS", "Settings\Module", p.Name, CStr(p.GetValue(Me))) = CStr(True))
+                Next
+            End Sub
+
+            Public Sub Store()
+                Dim Registry As New NORNERIO.Standard.BaseClasses.clsRegistry
+                For Each p In [GetType]().GetProperties()
+                    Registry.Save34uAppSetting("MultiBaseCS", "Settings\Module", p.Name, CStr(p.GetValue(Me)))
+                Next
+            End Sub
         End Class
 
         ''' <summary>Where the user works: the map type of the map dialogs.</summary>
