@@ -504,7 +504,9 @@ Namespace DevExpress.XtraNavBar
         Inherits Panel
         Implements ISupportInitialize
         Private ReadOnly _Content As New Panel With {.Dock = DockStyle.Fill}
-        Private ReadOnly _Headers As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.TopDown, .WrapContents = False, .AutoSize = True}
+        Private ReadOnly _Headers As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.TopDown, .WrapContents = False, .AutoScroll = True}
+        ''' <summary>The room the active group's items keep above the group buttons; beyond it the buttons scroll.</summary>
+        Private Const cMinContentHeight As Integer = 120
         Private ReadOnly _Caption As New Label With {.Dock = DockStyle.Top, .Height = 26, .TextAlign = ContentAlignment.MiddleLeft,
                                                       .Font = New Font(SystemFonts.DefaultFont.FontFamily, 10, FontStyle.Bold)}
         Private _ActiveGroup As NavBarGroup
@@ -571,6 +573,12 @@ Namespace DevExpress.XtraNavBar
                 _Headers.Controls.Add(b)
             Next
             _Headers.ResumeLayout()
+            FitHeaders()
+        End Sub
+
+        Private Sub FitHeaders()
+            Dim wanted As Integer = _Headers.Controls.Cast(Of Control)().Sum(Function(c) c.Height + c.Margin.Vertical) + 4
+            _Headers.Height = Math.Max(0, Math.Min(wanted, Height - _Caption.Height - cMinContentHeight))
         End Sub
 
         Protected Overrides Sub OnResize(e As EventArgs)
@@ -578,6 +586,7 @@ Namespace DevExpress.XtraNavBar
             For Each c As Control In _Headers.Controls
                 c.Width = Math.Max(100, Width - 6)
             Next
+            FitHeaders()
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
