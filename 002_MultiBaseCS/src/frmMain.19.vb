@@ -131,4 +131,12 @@ Partial Public Class frmMain
 
     End Sub
 
+    ''' <summary>An address chosen or confirmed in the ribbon's address box opens in the start page's browser.</summary>
+    Private Sub BrowserComboBox_EditValueChanged(sender As Object, e As EventArgs)
+
+        Dim URL As String = If(DirectCast(sender, DevExpress.XtraBars.BarEditItem).EditValue, "").ToString.Trim
+        If URL <> "" Then Browser_Navigate(URL)
+
+    End Sub
+
 End Class

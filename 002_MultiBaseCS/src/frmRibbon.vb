@@ -454,6 +454,9 @@ Partial Public Class frmMain
         _MainRibbon = New clsMainRibbon(RibbonControl, AddressOf Menu_Clicked, eAppType.Multi_Base_CS)
         _MainRibbon.PrepareMainRibbon()
         _MainRibbon.CreateRibbon()
+        Dim BrowserComboBox As BarEditItem = RibbonControl.Pages.Cast(Of DevExpress.XtraBars.Ribbon.RibbonPage)().SelectMany(Function(p) p.Groups.Cast(Of DevExpress.XtraBars.Ribbon.RibbonPageGroup)()).
+            SelectMany(Function(g) g.ItemLinks.Cast(Of BarItemLink)()).Select(Function(l) l.Item).OfType(Of BarEditItem)().First(Function(i) i.Name = "BrowserComboBox")
+        AddHandler BrowserComboBox.EditValueChanged, AddressOf BrowserComboBox_EditValueChanged
         _MainRibbon.CreateStatusBar(RibbonStatusBar)
 
         StartPosition = FormStartPosition.CenterScreen

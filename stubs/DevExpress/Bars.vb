@@ -174,6 +174,7 @@ Namespace DevExpress.XtraBars
         Private _EditValue As Object
         Public Property Edit As DevExpress.XtraEditors.Repository.RepositoryItem
         Public Property Width As Integer = 100
+        Public Event EditValueChanged As EventHandler
         Public Property EditValue As Object
             Get
                 Return _EditValue
@@ -181,6 +182,7 @@ Namespace DevExpress.XtraBars
             Set(value As Object)
                 _EditValue = value
                 OnChanged()
+                RaiseEvent EditValueChanged(Me, EventArgs.Empty)
             End Set
         End Property
     End Class

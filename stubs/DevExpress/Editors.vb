@@ -567,7 +567,7 @@ Namespace DevExpress.XtraNavBar
                 Dim group As NavBarGroup = g
                 Dim b As New Button With {.Text = g.Caption, .Image = g.ImageOptions.SmallImage, .ImageAlign = ContentAlignment.MiddleLeft,
                                           .TextAlign = ContentAlignment.MiddleLeft, .TextImageRelation = TextImageRelation.ImageBeforeText,
-                                          .Width = Math.Max(100, Width - 6), .Height = 24, .Margin = New Padding(1), .Name = "NavBarGroup_" & g.Name,
+                                          .Width = Math.Max(100, Width - 6 - SystemInformation.VerticalScrollBarWidth), .Height = 24, .Margin = New Padding(1), .Name = "NavBarGroup_" & g.Name,
                                           .Font = New Font(SystemFonts.DefaultFont, If(g Is _ActiveGroup, FontStyle.Bold, FontStyle.Regular))}
                 AddHandler b.Click, Sub() ActiveGroup = group
                 _Headers.Controls.Add(b)
@@ -584,7 +584,7 @@ Namespace DevExpress.XtraNavBar
         Protected Overrides Sub OnResize(e As EventArgs)
             MyBase.OnResize(e)
             For Each c As Control In _Headers.Controls
-                c.Width = Math.Max(100, Width - 6)
+                c.Width = Math.Max(100, Width - 6 - SystemInformation.VerticalScrollBarWidth)
             Next
             FitHeaders()
         End Sub

@@ -117,7 +117,13 @@ Namespace DevExpress.XtraBars.Ribbon
                 Dim combo = TryCast(ed.Edit, DevExpress.XtraEditors.Repository.RepositoryItemComboBox)
                 c = If(combo IsNot Nothing, New ComboBox With {.DataSource = combo.Items.ToList()}, New TextBox)
                 c.Width = ed.Width
-                AddHandler c.TextChanged, Sub() If c.Focused Then ed.EditValue = c.Text
+                If combo IsNot Nothing Then
+                    ' A combo's value is taken when an entry is chosen or the typed text is confirmed with Enter.
+                    AddHandler DirectCast(c, ComboBox).SelectionChangeCommitted, Sub() ed.EditValue = DirectCast(c, ComboBox).SelectedItem
+                    AddHandler c.KeyDown, Sub(s, e) If e.KeyCode = Keys.Enter Then ed.EditValue = c.Text
+                Else
+                    AddHandler c.TextChanged, Sub() If c.Focused Then ed.EditValue = c.Text
+                End If
             Else
                 Dim b As New CheckBox With {.Appearance = Appearance.Button, .AutoSize = True, .AutoCheck = False,
                                             .MinimumSize = New Size(0, 28)}

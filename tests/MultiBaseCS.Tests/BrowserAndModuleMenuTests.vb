@@ -49,6 +49,13 @@ Public Class BrowserAndModuleMenuTests
         Assert.That(Browser().Source, [Is].EqualTo(first))
         Click(Menu.Browser_GoForward)
         Assert.That(Browser().Source, [Is].EqualTo(New Uri(MultiBaseCS.DevEx.NavBar.cBrowserLink_MultiBaseCS)))
+
+        Dim addressBox = DialogAnswers.AllControls(_Form.RibbonControl).OfType(Of ComboBox)().Single(Function(c) c.Text.StartsWith("https://news."))
+        addressBox.Text = "news.example"
+        addressBox.Focus()
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(addressBox, {New KeyEventArgs(Keys.Enter)})
+        Application.DoEvents()
+        Assert.That(Browser().Source, [Is].EqualTo(New Uri("https://news.example")))
     End Sub
 
     <Test>
