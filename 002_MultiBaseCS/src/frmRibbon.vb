@@ -137,6 +137,7 @@ Partial Public Class frmMain
         _App.System.MainWindow = Me
         _App.System.HelpPathWeb = cHelpPathWeb
         _App.InitTimers()
+        _App.ReadLicense()
 
         _App.Version.Version_Major = My.Application.Info.Version.Major
         _App.Version.Version_Minor = My.Application.Info.Version.Minor

@@ -15,9 +15,7 @@ Public Class BrowserAndModuleMenuTests
     End Sub
 
     Private Sub OpenWindow()
-        _Form = New MultiBaseCS.frmMain
-        _Form.Show()
-        Application.DoEvents()
+        _Form = OpenMainWindow()
     End Sub
 
     <TearDown>

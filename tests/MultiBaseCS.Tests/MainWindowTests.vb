@@ -15,9 +15,7 @@ Public Class MainWindowTests
     Public Sub SetUp()
         _Con = TestDatabase.CreateMultiBaseCS("mbcs_main_test")
         TestDatabase.WriteINI("[Datenbank]", "Default_ConnectionString=" & _Con)
-        _Form = New MultiBaseCS.frmMain
-        _Form.Show()
-        Application.DoEvents()
+        _Form = OpenMainWindow()
     End Sub
 
     <TearDown>

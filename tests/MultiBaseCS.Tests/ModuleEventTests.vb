@@ -11,9 +11,7 @@ Public Class ModuleEventTests
     <SetUp>
     Public Sub SetUp()
         TestDatabase.WriteINI("[Datenbank]", "Default_ConnectionString=" & TestDatabase.CreateMultiBaseCS("mbcs_event_test"))
-        _Form = New MultiBaseCS.frmMain
-        _Form.Show()
-        Application.DoEvents()
+        _Form = OpenMainWindow()
     End Sub
 
     <TearDown>

@@ -97,4 +97,18 @@ Friend Module TestDatabase
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(file))
         IO.File.WriteAllLines(file, Lines)
     End Sub
+
+    ''' <summary>The texts of the dialogs the last OpenMainWindow answered (the licence message at start).</summary>
+    Public StartMessages As New List(Of String)
+
+    ''' <summary>Opens the main window as the program starts it; the dialogs it shows at start are closed.</summary>
+    Public Function OpenMainWindow() As MultiBaseCS.frmMain
+        Using answers As New DialogAnswers()
+            Dim form As New MultiBaseCS.frmMain
+            form.Show()
+            Application.DoEvents()
+            StartMessages = answers.Texts
+            Return form
+        End Using
+    End Function
 End Module

@@ -68,6 +68,40 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             RaiseEvent DataBaseUpdated()
         End Sub
 
+        ''' <summary>
+        ''' Reads the licence of the program from the licence database the settings file names: the
+        ''' licence status becomes Version.LicenseInfo; without a valid licence, or where the licence
+        ''' database cannot be read, ShowLicenseMessage gives the reason.
+        ''' </summary>
+        Public Sub ReadLicense()
+            Dim ConnectionString As String = Version.INIFileData.Default_ConnectionString_License
+            Dim Message As String
+            If ConnectionString = "" Then
+                Message = "Es ist keine Lizenzdatenbank eingerichtet (Default_ConnectionString_License in der INI-Datei)."
+            Else
+                Dim License As New clsDataBaseLicense(Version.AppTitle, 400)
+                AddHandler License.ShowLicenseMessage, Sub(Text) Message = Text
+                Message = ""
+                License.SetConnectionFromConnectionString(ConnectionString, False)
+                If License.Connection Is Nothing Then
+                    Message = "Die Lizenzdatenbank ist nicht erreichbar. " & Message
+                ElseIf Not License.CheckDataBaseStructure(False) Then
+                    Message = "Die Lizenzdatenbank enthält keine Lizenztabelle."
+                Else
+                    Try
+                        Version.LicenseInfo = License.License_Status()
+                        Message = If(License.ValidLicenses > 0, "", Version.LicenseInfo)
+                    Catch ex As DbException
+                        Message = "Die Lizenzen können nicht gelesen werden: " & ex.Message
+                    End Try
+                End If
+                License.Connection?.Dispose()
+            End If
+            If Message = "" Then Exit Sub
+            If Not Message.StartsWith("Lizenzstatus") Then Version.LicenseInfo = "Lizenzstatus: keine gültige Lizenz. " & Message
+            RaiseEvent ShowLicenseMessage(Message)
+        End Sub
+
         ''' <summary>This program has no timers of its own; the windows start theirs.</summary>
         Public Sub InitTimers()
         End Sub
@@ -222,7 +256,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         Public Property AppPath As String = ""
         ''' <summary>True in a build for the developers (a Debug build).</summary>
         Public Property Entwicklung As Boolean
-        Public Property LicenseInfo As String = "Lizenz: siehe MultiBaseCS Lizenzmanager"
+        Public Property LicenseInfo As String = ""
 
         Public ReadOnly Property Version As String
             Get

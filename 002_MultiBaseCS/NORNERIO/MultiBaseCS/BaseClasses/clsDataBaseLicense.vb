@@ -12,6 +12,8 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
     Public Class clsDataBaseLicense
         Private Const cRegistryKey As String = "Software\melrevik GmbH\MultiBaseCS\Lizenzdatenbank"
         Private Const cTable As String = "tblLizenz"
+        ''' <summary>The licence issuer's public key, which verifies the signature of a licence. It is not part of these sources, so no licence verifies here.</summary>
+        Private Shared ReadOnly IssuerKey As Global.System.Security.Cryptography.AsymmetricAlgorithm = Nothing
 
         Private ReadOnly _Product As String
         Private ReadOnly _ProductNumber As Integer
@@ -132,14 +134,14 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Return Cmd
         End Function
 
-        ''' <summary>True when the licence table exists; the result is kept in ConnectionChecked.</summary>
+        ''' <summary>True when the licence table exists with the column of the signed licence text; the result is kept in ConnectionChecked.</summary>
         Public Function CheckDataBaseStructure(ShowMessage As Boolean) As Boolean
             _ConnectionChecked = False
             If _Connection Is Nothing Then Return False
-            Using Cmd As DbCommand = CreateCommand("SELECT COUNT(*) FROM information_schema.tables WHERE lower(table_name) = lower(@p0)", cTable)
+            Using Cmd As DbCommand = CreateCommand("SELECT COUNT(*) FROM information_schema.columns WHERE lower(table_name) = lower(@p0) AND lower(column_name) = 'lizenztext'", cTable)
                 _ConnectionChecked = CInt(Cmd.ExecuteScalar()) > 0
             End Using
-            If ShowMessage AndAlso Not _ConnectionChecked Then RaiseEvent ShowLicenseMessage("Die Tabelle " & cTable & " fehlt in der Lizenzdatenbank.")
+            If ShowMessage AndAlso Not _ConnectionChecked Then RaiseEvent ShowLicenseMessage("Die Tabelle " & cTable & " fehlt in der Lizenzdatenbank oder ist unvollständig.")
             Return _ConnectionChecked
         End Function
 
@@ -147,7 +149,11 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             If _Connection Is Nothing Then Return False
             Try
                 Using Cmd As DbCommand = CreateCommand("CREATE TABLE IF NOT EXISTS " & cTable & " (GUID_License VARCHAR(38) PRIMARY KEY, Produkt VARCHAR(100) NOT NULL, " &
-                                                       "Lizenznehmer VARCHAR(255), GueltigBis DATE, Arbeitsplaetze INTEGER, DatumImport TIMESTAMP)")
+                                                       "Lizenznehmer VARCHAR(255), GueltigBis DATE, Arbeitsplaetze INTEGER, DatumImport TIMESTAMP, Lizenztext TEXT)")
+                    Cmd.ExecuteNonQuery()
+                End Using
+                ' A licence table of an earlier build gets the column of the signed licence text.
+                Using Cmd As DbCommand = CreateCommand("ALTER TABLE " & cTable & " ADD COLUMN IF NOT EXISTS Lizenztext TEXT")
                     Cmd.ExecuteNonQuery()
                 End Using
             Catch ex As Exception
@@ -157,20 +163,52 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Return CheckDataBaseStructure(False)
         End Function
 
-        ''' <summary>The licences of the product stored in the licence database, as text.</summary>
+        ''' <summary>
+        ''' The licences of the product stored in the licence database, as text. A licence counts only
+        ''' when the signed licence text it was stored from verifies and it has not expired.
+        ''' </summary>
         Public Function License_Status() As String
             Dim sb As New Text.StringBuilder
-            Using Cmd As DbCommand = CreateCommand("SELECT GUID_License, Lizenznehmer, GueltigBis, Arbeitsplaetze FROM " & cTable & " WHERE Produkt = @p0 ORDER BY GueltigBis", _Product)
+            Dim Valid As Integer = 0
+            Using Cmd As DbCommand = CreateCommand("SELECT GUID_License, Lizenznehmer, GueltigBis, Arbeitsplaetze, Lizenztext FROM " & cTable & " WHERE Produkt = @p0 ORDER BY GueltigBis", _Product)
                 Using r As DbDataReader = Cmd.ExecuteReader()
                     While r.Read()
+                        Dim IsValid As Boolean = IsLicenseVerified(If(IsDBNull(r(4)), "", r(4).ToString())) AndAlso (IsDBNull(r(2)) OrElse CDate(r(2)) >= Today)
+                        If IsValid Then Valid += 1
                         sb.Append("Lizenzschlüssel: " & r(0).ToString() & vbNewLine & "Lizenznehmer: " & r(1).ToString() & vbNewLine &
                                   "Gültig bis: " & If(IsDBNull(r(2)), "unbegrenzt", CDate(r(2)).ToShortDateString()) & vbNewLine &
-                                  "Arbeitsplätze: " & r(3).ToString() & vbNewLine)
+                                  "Arbeitsplätze: " & r(3).ToString() & vbNewLine &
+                                  If(IsValid, "Die Lizenz ist gültig.", "Die Lizenz ist nicht gültig: ihre Signatur ist nicht verifiziert oder sie ist abgelaufen.") & vbNewLine)
                     End While
                 End Using
             End Using
+            _ValidLicenses = Valid
             If sb.Length = 0 Then Return "Lizenzstatus: Es ist keine Lizenz für " & _Product & " vorhanden."
-            Return "Lizenzstatus:" & vbNewLine & sb.ToString()
+            Return "Lizenzstatus:" & vbNewLine & sb.ToString() & If(Valid = 0, "Es ist keine gültige Lizenz für " & _Product & " vorhanden.", "")
+        End Function
+
+        ''' <summary>The number of valid licences found by the last License_Status.</summary>
+        Public ReadOnly Property ValidLicenses As Integer
+            Get
+                Return _ValidLicenses
+            End Get
+        End Property
+        Private _ValidLicenses As Integer
+
+        ''' <summary>True where the licence text carries a signature that the issuer's key verifies.</summary>
+        Public Shared Function IsLicenseVerified(LicenseText As String) As Boolean
+            If IssuerKey Is Nothing OrElse LicenseText = "" Then Return False
+            Dim Doc As New Xml.XmlDocument With {.PreserveWhitespace = True}
+            Try
+                Doc.LoadXml(LicenseText)
+            Catch ex As Xml.XmlException
+                Return False
+            End Try
+            Dim Signature As Xml.XmlNodeList = Doc.GetElementsByTagName("Signature")
+            If Signature.Count = 0 Then Return False
+            Dim Signed As New Global.System.Security.Cryptography.Xml.SignedXml(Doc)
+            Signed.LoadXml(CType(Signature(0), Xml.XmlElement))
+            Return Signed.CheckSignature(IssuerKey)
         End Function
 
         Private ReadOnly Property ConnectionBuilder As NpgsqlConnectionStringBuilder
@@ -266,8 +304,8 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         End Function
 
         ''' <summary>
-        ''' A licence is stored only when its signature by the licence issuer can be verified. The
-        ''' issuer's public key is not part of these sources, so no licence passes here.
+        ''' A licence is stored, with the signed text it came in, only when its signature by the licence
+        ''' issuer verifies (IsLicenseVerified); its fields are the elements named as the table's columns.
         ''' </summary>
         Private Function StoreLicense(LicenseText As String) As Boolean
             Dim Doc As New Xml.XmlDocument
@@ -279,10 +317,19 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             End Try
             If Doc.GetElementsByTagName("Signature").Count = 0 Then
                 RaiseEvent ShowLicenseMessage("Die Lizenzdatei ist nicht signiert und wird abgelehnt.")
-            Else
-                RaiseEvent ShowLicenseMessage("Die Signatur der Lizenzdatei kann nicht verifiziert werden; die Lizenz wird abgelehnt.")
+                Return False
             End If
-            Return False
+            If Not IsLicenseVerified(LicenseText) Then
+                RaiseEvent ShowLicenseMessage("Die Signatur der Lizenzdatei kann nicht verifiziert werden; die Lizenz wird abgelehnt.")
+                Return False
+            End If
+            Dim Field = Function(Name As String) Doc.GetElementsByTagName(Name).Item(0)?.InnerText
+            Using Cmd As DbCommand = CreateCommand("INSERT INTO " & cTable & " (GUID_License, Produkt, Lizenznehmer, GueltigBis, Arbeitsplaetze, DatumImport, Lizenztext) " &
+                                                   "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)", Field("GUID_License"), _Product, Field("Lizenznehmer"),
+                                                   If(Field("GueltigBis") Is Nothing, CObj(DBNull.Value), CDate(Field("GueltigBis"))), CInt(Val(Field("Arbeitsplaetze"))), Now, LicenseText)
+                Cmd.ExecuteNonQuery()
+            End Using
+            Return True
         End Function
     End Class
 End Namespace
