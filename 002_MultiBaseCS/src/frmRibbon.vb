@@ -560,6 +560,32 @@ Partial Public Class frmMain
                     End If
                 Case eBundeslaender.Baden_Wuerttemberg To eBundeslaender.Berlin
                     SetBundesland(CType(Tag, eBundeslaender))
+                Case eMenuConstants.Eingabe_Speichern
+                    _Eingabe?.Store()
+                Case eMenuConstants.Eingabe_Abbrechen, eMenuConstants.Eingabe_Rueckgaengig
+                    _Eingabe?.Undo()
+                Case eMenuConstants.Eingabe_Duplizieren
+                    _Eingabe?.Duplicate()
+                Case eMenuConstants.Eingabe_Loeschen
+                    If _Eingabe IsNot Nothing AndAlso MessageBox.Show(Me, "Möchten Sie die aktuelle Beobachtung in den Papierkorb verschieben?", _App.Version.AppTitle,
+                                                                      MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
+                        _Eingabe.Delete()
+                    End If
+                Case eMenuConstants.Eingabe_Aktualisieren
+                    _Eingabe?.ReloadData(True)
+                Case eMenuConstants.Eingabe_OrteUndGebiete
+                    StoreAndSelect_Modul(eModule.OrteUndGebiete)
+                Case eMenuConstants.Eingabe_Artensteckbrief
+                    Browser_Navigate(NavBarControlEx.GetBrowserLink(eMenuConstants.OpenArtensteckbrief))
+                Case eMenuConstants.Eingabe_Schreibschutz
+                    If _Eingabe IsNot Nothing Then _Eingabe.IsWriteProtected = _MainRibbon.Eingabe_Schreibschutz.Down
+                Case eMenuConstants.Navigation_Erste To eMenuConstants.Navigation_Letzte
+                    ' Erste, Vorher, Nächste, Letzte in the order of their numbers.
+                    _Eingabe?.Navigate({eNavigation.GoTo_First, eNavigation.Up, eNavigation.Down, eNavigation.GoTo_Last}(Tag - eMenuConstants.Navigation_Erste), Optionen.ViewSettings.IsExcludeAddInData)
+                Case eMenuConstants.Artenauswahl_NachArt To eMenuConstants.Artenauswahl_NachDeutschenName_W
+                    ' The entries follow clsEnums.eArtDisplayModus from NachArt (1) on.
+                    Optionen.Options.ArtDisplayModus = CType(Tag - eMenuConstants.Artenauswahl_NachArt + 1, eArtDisplayModus)
+                    _Eingabe?.RefreshCombo_Arten()
                 Case eMenuConstants.MultiBaseCSCloud
                     Browser_Navigate(NavBarControlEx.GetBrowserLink(eMenuConstants.OpenWebsite))
                 Case eMenuConstants.Browser_Reload

@@ -207,6 +207,12 @@ Namespace DevExpress.XtraBars
         Inherits BarBaseButtonItem
         Public Property ButtonStyle As BarButtonStyle
 
+        ''' <summary>A check button changes its state before it reports the click.</summary>
+        Public Overrides Sub PerformClick()
+            If Enabled AndAlso ButtonStyle = BarButtonStyle.Check Then Down = Not Down
+            MyBase.PerformClick()
+        End Sub
+
         Friend Overrides Function CreateLink() As BarItemLink
             Return New BarButtonItemLink(Me)
         End Function

@@ -50,7 +50,10 @@ Public Class ModuleEventTests
     Public Sub ImportSearch_OpensTheListFilteredToTheImport()
         Dim importe = OpenModule(Menu.Menu_Importe)
         Dim guid As String = System.Guid.NewGuid().ToString()
-        Raise(importe, "SearchBeobachtungen", New List(Of String) From {guid})
+        Using answers As New DialogAnswers(DialogAnswers.Click("OK"))
+            Raise(importe, "SearchBeobachtungen", New List(Of String) From {guid})
+            Assert.That(answers.Texts, Has.Count.EqualTo(1), "the note that no observation matches")
+        End Using
         Dim liste = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of ctlListe)().Single()
         Assert.That(liste.Parent.Visible, [Is].True)
         Assert.That(liste.FilterText, Does.Contain(guid))

@@ -4,7 +4,8 @@
 CREATE TABLE IF NOT EXISTS tblBenutzer (
     Login varchar(100) PRIMARY KEY,
     Benutzername varchar(255),
-    Benutzergruppe integer
+    Benutzergruppe integer,
+    UserSQL text                          -- the user's own condition on the observations (tblDaten)
 );
 
 -- The error log (clsApplication.AddErrorLog).
@@ -24,4 +25,49 @@ CREATE TABLE IF NOT EXISTS tblFehlerprotokoll (
 CREATE TABLE IF NOT EXISTS tblUserRefList (
     ID_URef integer PRIMARY KEY,
     ItemValue varchar(255)
+);
+
+-- Species (clsArt, the species choice of the input and the species search).
+CREATE TABLE IF NOT EXISTS tblArten (
+    ID_Art serial PRIMARY KEY,
+    ID_Kategorie integer,                 -- clsEnums.eKategorie
+    SystemCode varchar(50),
+    Art_Wissenschaftlich varchar(255),
+    Art_Wissenschaftlich_Autor varchar(255),
+    Art_Subgenus varchar(255),
+    Art_Subgenus_Autor varchar(255),
+    Art_Deutsch varchar(255)
+);
+
+-- Observers.
+CREATE TABLE IF NOT EXISTS tblBeobachter (
+    GUID_Beobachter varchar(38) PRIMARY KEY,
+    Name varchar(255) NOT NULL
+);
+
+-- Places.
+CREATE TABLE IF NOT EXISTS tblGeometrie (
+    GUID_Ort varchar(38) PRIMARY KEY,
+    Ortsbezeichnung varchar(255) NOT NULL
+);
+
+-- Observations. A deleted observation stays in the recycle bin (Flag_Deleted).
+CREATE TABLE IF NOT EXISTS tblDaten (
+    ID_Daten serial UNIQUE,
+    GUID_Daten varchar(38) PRIMARY KEY,
+    ID_Kategorie integer,
+    ID_Art integer REFERENCES tblArten (ID_Art),
+    Datum date,
+    GUID_Beobachter varchar(38) REFERENCES tblBeobachter (GUID_Beobachter),
+    GUID_Ort varchar(38) REFERENCES tblGeometrie (GUID_Ort),
+    Anzahl integer,
+    Bemerkung text,
+    GUID_Group varchar(38),               -- the group the observation belongs to
+    ID_AddIn integer NOT NULL DEFAULT 0,  -- clsEnums.eAddInType of an add-in record
+    Ringnummer varchar(50),
+    GUID_Import varchar(38),
+    Flag_Deleted boolean NOT NULL DEFAULT false,
+    Flag_Geschuetzt boolean NOT NULL DEFAULT false,
+    Flag_Intern boolean NOT NULL DEFAULT false,
+    Flag_Falsch boolean NOT NULL DEFAULT false
 );

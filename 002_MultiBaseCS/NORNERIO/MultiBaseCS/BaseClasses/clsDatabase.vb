@@ -53,6 +53,36 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Return New NORNERIO.Standard.Components.clsAccess().DLookup(OLEDBConnection, Field, Table, Where, Nothing, OLEDBTransaction, True)
         End Function
 
+        ''' <summary>A command on the program's connection whose values @p0, @p1, ... are passed as parameters.</summary>
+        Public Function CreateCommand(SQL As String, ParamArray Values() As Object) As DbCommand
+            Dim cmd As DbCommand = OLEDBConnection.CreateCommand()
+            cmd.CommandText = SQL
+            cmd.Transaction = OLEDBTransaction
+            For i As Integer = 0 To Values.Length - 1
+                Dim param As DbParameter = cmd.CreateParameter()
+                param.ParameterName = "@p" & i
+                param.Value = If(Values(i), DBNull.Value)
+                cmd.Parameters.Add(param)
+            Next
+            Return cmd
+        End Function
+
+        ''' <summary>The rows of a query with parameter values (see CreateCommand).</summary>
+        Public Function GetDataTable(SQL As String, ParamArray Values() As Object) As DataTable
+            Dim table As New DataTable
+            Using cmd As DbCommand = CreateCommand(SQL, Values), reader As DbDataReader = cmd.ExecuteReader()
+                table.Load(reader)
+            End Using
+            Return table
+        End Function
+
+        ''' <summary>Runs a statement with parameter values (see CreateCommand); returns the number of rows changed.</summary>
+        Public Function Execute(SQL As String, ParamArray Values() As Object) As Integer
+            Using cmd As DbCommand = CreateCommand(SQL, Values)
+                Return cmd.ExecuteNonQuery()
+            End Using
+        End Function
+
         Public Function GetDataset(SQL As String) As DataSet
             Return New NORNERIO.Standard.Components.clsAccess With {.Connection = OLEDBConnection}.gDS(SQL)
         End Function
@@ -81,24 +111,33 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
 
         Friend Sub Load(Database As clsDatabase)
             Using cmd As DbCommand = Database.OLEDBConnection.CreateCommand()
-                cmd.CommandText = "SELECT current_user, b.Benutzername, b.Benutzergruppe FROM (SELECT 1) AS x " &
+                cmd.CommandText = "SELECT current_user, b.Benutzername, b.Benutzergruppe, b.UserSQL FROM (SELECT 1) AS x " &
                                   "LEFT JOIN tblBenutzer AS b ON lower(b.Login) = lower(current_user)"
                 Using r As DbDataReader = cmd.ExecuteReader()
                     r.Read()
                     Login = r.GetString(0)
                     UserName = If(r.IsDBNull(1), Login, r.GetString(1))
                     If Not r.IsDBNull(2) Then UserGroup = CType(r.GetInt32(2), clsEnums.eUserGroup)
+                    UserSQL = If(r.IsDBNull(3), "", r.GetString(3))
                 End Using
             End Using
         End Sub
 
+        ''' <summary>The condition on the observations the administrator set for this user (tblBenutzer.UserSQL).</summary>
+        Public Property UserSQL As String = ""
+
         ''' <summary>
-        ''' The user's own restriction of the observation list, as an SQL condition. Users of this program
-        ''' have none, so the condition is empty.
+        ''' The user's restrictions of the observation list, as an SQL condition ("" for none): the user's own
+        ''' condition unless DisableUserSQL, only protected observations, no internal ones, no false ones.
         ''' </summary>
         Public Function UserWhereClause(DisableUserSQL As Boolean, OnlyProtected As Boolean, NoIntern As Boolean, NoFalse As Boolean,
                                         Bundesland As eBundeslaender) As String
-            Return ""
+            Dim Conditions As New List(Of String)
+            If Not DisableUserSQL AndAlso UserSQL.Trim() <> "" Then Conditions.Add("(" & UserSQL & ")")
+            If OnlyProtected Then Conditions.Add("tblDaten.Flag_Geschuetzt = true")
+            If NoIntern Then Conditions.Add("tblDaten.Flag_Intern = false")
+            If NoFalse Then Conditions.Add("tblDaten.Flag_Falsch = false")
+            Return String.Join(" AND ", Conditions)
         End Function
     End Class
 

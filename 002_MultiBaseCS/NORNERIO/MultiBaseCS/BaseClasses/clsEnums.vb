@@ -118,7 +118,22 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             MB_BIEValidator = 181
             MB_Localizer = 182
             MB_LocImpOrt = 183
+            Eingabe_Speichern = 2201
+            Eingabe_Abbrechen = 2202
+            Eingabe_Duplizieren = 2203
+            Eingabe_Rueckgaengig = 2204
+            Eingabe_Loeschen = 2205
+            Eingabe_Aktualisieren = 2206
+            Eingabe_OrteUndGebiete = 2207
             Map_ShowOccurrencePoint = 2208
+            Eingabe_Artensteckbrief = 2210
+            Eingabe_Schreibschutz = 2226
+            Navigation_Erste = 2250
+            Navigation_Vorher = 2251
+            Navigation_Naechste = 2252
+            Navigation_Letzte = 2253
+            Artenauswahl_NachArt = 30301
+            Artenauswahl_NachDeutschenName_W = 30307
             frmTools_BeringungsObs_Karten_Auswahl = 2215
             Map_FileBased = 2217
             Map_WebTileServer_EPSG3857 = 2219
@@ -256,6 +271,8 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             GoTo_Position = 0
             Up = 1
             Down = 2
+            GoTo_First = 3
+            GoTo_Last = 4
         End Enum
 
         Public Enum eAddInType

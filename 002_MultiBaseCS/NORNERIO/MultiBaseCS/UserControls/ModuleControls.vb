@@ -30,60 +30,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
     End Class
 
-    Public Class ctlListe
-        Inherits ctlModul
-        Public Event ListLoaded(Title As String, BackCommand As String)
-        Public Event SelectionChanged()
-        Public Event ShowAddIn(GUID_Daten As String, ID_AddIn As Integer)
-        Public Event ShowEingabe(GUID_Daten As String)
-        Public Event ShowOrt(GUID_Ort As String)
-        Public Event ShowInOverViewMap(Beobachtungen As List(Of clsBeobachtungData))
-        Public Event ShowMasterDataSQL()
-        Public Event AddToEtikettendruck(GUIDs_Daten As List(Of String))
-        Public Event ShowInMap(GUID_Daten As String, GUID_Ort As String)
-        Public Event RunUserCode(Prozedur As String)
-        Public Property CanShowFilterBar As Boolean
-        Public Property MaxListCount As Integer
-        Public Property FilterText As String = ""
-        Public Property NoFalse As Boolean
-        Public Property NoIntern As Boolean
-        Public Property OnlyProtected As Boolean
-        Public Property DisableUserSQL As Boolean
-        Public Property MustReload As Boolean
-        Public Property NumFilteredRows As Integer
-        Public Property NumSelected As Integer
-        Public Property FilterDescription As String = ""
-        Public Property WhereClause As String = ""
-        Public Property LastServerResponseTime As Double
-        Public Property TrefferText As String = ""
-        Public Sub New()
-            MyBase.New("Liste")
-        End Sub
-        Public Sub RefreshList(Reload As Boolean, MaxCount As Integer, ShowWait As Boolean)
-        End Sub
-        ''' <summary>The observations the filter lets through, and those the user selected.</summary>
-        Public Property FilterItems As New List(Of clsBeobachtungData)
-        Public Property SelectedListItems As New List(Of clsBeobachtungData)
-        Public ReadOnly Property FilterItems_List As List(Of String)
-            Get
-                Return FilterItems.Select(Function(i) i.GUID_Daten).ToList()
-            End Get
-        End Property
-        Public Property IsShowSQLFilter As Boolean
-        Public Property NumRecordsAll As Integer
-        ''' <summary>The value of a column in the selected row (Nothing where no row is selected).</summary>
-        Public ReadOnly Property SelectedValues(Column As String) As Object
-            Get
-                Return Nothing
-            End Get
-        End Property
-        Public Sub SetFilter(Modus As clsBeobachtungenList.eFilterModus, FilterText As String, Optional Description As String = "", Optional BackCommand As String = "", Optional NoMessage As Boolean = False)
-            Me.FilterText = FilterText
-        End Sub
-        Public Sub RefreshDesign()
-        End Sub
-    End Class
-
     Public Class ctlZusatzmodule
         Inherits ctlModul
         Public Event AddInTypeChanged()
@@ -320,60 +266,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub ZoomToProviderExtent()
         End Sub
         Public Sub RefreshMap(Reload As Boolean, ZoomToExtent As Boolean, ShowWait As Boolean)
-        End Sub
-    End Class
-
-    Public Class ctlEingabe
-        Inherits ctlModul
-        Public Event ShowDescriptionText()
-        Public Event LockStatusChanged()
-        Public Property IsWriteProtected As Boolean
-        Public Property DescriptionText As String = ""
-        Public Sub New()
-            MyBase.New("Eingabe")
-        End Sub
-        Public Sub Navigate(Navigation As clsEnums.eNavigation, IsExcludeAddInData As Boolean)
-        End Sub
-        Public Sub ReloadData(Reload As Boolean)
-        End Sub
-        ''' <summary>Starts a new observation of the category, group and special group.</summary>
-        Public Sub AddNew(ID_Kategorie As Integer, ID_Gruppe As Integer, ID_SpezielleGruppe As Integer)
-        End Sub
-        Public Sub Daten_Details_RefreshButtons()
-        End Sub
-        Public Property GUID_Daten As String = ""
-        Public Property ID_Daten As Integer
-        Public Property Beobachtung_IsNew As Boolean
-        Public Sub Set_Fundpunkt(X As Double, Y As Double, Toleranz As clsEnums.eToleranz, Genauigkeit As Integer)
-        End Sub
-        Public Sub RefreshMap()
-        End Sub
-        Public Sub RefreshDesign()
-        End Sub
-        Public Sub RefreshDataFundpunkt(X As Double, Y As Double)
-        End Sub
-        Public Sub RefreshData(Reload As Boolean)
-        End Sub
-        Public Sub RefreshCombo_Arten()
-        End Sub
-        Public Sub ReLoadCombos()
-        End Sub
-    End Class
-
-    Public Class ctlGruppe
-        Inherits ctlModul
-        Public Property IsWriteProtected As Boolean
-        Public Sub New()
-            MyBase.New("Gruppenansicht")
-        End Sub
-        Public Property GUID_Group As String = ""
-        Public Sub Set_Fundpunkt(X As Double, Y As Double, Toleranz As clsEnums.eToleranz, Genauigkeit As Integer)
-        End Sub
-        Public Sub RefreshDesign()
-        End Sub
-        Public Sub Navigate(Navigation As clsEnums.eNavigation, IsExcludeAddInData As Boolean)
-        End Sub
-        Public Sub RefreshData(Reload As Boolean)
         End Sub
     End Class
 

@@ -1,0 +1,479 @@
+Imports NORNERIO.MultiBaseCS.BaseClasses
+
+Namespace NORNERIO.MultiBaseCS.UserControls
+    ''' <summary>
+    ''' The list of the observations (tblDaten) with their species, observer and place: at most MaxListCount
+    ''' rows, filtered by FilterText and by the user's restrictions. A double click opens an observation, the
+    ''' context menu holds the other actions on the selected rows.
+    ''' </summary>
+    Public Class ctlListe
+        Inherits ctlModul
+        Public Event ListLoaded(Title As String, BackCommand As String)
+        Public Event SelectionChanged()
+        Public Event ShowAddIn(GUID_Daten As String, ID_AddIn As Integer)
+        Public Event ShowEingabe(GUID_Daten As String)
+        Public Event ShowOrt(GUID_Ort As String)
+        Public Event ShowInOverViewMap(Beobachtungen As List(Of clsBeobachtungData))
+        Public Event ShowMasterDataSQL()
+        Public Event AddToEtikettendruck(GUIDs_Daten As List(Of String))
+        Public Event ShowInMap(GUID_Daten As String, GUID_Ort As String)
+        Public Event RunUserCode(Prozedur As String)
+
+        Private Const cSelect As String = "SELECT tblDaten.ID_Daten, tblArten.Art_Wissenschaftlich AS Art, tblArten.Art_Deutsch AS ""Deutscher Name"", tblDaten.Datum, " &
+            "tblBeobachter.Name AS Beobachter, tblGeometrie.Ortsbezeichnung AS Ort, tblDaten.Anzahl, tblDaten.Bemerkung, " &
+            "tblDaten.GUID_Daten, tblDaten.GUID_Ort, tblDaten.GUID_Group, tblDaten.ID_AddIn FROM tblDaten " &
+            "LEFT JOIN tblArten ON tblArten.ID_Art = tblDaten.ID_Art LEFT JOIN tblBeobachter ON tblBeobachter.GUID_Beobachter = tblDaten.GUID_Beobachter " &
+            "LEFT JOIN tblGeometrie ON tblGeometrie.GUID_Ort = tblDaten.GUID_Ort "
+        Private ReadOnly _Grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .AllowUserToDeleteRows = False,
+                                                         .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .Name = "gridBeobachtungen"}
+        Private ReadOnly _Menu As New ContextMenuStrip
+
+        Public Property CanShowFilterBar As Boolean
+        Public Property MaxListCount As Integer
+        ''' <summary>The filter of the list as a WHERE clause ("WHERE " for none).</summary>
+        Public Property FilterText As String = "WHERE "
+        Public Property FilterDescription As String = ""
+        Public Property NoFalse As Boolean
+        Public Property NoIntern As Boolean
+        Public Property OnlyProtected As Boolean
+        Public Property DisableUserSQL As Boolean
+        Public Property IsShowSQLFilter As Boolean
+        Public Property MustReload As Boolean
+        Public Property NumRecordsAll As Integer
+        Public Property NumFilteredRows As Integer
+        Public Property NumSelected As Integer
+        ''' <summary>The condition the list was last loaded with, filter and restrictions together.</summary>
+        Public Property WhereClause As String = ""
+        Public Property LastServerResponseTime As Double
+        Public Property TrefferText As String = ""
+        ''' <summary>The observations the filter lets through, and those the user selected.</summary>
+        Public Property FilterItems As New List(Of clsBeobachtungData)
+        Public Property SelectedListItems As New List(Of clsBeobachtungData)
+
+        Public Sub New()
+            MyBase.New("Liste")
+            Controls.Add(_Grid)
+            _Grid.BringToFront()
+            _Grid.ContextMenuStrip = _Menu
+            _Menu.Items.Add("Beobachtung öffnen", Nothing, Sub() OpenSelected())
+            _Menu.Items.Add("Ort anzeigen", Nothing, Sub() If SelectedValues("GUID_Ort") IsNot Nothing Then RaiseEvent ShowOrt(SelectedValues("GUID_Ort").ToString()))
+            _Menu.Items.Add("In der Karte anzeigen", Nothing, Sub() If SelectedValues("GUID_Daten") IsNot Nothing Then RaiseEvent ShowInMap(SelectedValues("GUID_Daten").ToString(), Standard.Components.NZ(SelectedValues("GUID_Ort"), "").ToString()))
+            _Menu.Items.Add("Ausgewählte in der Übersichtskarte zeichnen", Nothing, Sub() RaiseEvent ShowInOverViewMap(SelectedListItems))
+            _Menu.Items.Add("Ausgewählte zum Etikettendruck hinzufügen", Nothing, Sub() RaiseEvent AddToEtikettendruck(SelectedListItems.Select(Function(b) b.GUID_Daten).ToList()))
+            _Menu.Items.Add("Stammdaten der Filterabfrage anzeigen", Nothing, Sub() RaiseEvent ShowMasterDataSQL())
+            ' The keys stay in the rows for the actions but are not shown.
+            AddHandler _Grid.DataBindingComplete, Sub()
+                                                      For Each Column As DataGridViewColumn In _Grid.Columns
+                                                          Column.Visible = Not {"GUID_Daten", "GUID_Ort", "GUID_Group", "ID_AddIn"}.Contains(Column.Name)
+                                                      Next
+                                                  End Sub
+            AddHandler _Grid.CellDoubleClick, Sub(sender, e) If e.RowIndex >= 0 Then OpenSelected()
+            AddHandler _Grid.SelectionChanged, Sub()
+                                                   SelectedListItems = _Grid.SelectedRows.Cast(Of DataGridViewRow)().OrderBy(Function(r) r.Index).Select(Function(r) ToData(r)).ToList()
+                                                   NumSelected = SelectedListItems.Count
+                                                   RaiseEvent SelectionChanged()
+                                               End Sub
+        End Sub
+
+        Private Shared Function ToData(Row As DataGridViewRow) As clsBeobachtungData
+            Return New clsBeobachtungData With {.GUID_Daten = Row.Cells("GUID_Daten").Value.ToString(), .ID_Daten = CInt(Row.Cells("ID_Daten").Value)}
+        End Function
+
+        ''' <summary>Opens the selected observation: in its add-in where it belongs to one, else in the input.</summary>
+        Private Sub OpenSelected()
+            If SelectedValues("GUID_Daten") Is Nothing Then Exit Sub
+            Dim ID_AddIn As Integer = CInt(Standard.Components.NZ(SelectedValues("ID_AddIn"), 0))
+            If ID_AddIn > 0 Then
+                RaiseEvent ShowAddIn(SelectedValues("GUID_Daten").ToString(), ID_AddIn)
+            Else
+                RaiseEvent ShowEingabe(SelectedValues("GUID_Daten").ToString())
+            End If
+        End Sub
+
+        ''' <summary>The value of a column in the selected row (Nothing where no row is selected).</summary>
+        Public ReadOnly Property SelectedValues(Column As String) As Object
+            Get
+                If _Grid.CurrentRow Is Nothing OrElse Not _Grid.Columns.Contains(Column) Then Return Nothing
+                Dim Value As Object = _Grid.CurrentRow.Cells(Column).Value
+                Return If(Value Is DBNull.Value, Nothing, Value)
+            End Get
+        End Property
+
+        Public ReadOnly Property FilterItems_List As List(Of String)
+            Get
+                Return FilterItems.Select(Function(i) i.GUID_Daten).ToList()
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Filters the list: Modus tells what FilterText holds (a condition, a species' system code, the
+        ''' keys of imports); Description names the filter in the title.
+        ''' </summary>
+        Public Sub SetFilter(Modus As clsBeobachtungenList.eFilterModus, FilterText As String, Optional Description As String = "", Optional BackCommand As String = "", Optional NoMessage As Boolean = False)
+            Dim Condition As String
+            Select Case Modus
+                Case clsBeobachtungenList.eFilterModus.mFilterText
+                    Condition = System.Text.RegularExpressions.Regex.Replace(FilterText.Trim(), "^WHERE\b", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase).Trim()
+                Case clsBeobachtungenList.eFilterModus.ArtenSQL
+                    Condition = "tblArten.SystemCode = '" & FilterText.Replace("'", "''") & "'"
+                Case clsBeobachtungenList.eFilterModus.ArtSQLChilds
+                    Condition = "tblArten.SystemCode LIKE '" & FilterText.Replace("'", "''") & "%'"
+                Case clsBeobachtungenList.eFilterModus.BeobachtungenImport,
+                     clsBeobachtungenList.eFilterModus.KorrekturElementeNachImport,
+                     clsBeobachtungenList.eFilterModus.KorrekturInformationenNachImport
+                    Condition = "tblDaten.GUID_Import IN (" & FilterText & ")"
+                Case clsBeobachtungenList.eFilterModus.BeobachtungenRingnummern
+                    Condition = "tblDaten.Ringnummer IN (SELECT Ringnummer FROM tblDaten WHERE GUID_Import IN (" & FilterText & "))"
+                Case Else
+                    Condition = FilterText.Trim()
+            End Select
+            Me.FilterText = "WHERE " & Condition
+            FilterDescription = If(Description <> "", Description, Condition)
+            RefreshList(True, 0, False)
+            If NumFilteredRows = 0 AndAlso Not NoMessage Then Application.ShowMsgBox_Info("Es sind keine Beobachtungen vorhanden, die dem Filter entsprechen.")
+        End Sub
+
+        ''' <summary>Loads the observations anew; Timeout (seconds, 0 = the database's) bounds the query.</summary>
+        Public Sub RefreshList(Reload As Boolean, Timeout As Integer, ShowWait As Boolean)
+            Dim Conditions As New List(Of String) From {"tblDaten.Flag_Deleted = false"}
+            Dim Filter As String = System.Text.RegularExpressions.Regex.Replace(FilterText.Trim(), "^WHERE\b", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase).Trim()
+            If Filter <> "" Then Conditions.Add("(" & Filter & ")")
+            Dim UserWhere As String = Application.User.UserWhereClause(DisableUserSQL, OnlyProtected, NoIntern, NoFalse, Application.System.Bundesland)
+            If UserWhere.Trim() <> "" Then Conditions.Add("(" & UserWhere & ")")
+            WhereClause = String.Join(" AND ", Conditions)
+
+            Dim Watch As Stopwatch = Stopwatch.StartNew()
+            Dim Table As DataTable
+            Try
+                NumRecordsAll = CInt(Query("SELECT COUNT(*) FROM tblDaten WHERE Flag_Deleted = false", Timeout).Rows(0)(0))
+                Dim All As DataTable = Query(cSelect & "WHERE " & WhereClause & " ORDER BY tblDaten.ID_Daten", Timeout)
+                FilterItems = All.Rows.Cast(Of DataRow)().Select(Function(r) New clsBeobachtungData With {.GUID_Daten = r("GUID_Daten").ToString(), .ID_Daten = CInt(r("ID_Daten"))}).ToList()
+                NumFilteredRows = All.Rows.Count
+                Table = All.Clone()
+                For Each Row As DataRow In All.Rows.Cast(Of DataRow)().Take(If(MaxListCount > 0, MaxListCount, Integer.MaxValue))
+                    Table.ImportRow(Row)
+                Next
+            Catch ex As Data.Common.DbException
+                Application.ShowMsgBox_Error("Die Beobachtungen können nicht geladen werden: " & ex.Message)
+                Exit Sub
+            End Try
+            LastServerResponseTime = Watch.Elapsed.TotalSeconds
+
+            _Grid.DataSource = Table
+            TrefferText = NumFilteredRows & " von " & NumRecordsAll & " Beobachtungen" & If(Table.Rows.Count < NumFilteredRows, " (" & Table.Rows.Count & " angezeigt)", "")
+            MustReload = False
+            RaiseEvent ListLoaded("Liste: " & TrefferText & If(Filter <> "", " - Filter: " & If(FilterDescription <> "", FilterDescription, Filter), ""), "")
+        End Sub
+
+        Private Function Query(SQL As String, Timeout As Integer) As DataTable
+            Dim Table As New DataTable
+            Using cmd As Data.Common.DbCommand = Application.Database.CreateCommand(SQL)
+                If Timeout > 0 Then cmd.CommandTimeout = Timeout
+                Table.Load(cmd.ExecuteReader())
+            End Using
+            Return Table
+        End Function
+
+        Public Sub RefreshDesign()
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' One observation in a form: species, date, observer, place, count and remark, with the navigation
+    ''' through the observations, new entries, storing, undo, duplicating and deleting (to the recycle bin).
+    ''' </summary>
+    Public Class ctlEingabe
+        Inherits ctlModul
+        Public Event ShowDescriptionText()
+        Public Event LockStatusChanged()
+
+        Private ReadOnly _Form As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoScroll = True, .Padding = New Padding(12, 40, 12, 12)}
+        Private ReadOnly _Kategorie As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 300, .Name = "cboKategorie"}
+        Private ReadOnly _Art As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 300, .Name = "cboArt"}
+        Private ReadOnly _Datum As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Width = 150, .Name = "dtpDatum"}
+        Private ReadOnly _Beobachter As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 300, .Name = "cboBeobachter"}
+        Private ReadOnly _Ort As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 300, .Name = "cboOrt"}
+        Private ReadOnly _Anzahl As New NumericUpDown With {.Maximum = 1000000, .Width = 100, .Name = "numAnzahl"}
+        Private ReadOnly _Bemerkung As New TextBox With {.Multiline = True, .Width = 300, .Height = 60, .Name = "txtBemerkung"}
+        Private ReadOnly _Kopf As New Label With {.AutoSize = True, .Name = "lblBeobachtung"}
+        Private _IDs As New List(Of String)
+        Private _IsWriteProtected As Boolean
+        Private _DescriptionText As String = ""
+
+        Public Property GUID_Group As String = ""
+        Public Property ID_Daten As Integer
+        Public Property Beobachtung_IsNew As Boolean
+
+        Public Sub New()
+            MyBase.New("Eingabe")
+            _Kategorie.Items.AddRange([Enum].GetValues(GetType(clsEnums.eKategorie)).Cast(Of clsEnums.eKategorie)().Where(Function(k) k > 0).Cast(Of Object)().ToArray())
+            AddHandler _Kategorie.Format, Sub(sender, e) e.Value = clsEnums.GetEnumDescription(CType(e.ListItem, clsEnums.eKategorie))
+            AddHandler _Kategorie.SelectedIndexChanged, Sub() RefreshCombo_Arten()
+            For Each Field In {({"Kategorie", _Kategorie}), ({"Art *", _Art}), ({"Datum", _Datum}), ({"Beobachter", _Beobachter}), ({"Ort", _Ort}), ({"Anzahl", _Anzahl}), ({"Bemerkung", _Bemerkung})}
+                _Form.Controls.Add(New Label With {.Text = CStr(Field(0)), .AutoSize = True, .Margin = New Padding(3, 6, 3, 3)})
+                _Form.Controls.Add(CType(Field(1), Control))
+            Next
+            _Form.Controls.Add(_Kopf)
+            _Form.SetColumnSpan(_Kopf, 2)
+            Controls.Add(_Form)
+            _Form.BringToFront()
+        End Sub
+
+        ''' <summary>The observation shown; setting it loads that observation.</summary>
+        Public Property GUID_Daten As String
+            Get
+                Return If(_IDs.Count > 0 AndAlso Position >= 0 AndAlso Not Beobachtung_IsNew, _IDs(Position), _GUID_New)
+            End Get
+            Set(value As String)
+                LoadIDs()
+                Position = _IDs.IndexOf(value)
+                LoadRecord()
+            End Set
+        End Property
+        Private _GUID_New As String = ""
+        Private Position As Integer = -1
+
+        ''' <summary>While set, nothing can be stored or deleted.</summary>
+        Public Property IsWriteProtected As Boolean
+            Get
+                Return _IsWriteProtected
+            End Get
+            Set(value As Boolean)
+                _IsWriteProtected = value
+                For Each c As Control In _Form.Controls
+                    If Not TypeOf c Is Label Then c.Enabled = Not value
+                Next
+                RaiseEvent LockStatusChanged()
+            End Set
+        End Property
+
+        ''' <summary>The line describing the observation shown ("Beobachtung 2 von 5").</summary>
+        Public Property DescriptionText As String
+            Get
+                Return _DescriptionText
+            End Get
+            Set(value As String)
+                _DescriptionText = value
+                _Kopf.Text = value
+                RaiseEvent ShowDescriptionText()
+            End Set
+        End Property
+
+        Private Sub LoadIDs()
+            _IDs = Application.Database.GetDataTable("SELECT GUID_Daten FROM tblDaten WHERE Flag_Deleted = false ORDER BY ID_Daten").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToList()
+        End Sub
+
+        Public Sub Navigate(Navigation As clsEnums.eNavigation, IsExcludeAddInData As Boolean)
+            LoadIDs()
+            If _Art.Items.Count = 0 Then ReLoadCombos()
+            Select Case Navigation
+                Case clsEnums.eNavigation.GoTo_First : Position = 0
+                Case clsEnums.eNavigation.GoTo_Last : Position = _IDs.Count - 1
+                Case clsEnums.eNavigation.Up : Position = Math.Max(0, Position - 1)
+                Case clsEnums.eNavigation.Down : Position = Math.Min(_IDs.Count - 1, Position + 1)
+                Case Else : If Position < 0 OrElse Position >= _IDs.Count Then Position = _IDs.Count - 1
+            End Select
+            LoadRecord()
+        End Sub
+
+        Private Sub LoadRecord()
+            Beobachtung_IsNew = False
+            If Position < 0 OrElse Position >= _IDs.Count Then
+                AddNew(clsEnums.eKategorie.Saeugetiere, 0, 0)
+                Exit Sub
+            End If
+            If _Art.Items.Count = 0 Then ReLoadCombos()
+            Dim Row As DataRow = Application.Database.GetDataTable("SELECT * FROM tblDaten WHERE GUID_Daten = @p0", _IDs(Position)).Rows(0)
+            ID_Daten = CInt(Row("ID_Daten"))
+            GUID_Group = Standard.Components.NZ(Row("GUID_Group"), "").ToString()
+            _Kategorie.SelectedItem = CType(CInt(Standard.Components.NZ(Row("ID_Kategorie"), 1)), clsEnums.eKategorie)
+            SelectValue(_Art, Row("ID_Art"))
+            _Datum.Value = CDate(Standard.Components.NZ(Row("Datum"), Today))
+            SelectValue(_Beobachter, Row("GUID_Beobachter"))
+            SelectValue(_Ort, Row("GUID_Ort"))
+            _Anzahl.Value = CDec(Standard.Components.NZ(Row("Anzahl"), 0))
+            _Bemerkung.Text = Standard.Components.NZ(Row("Bemerkung"), "").ToString()
+            DescriptionText = "Beobachtung " & (Position + 1) & " von " & _IDs.Count & " (ID " & ID_Daten & ")"
+        End Sub
+
+        Private Shared Sub SelectValue(Combo As ComboBox, Value As Object)
+            Combo.SelectedValue = If(Value Is DBNull.Value, Nothing, Value)
+            If Value Is DBNull.Value Then Combo.SelectedIndex = -1
+        End Sub
+
+        ''' <summary>Starts a new observation of the category (1 to 7) in the group of the one shown when ID_Gruppe is set.</summary>
+        Public Sub AddNew(ID_Kategorie As Integer, ID_Gruppe As Integer, ID_SpezielleGruppe As Integer)
+            If _Art.Items.Count = 0 Then ReLoadCombos()
+            Beobachtung_IsNew = True
+            _GUID_New = Guid.NewGuid().ToString()
+            ID_Daten = 0
+            If ID_Gruppe = 0 Then GUID_Group = ""
+            _Kategorie.SelectedItem = CType(If(ID_Kategorie > 0, ID_Kategorie, 1), clsEnums.eKategorie)
+            _Art.SelectedIndex = -1
+            _Datum.Value = Today
+            _Anzahl.Value = 1
+            _Bemerkung.Text = ""
+            DescriptionText = "Neue Beobachtung"
+        End Sub
+
+        ''' <summary>Stores the observation shown; the species is required. False where nothing was stored.</summary>
+        Public Function Store() As Boolean
+            If IsWriteProtected Then
+                Application.ShowMsgBox_Error("Die Eingabe ist schreibgeschützt; die Beobachtung wird nicht gespeichert.")
+                Return False
+            End If
+            If _Art.SelectedValue Is Nothing Then
+                Application.ShowMsgBox_Error("Bitte wählen Sie eine Art aus; ohne Art kann die Beobachtung nicht gespeichert werden.")
+                Return False
+            End If
+            Dim Values As Object() = {GUID_Daten, CInt(_Kategorie.SelectedItem), _Art.SelectedValue, _Datum.Value.Date, _Beobachter.SelectedValue, _Ort.SelectedValue,
+                                      CInt(_Anzahl.Value), _Bemerkung.Text, If(GUID_Group = "", Nothing, GUID_Group)}
+            If Beobachtung_IsNew Then
+                Application.Database.Execute("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Datum, GUID_Beobachter, GUID_Ort, Anzahl, Bemerkung, GUID_Group) " &
+                                             "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8)", Values)
+            Else
+                Application.Database.Execute("UPDATE tblDaten SET ID_Kategorie = @p1, ID_Art = @p2, Datum = @p3, GUID_Beobachter = @p4, GUID_Ort = @p5, Anzahl = @p6, " &
+                                             "Bemerkung = @p7, GUID_Group = @p8 WHERE GUID_Daten = @p0", Values)
+            End If
+            GUID_Daten = CStr(Values(0))
+            Return True
+        End Function
+
+        ''' <summary>Discards the changes: shows the stored state of the observation again.</summary>
+        Public Sub Undo()
+            If Beobachtung_IsNew Then Navigate(clsEnums.eNavigation.GoTo_Position, False) Else LoadRecord()
+        End Sub
+
+        ''' <summary>A new observation with the values of the one shown, not yet stored.</summary>
+        Public Sub Duplicate()
+            Beobachtung_IsNew = True
+            _GUID_New = Guid.NewGuid().ToString()
+            ID_Daten = 0
+            DescriptionText = "Neue Beobachtung (Kopie)"
+        End Sub
+
+        ''' <summary>Moves the observation shown to the recycle bin (Flag_Deleted).</summary>
+        Public Function Delete() As Boolean
+            If IsWriteProtected Then
+                Application.ShowMsgBox_Error("Die Eingabe ist schreibgeschützt; die Beobachtung wird nicht gelöscht.")
+                Return False
+            End If
+            If Beobachtung_IsNew Then Return False
+            Application.Database.Execute("UPDATE tblDaten SET Flag_Deleted = true WHERE GUID_Daten = @p0", GUID_Daten)
+            Navigate(clsEnums.eNavigation.GoTo_Position, False)
+            Return True
+        End Function
+
+        Public Sub ReloadData(Reload As Boolean)
+            ReLoadCombos()
+            If Beobachtung_IsNew Then Exit Sub
+            Dim Current As String = GUID_Daten
+            LoadIDs()
+            Position = _IDs.IndexOf(Current)
+            Navigate(clsEnums.eNavigation.GoTo_Position, False)
+        End Sub
+
+        ''' <summary>Fills the choice lists: species of the category, observers and places.</summary>
+        Public Sub ReLoadCombos()
+            Fill(_Beobachter, "SELECT GUID_Beobachter AS Wert, Name AS Text FROM tblBeobachter ORDER BY Name")
+            Fill(_Ort, "SELECT GUID_Ort AS Wert, Ortsbezeichnung AS Text FROM tblGeometrie ORDER BY Ortsbezeichnung")
+            RefreshCombo_Arten()
+        End Sub
+
+        Public Sub RefreshCombo_Arten()
+            If Application Is Nothing OrElse _Kategorie.SelectedItem Is Nothing Then
+                If Application IsNot Nothing Then Fill(_Art, "SELECT ID_Art AS Wert, Art_Wissenschaftlich AS Text FROM tblArten ORDER BY Art_Wissenschaftlich")
+                Exit Sub
+            End If
+            Dim Current As Object = _Art.SelectedValue
+            Dim Text As String
+            Select Case Application.Optionen.Options.ArtDisplayModus
+                Case clsEnums.eArtDisplayModus.NachName_V_Art_W, clsEnums.eArtDisplayModus.NachDeutschenName_W
+                    Text = "COALESCE(Art_Deutsch || ' - ', '') || Art_Wissenschaftlich"
+                Case clsEnums.eArtDisplayModus.NachDeutschenName_V
+                    Text = "COALESCE(Art_Deutsch, Art_Wissenschaftlich)"
+                Case clsEnums.eArtDisplayModus.NachName_W_Art_V, clsEnums.eArtDisplayModus.NachArt_Name_V, clsEnums.eArtDisplayModus.NachArt_Name_W
+                    Text = "Art_Wissenschaftlich || COALESCE(' - ' || Art_Deutsch, '')"
+                Case Else
+                    Text = "Art_Wissenschaftlich"
+            End Select
+            Fill(_Art, "SELECT ID_Art AS Wert, " & Text & " AS Text FROM tblArten WHERE ID_Kategorie = @p0 ORDER BY 2", CInt(_Kategorie.SelectedItem))
+            If Current IsNot Nothing Then _Art.SelectedValue = Current
+        End Sub
+
+        Private Sub Fill(Combo As ComboBox, SQL As String, ParamArray Values() As Object)
+            Combo.DataSource = Nothing
+            Combo.DisplayMember = "Text"
+            Combo.ValueMember = "Wert"
+            Combo.DataSource = Application.Database.GetDataTable(SQL, Values)
+            Combo.SelectedIndex = -1
+        End Sub
+
+        Public Sub Daten_Details_RefreshButtons()
+        End Sub
+        Public Sub Set_Fundpunkt(X As Double, Y As Double, Toleranz As clsEnums.eToleranz, Genauigkeit As Integer)
+        End Sub
+        Public Sub RefreshMap()
+        End Sub
+        Public Sub RefreshDesign()
+        End Sub
+        Public Sub RefreshDataFundpunkt(X As Double, Y As Double)
+        End Sub
+        Public Sub RefreshData(Reload As Boolean)
+            ReloadData(Reload)
+        End Sub
+    End Class
+
+    ''' <summary>The observations of one group (tblDaten.GUID_Group); navigating moves from group to group.</summary>
+    Public Class ctlGruppe
+        Inherits ctlModul
+        Private ReadOnly _Grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .Name = "gridGruppe"}
+        Private _GUID_Group As String = ""
+        Public Property IsWriteProtected As Boolean
+
+        Public Sub New()
+            MyBase.New("Gruppenansicht")
+            Controls.Add(_Grid)
+            _Grid.BringToFront()
+        End Sub
+
+        Public Property GUID_Group As String
+            Get
+                Return _GUID_Group
+            End Get
+            Set(value As String)
+                _GUID_Group = value
+                RefreshData(True)
+            End Set
+        End Property
+
+        Public Sub Navigate(Navigation As clsEnums.eNavigation, IsExcludeAddInData As Boolean)
+            Dim Groups As List(Of String) = Application.Database.GetDataTable("SELECT DISTINCT GUID_Group FROM tblDaten WHERE GUID_Group IS NOT NULL AND Flag_Deleted = false ORDER BY GUID_Group").
+                Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToList()
+            If Groups.Count = 0 Then
+                GUID_Group = ""
+                Exit Sub
+            End If
+            Dim Index As Integer = Groups.IndexOf(_GUID_Group)
+            Select Case Navigation
+                Case clsEnums.eNavigation.GoTo_First : Index = 0
+                Case clsEnums.eNavigation.GoTo_Last : Index = Groups.Count - 1
+                Case clsEnums.eNavigation.Up : Index = Math.Max(0, Index - 1)
+                Case clsEnums.eNavigation.Down : Index = Math.Min(Groups.Count - 1, Index + 1)
+                Case Else : If Index < 0 Then Index = 0
+            End Select
+            GUID_Group = Groups(Index)
+        End Sub
+
+        Public Sub RefreshData(Reload As Boolean)
+            If Application Is Nothing Then Exit Sub
+            _Grid.DataSource = Application.Database.GetDataTable("SELECT tblDaten.ID_Daten, tblArten.Art_Wissenschaftlich AS Art, tblDaten.Datum, tblDaten.Anzahl, tblDaten.Bemerkung " &
+                "FROM tblDaten LEFT JOIN tblArten ON tblArten.ID_Art = tblDaten.ID_Art WHERE tblDaten.GUID_Group = @p0 AND tblDaten.Flag_Deleted = false ORDER BY tblDaten.ID_Daten", _GUID_Group)
+        End Sub
+
+        Public Sub Set_Fundpunkt(X As Double, Y As Double, Toleranz As clsEnums.eToleranz, Genauigkeit As Integer)
+        End Sub
+        Public Sub RefreshDesign()
+        End Sub
+    End Class
+End Namespace
