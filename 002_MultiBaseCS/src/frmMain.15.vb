@@ -424,7 +424,7 @@ Partial Public Class frmMain
     ' ShortcutBar
 #Region "ShortcutBar"
 
-    Private Sub ShortcutBar_ShowInMap(ByVal ExportModus As clsEnums.eDataSourceMode, ByVal ZielModul As ShortcutBar.eModule, ByVal LayerName As String, ByVal Color As eFundpunkte, ByVal GisColor As Drawing.Color, ByVal nSize As Integer)
+    Private Sub ShortcutBar_ShowInMap(ByVal ExportModus As clsEnums.eDataSourceMode, ByVal ZielModul As ShortcutBar.eModule, ByVal LayerName As String, ByVal Color As eFundpunkte, ByVal GisColor As Drawing.Color, ByVal nSize As Integer) Handles _ShortcutBar.ShowInMap
 
         Dim BeoCount As Integer
 

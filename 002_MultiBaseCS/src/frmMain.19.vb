@@ -139,4 +139,11 @@ Partial Public Class frmMain
 
     End Sub
 
+    ''' <summary>The nav bar's "Beobachtungen filtern" opens the query of the observations.</summary>
+    Private Sub NavBarControlEx_MenuClickedEx(sender As Object, e As EventArgs) Handles NavBarControlEx.MenuClickedEx
+
+        If TypeOf sender Is DevExpress.XtraNavBar.NavBarItem AndAlso DirectCast(sender, DevExpress.XtraNavBar.NavBarItem).Name = "BeobachtungenFiltern" Then DoQueryDetails()
+
+    End Sub
+
 End Class

@@ -427,6 +427,10 @@ Namespace DevExpress.XtraNavBar
         Public Sub New(caption As String)
             Me.Caption = caption
         End Sub
+        Public Event LinkClicked As EventHandler
+        Friend Sub PerformClick()
+            RaiseEvent LinkClicked(Me, EventArgs.Empty)
+        End Sub
     End Class
 
     Public Class NavBarGroupControlContainer
@@ -552,7 +556,10 @@ Namespace DevExpress.XtraNavBar
             Else
                 Dim list As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .FlowDirection = FlowDirection.TopDown}
                 For Each item As NavBarItem In _ActiveGroup.ItemLinks
-                    list.Controls.Add(New LinkLabel With {.Text = item.Caption, .AutoSize = True})
+                    Dim link As New LinkLabel With {.Text = item.Caption, .AutoSize = True, .Name = "NavBarItem_" & item.Name}
+                    Dim clicked As NavBarItem = item
+                    AddHandler link.LinkClicked, Sub() clicked.PerformClick()
+                    list.Controls.Add(link)
                 Next
                 _Content.Controls.Add(list)
             End If

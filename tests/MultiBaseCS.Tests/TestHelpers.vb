@@ -22,7 +22,7 @@ Friend Class DialogAnswers
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Modal OrElse _Handled.Contains(f) OrElse Not f.Visible Then Continue For
             _Handled.Add(f)
-            Texts.Add(String.Join(" | ", AllControls(f).OfType(Of Label)().Select(Function(l) l.Text)))
+            Texts.Add(String.Join(" | ", AllControls(f).OfType(Of Label)().Select(Function(l) l.Text)) & " [" & f.GetType().Name & ": " & f.Text & "]")
             If _Answers.Count > 0 Then _Answers.Dequeue()(f) Else f.Close()
         Next
     End Sub

@@ -160,6 +160,10 @@ Namespace DevEx
       End Select
     End Sub
 
+    Private Sub _NavBarEingabe_AddNew(ID_Kategorie As Integer) Handles _NavBarEingabe.AddNew
+      DoEingabeAddNew(ID_Kategorie, ShortcutBar.eModule.Eingabe)
+    End Sub
+
     ''' <summary>Starts a new entry as the nav bar's new-entry links do: in a group, or in the input with the category Index (1 to 7).</summary>
     Public Sub DoEingabeAddNew(ByVal Index As Integer, ByVal Modul As ShortcutBar.eModule)
       If Modul = ShortcutBar.eModule.Gruppen Then
@@ -354,11 +358,15 @@ Namespace DevEx
             ' group. A link alone would have no item behind it.
             Dim item As New DevExpress.XtraNavBar.NavBarItem("Beobachtungen filtern")
             item.Name = "BeobachtungenFiltern"
+            AddHandler item.LinkClicked, Sub(sender, e) RaiseEvent MenuClickedEx(sender, e)
             _NavBarControl.Items.Add(item)
             NavBarGroup.ItemLinks.Add(item)
 
             item = New DevExpress.XtraNavBar.NavBarItem("Beobachtungen zeichnen")
             item.Name = "BeobachtungenZeichnen"
+            ' Draws the filtered observations as a layer of the map.
+            AddHandler item.LinkClicked, Sub() RaiseEvent ShowInMap(BaseClasses.clsEnums.eDataSourceMode.Filter, ShortcutBar.eModule.Karte, "Beobachtungen",
+                                                                    NORNERIO.Standard.RessourcenFiles.eFundpunkte.kreisSchwarz, Color.Empty, 10)
             _NavBarControl.Items.Add(item)
             NavBarGroup.ItemLinks.Add(item)
 

@@ -333,11 +333,12 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         Public Enum eKategorie
             <Description("Alle")> Alle = -1
             <Description("Keine")> NONE = 0
-            <Description("Säugetiere")> Saeugetiere = 1
-            <Description("Vögel")> Voegel = 2
-            <Description("Reptilien")> Reptilien = 3
-            <Description("Amphibien")> Amphibien = 4
-            <Description("Fische")> Fische = 5
+            <Description("Amphibien / Reptilien")> Amphibien = 1
+            Reptilien = Amphibien
+            <Description("Fische")> Fische = 2
+            <Description("Vögel")> Voegel = 3
+            <Description("Säugetiere")> Saeugetiere = 4
+            <Description("Wirbellose")> Wirbellose = 5
             <Description("Pflanzen")> Pflanzen = 6
             <Description("Pilze")> Pilze = 7
         End Enum

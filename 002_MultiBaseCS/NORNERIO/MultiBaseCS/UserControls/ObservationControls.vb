@@ -19,9 +19,11 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Event ShowInMap(GUID_Daten As String, GUID_Ort As String)
         Public Event RunUserCode(Prozedur As String)
 
-        Private Const cSelect As String = "SELECT tblDaten.ID_Daten, tblArten.Art_Wissenschaftlich AS Art, tblArten.Art_Deutsch AS ""Deutscher Name"", tblDaten.Datum, " &
-            "tblBeobachter.Name AS Beobachter, tblGeometrie.Ortsbezeichnung AS Ort, tblDaten.Anzahl, tblDaten.Bemerkung, " &
-            "tblDaten.GUID_Daten, tblDaten.GUID_Ort, tblDaten.GUID_Group, tblDaten.ID_AddIn FROM tblDaten " &
+        ''' <summary>The columns of the list; the names are quoted, as PostgreSQL would otherwise give them in lower case.</summary>
+        Private Const cSelect As String = "SELECT tblDaten.ID_Daten AS ""ID_Daten"", tblArten.Art_Wissenschaftlich AS ""Art"", tblArten.Art_Deutsch AS ""Deutscher Name"", " &
+            "tblDaten.Datum AS ""Datum"", tblBeobachter.Name AS ""Beobachter"", tblGeometrie.Ortsbezeichnung AS ""Ort"", tblDaten.Anzahl AS ""Anzahl"", " &
+            "tblDaten.Bemerkung AS ""Bemerkung"", tblDaten.GUID_Daten AS ""GUID_Daten"", tblDaten.GUID_Ort AS ""GUID_Ort"", tblDaten.GUID_Group AS ""GUID_Group"", " &
+            "tblDaten.ID_AddIn AS ""ID_AddIn"" FROM tblDaten " &
             "LEFT JOIN tblArten ON tblArten.ID_Art = tblDaten.ID_Art LEFT JOIN tblBeobachter ON tblBeobachter.GUID_Beobachter = tblDaten.GUID_Beobachter " &
             "LEFT JOIN tblGeometrie ON tblGeometrie.GUID_Ort = tblDaten.GUID_Ort "
         Private ReadOnly _Grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .AllowUserToDeleteRows = False,
@@ -188,7 +190,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Event LockStatusChanged()
 
         Private ReadOnly _Form As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoScroll = True, .Padding = New Padding(12, 40, 12, 12)}
-        Private ReadOnly _Kategorie As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 300, .Name = "cboKategorie"}
+        ''' <summary>The categories are numbered as the nav bar's new-entry buttons (1 Amphibien / Reptilien to 7 Pilze).</summary>
+        Private ReadOnly _Kategorie As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 300, .Name = "cboKategorie", .FormattingEnabled = True}
         Private ReadOnly _Art As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 300, .Name = "cboArt"}
         Private ReadOnly _Datum As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Width = 150, .Name = "dtpDatum"}
         Private ReadOnly _Beobachter As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 300, .Name = "cboBeobachter"}
@@ -206,7 +209,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         Public Sub New()
             MyBase.New("Eingabe")
-            _Kategorie.Items.AddRange([Enum].GetValues(GetType(clsEnums.eKategorie)).Cast(Of clsEnums.eKategorie)().Where(Function(k) k > 0).Cast(Of Object)().ToArray())
+            _Kategorie.Items.AddRange([Enum].GetValues(GetType(clsEnums.eKategorie)).Cast(Of clsEnums.eKategorie)().Where(Function(k) k > 0).Distinct().Cast(Of Object)().ToArray())
             AddHandler _Kategorie.Format, Sub(sender, e) e.Value = clsEnums.GetEnumDescription(CType(e.ListItem, clsEnums.eKategorie))
             AddHandler _Kategorie.SelectedIndexChanged, Sub() RefreshCombo_Arten()
             For Each Field In {({"Kategorie", _Kategorie}), ({"Art *", _Art}), ({"Datum", _Datum}), ({"Beobachter", _Beobachter}), ({"Ort", _Ort}), ({"Anzahl", _Anzahl}), ({"Bemerkung", _Bemerkung})}
@@ -279,7 +282,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Private Sub LoadRecord()
             Beobachtung_IsNew = False
             If Position < 0 OrElse Position >= _IDs.Count Then
-                AddNew(clsEnums.eKategorie.Saeugetiere, 0, 0)
+                AddNew(clsEnums.eKategorie.Amphibien, 0, 0)
                 Exit Sub
             End If
             If _Art.Items.Count = 0 Then ReLoadCombos()
@@ -297,8 +300,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
 
         Private Shared Sub SelectValue(Combo As ComboBox, Value As Object)
-            Combo.SelectedValue = If(Value Is DBNull.Value, Nothing, Value)
-            If Value Is DBNull.Value Then Combo.SelectedIndex = -1
+            If Value Is DBNull.Value Then Combo.SelectedIndex = -1 Else Combo.SelectedValue = Value
         End Sub
 
         ''' <summary>Starts a new observation of the category (1 to 7) in the group of the one shown when ID_Gruppe is set.</summary>
@@ -467,7 +469,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         Public Sub RefreshData(Reload As Boolean)
             If Application Is Nothing Then Exit Sub
-            _Grid.DataSource = Application.Database.GetDataTable("SELECT tblDaten.ID_Daten, tblArten.Art_Wissenschaftlich AS Art, tblDaten.Datum, tblDaten.Anzahl, tblDaten.Bemerkung " &
+            _Grid.DataSource = Application.Database.GetDataTable("SELECT tblDaten.ID_Daten AS ""ID_Daten"", tblArten.Art_Wissenschaftlich AS ""Art"", tblDaten.Datum AS ""Datum"", tblDaten.Anzahl AS ""Anzahl"", tblDaten.Bemerkung AS ""Bemerkung"" " &
                 "FROM tblDaten LEFT JOIN tblArten ON tblArten.ID_Art = tblDaten.ID_Art WHERE tblDaten.GUID_Group = @p0 AND tblDaten.Flag_Deleted = false ORDER BY tblDaten.ID_Daten", _GUID_Group)
         End Sub
 

@@ -1,0 +1,145 @@
+Imports NORNERIO.MultiBaseCS.UserControls
+Imports NUnit.Framework
+Imports Menu = NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eMenuConstants
+
+''' <summary>The observation modules: list, input and group view.</summary>
+<TestFixture, Apartment(Threading.ApartmentState.STA), NonParallelizable>
+Public Class ObservationTests
+    Private _Con As String
+    Private _Form As MultiBaseCS.frmMain
+
+    <SetUp>
+    Public Sub SetUp()
+        _Con = TestDatabase.CreateMultiBaseCS("mbcs_observation_test")
+        Sql("INSERT INTO tblArten (ID_Kategorie, SystemCode, Art_Wissenschaftlich, Art_Deutsch) VALUES (4, 'M01', 'Myotis myotis', 'Großes Mausohr'), (3, 'V01', 'Parus major', 'Kohlmeise')")
+        Sql("INSERT INTO tblBeobachter VALUES ('b1', 'Anna Muster')")
+        TestDatabase.WriteINI("[Datenbank]", "Default_ConnectionString=" & _Con)
+    End Sub
+
+    <TearDown>
+    Public Sub TearDown()
+        _Form?.Dispose()
+    End Sub
+
+    Private Function Sql(Statement As String) As Object
+        Using con As New Npgsql.NpgsqlConnection(_Con)
+            con.Open()
+            Using cmd As New Npgsql.NpgsqlCommand(Statement, con)
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    Private Sub Click(Id As Integer)
+        _Form.RibbonControl.Items.First(Function(i) i.Id = Id).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    Private Function Control(Of T As Control)(Name As String) As T
+        Return DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of T)().First(Function(c) c.Name = Name)
+    End Function
+
+    Private Shared Function Answer(Result As DialogResult) As Action(Of Form)
+        Return Sub(f)
+                   Dim Button = DialogAnswers.AllControls(f).OfType(Of Button)().FirstOrDefault(Function(b) b.DialogResult = Result OrElse b.Text.Replace("&", "") = Result.ToString())
+                   If Button IsNot Nothing Then Button.PerformClick() Else f.DialogResult = Result
+               End Sub
+    End Function
+
+    ''' <summary>A new Säugetiere observation of Myotis myotis entered in the input and stored.</summary>
+    Private Sub EnterObservation(Bemerkung As String)
+        DirectCast(DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "cmdKategorie4"), Button).PerformClick()
+        Application.DoEvents()
+        Control(Of ComboBox)("cboArt").SelectedIndex = 0
+        Control(Of TextBox)("txtBemerkung").Text = Bemerkung
+        Click(Menu.Eingabe_Speichern)
+    End Sub
+
+    <Test>
+    Public Sub ObservationStoredInTheInput_IsFoundInTheList()
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Eingabe)
+        EnterObservation("am Teich")
+        Assert.That(Control(Of Label)("lblBeobachtung").Text, Does.StartWith("Beobachtung 1 von 1"))
+
+        Click(Menu.Menu_Liste)
+        Dim grid = Control(Of DataGridView)("gridBeobachtungen")
+        Assert.That(grid.Rows.Count, [Is].EqualTo(1))
+        Assert.That(grid.Rows(0).Cells("Art").Value, [Is].EqualTo("Myotis myotis"))
+        Assert.That(grid.Rows(0).Cells("Bemerkung").Value, [Is].EqualTo("am Teich"))
+    End Sub
+
+    <Test>
+    Public Sub MissingSpeciesAndWriteProtection_StoreNothing()
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Eingabe)
+        Using answers As New DialogAnswers(DialogAnswers.Click("OK"))
+            DirectCast(DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "cmdKategorie4"), Button).PerformClick()
+            Click(Menu.Eingabe_Speichern)
+            Assert.That(answers.Texts, Has.Count.EqualTo(1), String.Join(" // ", answers.Texts))
+        End Using
+        Click(Menu.Eingabe_Schreibschutz)
+        Assert.That(Control(Of ComboBox)("cboArt").Enabled, [Is].False)
+        Using answers As New DialogAnswers(DialogAnswers.Click("OK"))
+            Click(Menu.Eingabe_Speichern)
+            Assert.That(answers.Texts, Has.Count.EqualTo(1), String.Join(" // ", answers.Texts))
+        End Using
+        Assert.That(CLng(Sql("SELECT COUNT(*) FROM tblDaten")), [Is].EqualTo(0))
+    End Sub
+
+    <Test>
+    Public Sub Delete_MovesTheObservationToTheRecycleBin()
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Eingabe)
+        EnterObservation("erste")
+        EnterObservation("zweite")
+        Using New DialogAnswers(Answer(DialogResult.Yes))
+            Click(Menu.Eingabe_Loeschen)
+        End Using
+        Assert.That(Sql("SELECT Bemerkung FROM tblDaten WHERE Flag_Deleted"), [Is].EqualTo("zweite"))
+        Assert.That(Control(Of Label)("lblBeobachtung").Text, Does.StartWith("Beobachtung 1 von 1"))
+        Click(Menu.Navigation_Letzte)
+        Assert.That(Control(Of TextBox)("txtBemerkung").Text, [Is].EqualTo("erste"))
+    End Sub
+
+    <Test>
+    Public Sub ListWithTheUsersRestriction_ShowsOnlyItsRowsAndOpensOneInTheInput()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Datum, Anzahl, Bemerkung) VALUES ('d1', 4, 1, '2024-05-01', 1, 'einzeln'), ('d2', 4, 1, '2024-05-02', 7, 'Kolonie')")
+        Sql("INSERT INTO tblBenutzer (Login, Benutzergruppe, UserSQL) VALUES (current_user, 3, 'tblDaten.Anzahl > 1')")
+        _Form = OpenMainWindow()
+        Using answers As New DialogAnswers(DialogAnswers.Click("OK"))
+            Click(Menu.Menu_Liste)
+            Assert.That(answers.Texts, Has.Some.Contains("Filter aktiv"))
+        End Using
+        Dim grid = Control(Of DataGridView)("gridBeobachtungen")
+        Assert.That(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("Bemerkung").Value), [Is].EqualTo({"Kolonie"}))
+
+        grid.CurrentCell = grid.Rows(0).Cells("Art")
+        GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(grid, {New DataGridViewCellEventArgs(1, 0)})
+        Application.DoEvents()
+        Assert.That(Control(Of TextBox)("txtBemerkung").Text, [Is].EqualTo("Kolonie"))
+    End Sub
+
+    <Test>
+    Public Sub EmptyFilterResult_SaysSoAndListsNothing()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Anzahl) VALUES ('d1', 4, 1, 1)")
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Liste)
+        Dim liste = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of ctlListe)().Single()
+        Using answers As New DialogAnswers(DialogAnswers.Click("OK"))
+            liste.SetFilter(NORNERIO.MultiBaseCS.BaseClasses.clsBeobachtungenList.eFilterModus.ArtenSQL, "V01")
+            Assert.That(answers.Texts, Has.Count.EqualTo(1), String.Join(" // ", answers.Texts))
+        End Using
+        Assert.That(Control(Of DataGridView)("gridBeobachtungen").Rows.Count, [Is].EqualTo(0))
+        Assert.That(liste.TrefferText, Does.StartWith("0 von 1"))
+    End Sub
+
+    <Test>
+    Public Sub GroupView_ShowsTheObservationsOfTheGroup()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Anzahl, GUID_Group) VALUES ('d1', 4, 1, 1, 'g1'), ('d2', 3, 2, 2, 'g1'), ('d3', 4, 1, 3, 'g2')")
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Gruppe)
+        Dim grid = Control(Of DataGridView)("gridGruppe")
+        Assert.That(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("Art").Value), [Is].EquivalentTo({"Myotis myotis", "Parus major"}))
+    End Sub
+End Class
