@@ -582,6 +582,34 @@ Partial Public Class frmMain
                 Case eMenuConstants.Navigation_Erste To eMenuConstants.Navigation_Letzte
                     ' Erste, Vorher, Nächste, Letzte in the order of their numbers.
                     _Eingabe?.Navigate({eNavigation.GoTo_First, eNavigation.Up, eNavigation.Down, eNavigation.GoTo_Last}(Tag - eMenuConstants.Navigation_Erste), Optionen.ViewSettings.IsExcludeAddInData)
+                Case eMenuConstants.Lesezeichen_EinAus
+                    _Eingabe?.ToggleBookmark()
+                Case eMenuConstants.Lesezeichen_Naechstes, eMenuConstants.Lesezeichen_Vorheriges
+                    If _Eingabe IsNot Nothing AndAlso Not _Eingabe.NavigateBookmark(Tag = eMenuConstants.Lesezeichen_Naechstes) Then _App.ShowMsgBox_Info("Es gibt kein weiteres Lesezeichen in dieser Richtung.")
+                Case eMenuConstants.Lesezeichen_AlleLoeschen
+                    _Eingabe?.ClearBookmarks()
+                Case eMenuConstants.Eingabe_Kategorie_Aendern
+                    _Eingabe?.ChangeKategorie()
+                Case eMenuConstants.Sichtbarkeit_Anpassen
+                    _Eingabe?.CustomizeFieldVisibility()
+                Case eMenuConstants.Sichtbarkeit_Erstes To eMenuConstants.Sichtbarkeit_Letztes
+                    ' Each entry names the field it shows or hides.
+                    _Eingabe?.SetFieldVisible(_Ribbon.GetButton(Tag).Caption, _Ribbon.GetButton(Tag).Down)
+                Case eMenuConstants.Erhalten_Erstes To eMenuConstants.Erhalten_Alle
+                    ' Each entry names the field a new observation takes over; the last one stands for all of them.
+                    If _Eingabe IsNot Nothing Then
+                        Dim Keep As Boolean = _Ribbon.GetButton(Tag).Down
+                        Select Case Tag
+                            Case eMenuConstants.Erhalten_Alle
+                                For Each Field As String In {"Datum", "Beobachter", "Ort", "Art", "Anzahl", "Bemerkung"}.Concat(
+                                    RibbonControl.Items.OfType(Of BarBaseButtonItem)().Where(Function(i) i.Id > eMenuConstants.Erhalten_Erstes AndAlso i.Id < eMenuConstants.Erhalten_Alle).Select(Function(i) i.Caption))
+                                    _Eingabe.SetKeepField(Field, Keep)
+                                Next
+                            Case Else
+                                Dim Field As String = _Ribbon.GetButton(Tag).Caption
+                                _Eingabe.SetKeepField(If(Field.StartsWith("Datum"), "Datum", If(Field.StartsWith("Orts"), "Ort", Field)), Keep)
+                        End Select
+                    End If
                 Case eMenuConstants.Artenauswahl_NachArt To eMenuConstants.Artenauswahl_NachDeutschenName_W
                     ' The entries follow clsEnums.eArtDisplayModus from NachArt (1) on.
                     Optionen.Options.ArtDisplayModus = CType(Tag - eMenuConstants.Artenauswahl_NachArt + 1, eArtDisplayModus)

@@ -142,4 +142,24 @@ Public Class ObservationTests
         Dim grid = Control(Of DataGridView)("gridGruppe")
         Assert.That(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("Art").Value), [Is].EquivalentTo({"Myotis myotis", "Parus major"}))
     End Sub
+    <Test>
+    Public Sub SwitchedFieldAndKeptValue_AreStoredAndTakenOver()
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Eingabe)
+        Dim Bestimmer As Integer = _Form.RibbonControl.Items.First(Function(i) i.Caption = "Bestimmer" AndAlso i.Id < Menu.Erhalten_Erstes).Id
+        Assert.That(Control(Of TextBox)("txtBestimmer").Visible, [Is].False)
+        Click(Bestimmer)
+        Assert.That(Control(Of TextBox)("txtBestimmer").Visible, [Is].True)
+        Click(_Form.RibbonControl.Items.First(Function(i) i.Caption = "Bestimmer" AndAlso i.Id > Menu.Erhalten_Erstes).Id)
+
+        DirectCast(DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "cmdKategorie4"), Button).PerformClick()
+        Control(Of ComboBox)("cboArt").SelectedIndex = 0
+        Control(Of TextBox)("txtBestimmer").Text = "B. Kundig"
+        Click(Menu.Eingabe_Speichern)
+        Assert.That(Sql("SELECT Wert FROM tblDatenDetails WHERE Feld = 'Bestimmer'"), [Is].EqualTo("B. Kundig"))
+
+        DirectCast(DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "cmdKategorie4"), Button).PerformClick()
+        Assert.That(Control(Of TextBox)("txtBestimmer").Text, [Is].EqualTo("B. Kundig"))
+        Assert.That(Control(Of ComboBox)("cboArt").SelectedIndex, [Is].EqualTo(-1))
+    End Sub
 End Class

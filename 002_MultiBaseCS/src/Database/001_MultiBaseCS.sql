@@ -69,5 +69,14 @@ CREATE TABLE IF NOT EXISTS tblDaten (
     Flag_Deleted boolean NOT NULL DEFAULT false,
     Flag_Geschuetzt boolean NOT NULL DEFAULT false,
     Flag_Intern boolean NOT NULL DEFAULT false,
-    Flag_Falsch boolean NOT NULL DEFAULT false
+    Flag_Falsch boolean NOT NULL DEFAULT false,
+    Flag_Lesezeichen boolean NOT NULL DEFAULT false
+);
+
+-- The further fields of an observation (the input's fields beyond the columns of tblDaten), by name.
+CREATE TABLE IF NOT EXISTS tblDatenDetails (
+    GUID_Daten varchar(38) NOT NULL REFERENCES tblDaten (GUID_Daten),
+    Feld varchar(100) NOT NULL,
+    Wert text,
+    PRIMARY KEY (GUID_Daten, Feld)
 );

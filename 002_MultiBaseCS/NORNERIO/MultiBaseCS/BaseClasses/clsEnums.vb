@@ -127,6 +127,16 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Eingabe_OrteUndGebiete = 2207
             Map_ShowOccurrencePoint = 2208
             Eingabe_Artensteckbrief = 2210
+            Lesezeichen_EinAus = 2211
+            Lesezeichen_AlleLoeschen = 2212
+            Lesezeichen_Vorheriges = 2213
+            Lesezeichen_Naechstes = 2214
+            Eingabe_Kategorie_Aendern = 2227
+            Sichtbarkeit_Erstes = 30011
+            Sichtbarkeit_Anpassen = 30033
+            Sichtbarkeit_Letztes = 30047
+            Erhalten_Erstes = 30800
+            Erhalten_Alle = 30823
             Eingabe_Schreibschutz = 2226
             Navigation_Erste = 2250
             Navigation_Vorher = 2251

@@ -199,6 +199,16 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Private ReadOnly _Anzahl As New NumericUpDown With {.Maximum = 1000000, .Width = 100, .Name = "numAnzahl"}
         Private ReadOnly _Bemerkung As New TextBox With {.Multiline = True, .Width = 300, .Height = 60, .Name = "txtBemerkung"}
         Private ReadOnly _Kopf As New Label With {.AutoSize = True, .Name = "lblBeobachtung"}
+        ''' <summary>The further fields of an observation (tblDatenDetails), by name; the first ones are shown only when switched on.</summary>
+        Private Shared ReadOnly cSwitchedFields As String() = {"Genauigkeit (Datum)", "Bestimmer", "Weitere Beobachter", "Quelle", "Sammlung", "Herkunft", "Synchronisation",
+            "Herausgabe", "Verwendung", "Literatur", "Synonyme/Nummer", "Region", "Shape-Informationen", "Höhe", "Biotop", "Alter", "Qualität", "Allochthonie/Quartier",
+            "Einheit", "Nachweissicherheit", "Anzahl männlich/weiblich", "Anzahl blühend/nicht blühend (Pflanzen, Pilze)", "Details zur Anzahl"}
+        Private Shared ReadOnly cFields As String() = cSwitchedFields.Concat({"Nachweistyp", "Verhalten", "Reproduktion", "Quartiertyp", "Substrat", "Substratzustand",
+            "Trägerbaum", "Deckungsgrad"}).ToArray()
+        Private ReadOnly _Fields As New Dictionary(Of String, TextBox)
+        Private ReadOnly _FieldLabels As New Dictionary(Of String, Label)
+        ''' <summary>The fields whose values a new observation takes over from the one shown (the names of the form's fields).</summary>
+        Private ReadOnly _KeepFields As New HashSet(Of String)
         Private _IDs As New List(Of String)
         Private _IsWriteProtected As Boolean
         Private _DescriptionText As String = ""
@@ -215,6 +225,12 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             For Each Field In {({"Kategorie", _Kategorie}), ({"Art *", _Art}), ({"Datum", _Datum}), ({"Beobachter", _Beobachter}), ({"Ort", _Ort}), ({"Anzahl", _Anzahl}), ({"Bemerkung", _Bemerkung})}
                 _Form.Controls.Add(New Label With {.Text = CStr(Field(0)), .AutoSize = True, .Margin = New Padding(3, 6, 3, 3)})
                 _Form.Controls.Add(CType(Field(1), Control))
+            Next
+            For Each Name As String In cFields
+                _FieldLabels(Name) = New Label With {.Text = Name, .AutoSize = True, .Margin = New Padding(3, 6, 3, 3), .Visible = Not cSwitchedFields.Contains(Name)}
+                _Fields(Name) = New TextBox With {.Width = 300, .Name = "txt" & Name, .Visible = _FieldLabels(Name).Visible}
+                _Form.Controls.Add(_FieldLabels(Name))
+                _Form.Controls.Add(_Fields(Name))
             Next
             _Form.Controls.Add(_Kopf)
             _Form.SetColumnSpan(_Kopf, 2)
@@ -296,7 +312,13 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             SelectValue(_Ort, Row("GUID_Ort"))
             _Anzahl.Value = CDec(Standard.Components.NZ(Row("Anzahl"), 0))
             _Bemerkung.Text = Standard.Components.NZ(Row("Bemerkung"), "").ToString()
-            DescriptionText = "Beobachtung " & (Position + 1) & " von " & _IDs.Count & " (ID " & ID_Daten & ")"
+            For Each Field As TextBox In _Fields.Values
+                Field.Text = ""
+            Next
+            For Each Detail As DataRow In Application.Database.GetDataTable("SELECT Feld, Wert FROM tblDatenDetails WHERE GUID_Daten = @p0", _IDs(Position)).Rows
+                If _Fields.ContainsKey(Detail(0).ToString()) Then _Fields(Detail(0).ToString()).Text = Standard.Components.NZ(Detail(1), "").ToString()
+            Next
+            DescriptionText = "Beobachtung " & (Position + 1) & " von " & _IDs.Count & " (ID " & ID_Daten & ")" & If(CBool(Row("Flag_Lesezeichen")), " - Lesezeichen", "")
         End Sub
 
         Private Shared Sub SelectValue(Combo As ComboBox, Value As Object)
@@ -311,10 +333,15 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             ID_Daten = 0
             If ID_Gruppe = 0 Then GUID_Group = ""
             _Kategorie.SelectedItem = CType(If(ID_Kategorie > 0, ID_Kategorie, 1), clsEnums.eKategorie)
-            _Art.SelectedIndex = -1
-            _Datum.Value = Today
-            _Anzahl.Value = 1
-            _Bemerkung.Text = ""
+            If Not _KeepFields.Contains("Art") Then _Art.SelectedIndex = -1
+            If Not _KeepFields.Contains("Datum") Then _Datum.Value = Today
+            If Not _KeepFields.Contains("Beobachter") Then _Beobachter.SelectedIndex = -1
+            If Not _KeepFields.Contains("Ort") Then _Ort.SelectedIndex = -1
+            If Not _KeepFields.Contains("Anzahl") Then _Anzahl.Value = 1
+            If Not _KeepFields.Contains("Bemerkung") Then _Bemerkung.Text = ""
+            For Each Field In _Fields
+                If Not _KeepFields.Contains(Field.Key) Then Field.Value.Text = ""
+            Next
             DescriptionText = "Neue Beobachtung"
         End Sub
 
@@ -337,9 +364,78 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Application.Database.Execute("UPDATE tblDaten SET ID_Kategorie = @p1, ID_Art = @p2, Datum = @p3, GUID_Beobachter = @p4, GUID_Ort = @p5, Anzahl = @p6, " &
                                              "Bemerkung = @p7, GUID_Group = @p8 WHERE GUID_Daten = @p0", Values)
             End If
+            Application.Database.Execute("DELETE FROM tblDatenDetails WHERE GUID_Daten = @p0", Values(0))
+            For Each Field In _Fields.Where(Function(f) f.Value.Text.Trim() <> "")
+                Application.Database.Execute("INSERT INTO tblDatenDetails (GUID_Daten, Feld, Wert) VALUES (@p0, @p1, @p2)", Values(0), Field.Key, Field.Value.Text.Trim())
+            Next
             GUID_Daten = CStr(Values(0))
             Return True
         End Function
+
+        ''' <summary>Shows or hides a further field of the form (by its name).</summary>
+        Public Sub SetFieldVisible(Name As String, Visible As Boolean)
+            If Not _Fields.ContainsKey(Name) Then Exit Sub
+            _Fields(Name).Visible = Visible
+            _FieldLabels(Name).Visible = Visible
+        End Sub
+
+        ''' <summary>The user chooses which of the switched fields the form shows.</summary>
+        Public Sub CustomizeFieldVisibility()
+            Using frm As New Form With {.Text = "Sichtbarkeit anpassen", .Width = 360, .Height = 480, .StartPosition = FormStartPosition.CenterParent}
+                Dim List As New CheckedListBox With {.Dock = DockStyle.Fill, .CheckOnClick = True, .Name = "lstFelder"}
+                For Each Name As String In cSwitchedFields
+                    List.Items.Add(Name, _Fields(Name).Visible)
+                Next
+                Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
+                frm.Controls.AddRange({List, ok})
+                If frm.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+                For i As Integer = 0 To cSwitchedFields.Length - 1
+                    SetFieldVisible(cSwitchedFields(i), List.GetItemChecked(i))
+                Next
+            End Using
+        End Sub
+
+        ''' <summary>Whether a new observation takes over the value of the field (Datum, Beobachter, Ort, Art, Anzahl, Bemerkung or a further field).</summary>
+        Public Sub SetKeepField(Name As String, Keep As Boolean)
+            If Keep Then _KeepFields.Add(Name) Else _KeepFields.Remove(Name)
+        End Sub
+
+        ''' <summary>The observation shown carries a bookmark or not.</summary>
+        Public Sub ToggleBookmark()
+            If Beobachtung_IsNew Then Exit Sub
+            Application.Database.Execute("UPDATE tblDaten SET Flag_Lesezeichen = NOT Flag_Lesezeichen WHERE GUID_Daten = @p0", GUID_Daten)
+            LoadRecord()
+        End Sub
+
+        ''' <summary>Goes to the next (or previous) observation with a bookmark; False where there is none.</summary>
+        Public Function NavigateBookmark(Forward As Boolean) As Boolean
+            LoadIDs()
+            Dim Marked As List(Of String) = Application.Database.GetDataTable("SELECT GUID_Daten FROM tblDaten WHERE Flag_Lesezeichen AND Flag_Deleted = false").
+                Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToList()
+            Dim Candidates = _IDs.Select(Function(id, i) New With {id, i}).Where(Function(x) Marked.Contains(x.id) AndAlso If(Forward, x.i > Position, x.i < Position)).ToList()
+            If Candidates.Count = 0 Then Return False
+            Position = If(Forward, Candidates.First().i, Candidates.Last().i)
+            LoadRecord()
+            Return True
+        End Function
+
+        Public Sub ClearBookmarks()
+            Application.Database.Execute("UPDATE tblDaten SET Flag_Lesezeichen = false WHERE Flag_Lesezeichen")
+            If Not Beobachtung_IsNew AndAlso Position >= 0 Then LoadRecord()
+        End Sub
+
+        ''' <summary>The user chooses another category for the observation shown; it is stored with the next Store.</summary>
+        Public Sub ChangeKategorie()
+            Using frm As New Form With {.Text = "Kategorie ändern", .Width = 320, .Height = 140, .StartPosition = FormStartPosition.CenterParent}
+                Dim Combo As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Dock = DockStyle.Top, .FormattingEnabled = True, .Name = "cboNeueKategorie"}
+                Combo.Items.AddRange(_Kategorie.Items.Cast(Of Object)().ToArray())
+                AddHandler Combo.Format, Sub(sender, e) e.Value = clsEnums.GetEnumDescription(CType(e.ListItem, clsEnums.eKategorie))
+                Combo.SelectedItem = _Kategorie.SelectedItem
+                Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
+                frm.Controls.AddRange({Combo, ok})
+                If frm.ShowDialog(Me) = DialogResult.OK AndAlso Combo.SelectedItem IsNot Nothing Then _Kategorie.SelectedItem = Combo.SelectedItem
+            End Using
+        End Sub
 
         ''' <summary>Discards the changes: shows the stored state of the observation again.</summary>
         Public Sub Undo()
