@@ -509,7 +509,7 @@ Namespace DevExpress.XtraNavBar
         Implements ISupportInitialize
         Private ReadOnly _Content As New Panel With {.Dock = DockStyle.Fill}
         Private ReadOnly _Headers As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.TopDown, .WrapContents = False, .AutoScroll = True}
-        ''' <summary>The room the active group's items keep above the group buttons; beyond it the buttons scroll.</summary>
+        ''' <summary>The least room the active group's items keep above the group buttons (at least half the bar); beyond it the buttons scroll.</summary>
         Private Const cMinContentHeight As Integer = 120
         Private ReadOnly _Caption As New Label With {.Dock = DockStyle.Top, .Height = 26, .TextAlign = ContentAlignment.MiddleLeft,
                                                       .Font = New Font(SystemFonts.DefaultFont.FontFamily, 10, FontStyle.Bold)}
@@ -585,7 +585,7 @@ Namespace DevExpress.XtraNavBar
 
         Private Sub FitHeaders()
             Dim wanted As Integer = _Headers.Controls.Cast(Of Control)().Sum(Function(c) c.Height + c.Margin.Vertical) + 4
-            _Headers.Height = Math.Max(0, Math.Min(wanted, Height - _Caption.Height - cMinContentHeight))
+            _Headers.Height = Math.Max(0, Math.Min(wanted, Height - _Caption.Height - Math.Max(cMinContentHeight, Height \ 2)))
         End Sub
 
         Protected Overrides Sub OnResize(e As EventArgs)
