@@ -116,10 +116,13 @@ Partial Public Class frmMain
 
     End Sub
 
-    ''' <summary>A new observation of the category (1 to 7, or 0) in the input module.</summary>
+    ''' <summary>A new observation of the category (1 to 7, or 0) in the input module; with ID_Gruppe in the group the group view shows.</summary>
     Private Sub Eingabe_New(ID_Kategorie As Integer, ID_Gruppe As Integer, ID_SpezielleGruppe As Integer) Handles NavBarControlEx.EingabeAddNew
 
-        If Select_Modul(ShortcutBar.eModule.Eingabe) Then _Eingabe?.AddNew(ID_Kategorie, ID_Gruppe, ID_SpezielleGruppe)
+        Dim GUID_Group As String = If(ID_Gruppe <> 0 AndAlso _Gruppe IsNot Nothing, _Gruppe.GUID_Group, "")
+        If Not Select_Modul(ShortcutBar.eModule.Eingabe) OrElse _Eingabe Is Nothing Then Exit Sub
+        _Eingabe.GUID_Group = GUID_Group
+        _Eingabe.AddNew(ID_Kategorie, If(GUID_Group = "", 0, ID_Gruppe), ID_SpezielleGruppe)
 
     End Sub
 
@@ -143,6 +146,13 @@ Partial Public Class frmMain
     Private Sub NavBarControlEx_MenuClickedEx(sender As Object, e As EventArgs) Handles NavBarControlEx.MenuClickedEx
 
         If TypeOf sender Is DevExpress.XtraNavBar.NavBarItem AndAlso DirectCast(sender, DevExpress.XtraNavBar.NavBarItem).Name = "BeobachtungenFiltern" Then DoQueryDetails()
+
+    End Sub
+
+    ''' <summary>The window's keys go to KeyDownExt, which dispatches them by module.</summary>
+    Private Sub frmMain_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+
+        KeyDownExt(e.KeyCode, e.Control, e.KeyData)
 
     End Sub
 

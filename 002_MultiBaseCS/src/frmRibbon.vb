@@ -123,6 +123,7 @@ Partial Public Class frmMain
     Public Sub New()
         InitializeComponent()
         Header_Modul = New ComponentFactory.Krypton.Toolkit.KryptonHeader
+        KeyPreview = True
         ' Runs after InitializeComponent because the transition targets PanelControlModule and the
         ' manager is added to the designer's components container, which therefore disposes it
         ' with the form.
@@ -581,7 +582,8 @@ Partial Public Class frmMain
                     If _Eingabe IsNot Nothing Then _Eingabe.IsWriteProtected = _MainRibbon.Eingabe_Schreibschutz.Down
                 Case eMenuConstants.Navigation_Erste To eMenuConstants.Navigation_Letzte
                     ' Erste, Vorher, Nächste, Letzte in the order of their numbers.
-                    _Eingabe?.Navigate({eNavigation.GoTo_First, eNavigation.Up, eNavigation.Down, eNavigation.GoTo_Last}(Tag - eMenuConstants.Navigation_Erste), Optionen.ViewSettings.IsExcludeAddInData)
+                    ' Up goes to the next observation (as PageDown in KeyDownExt), Down to the previous one.
+                    _Eingabe?.Navigate({eNavigation.GoTo_First, eNavigation.Down, eNavigation.Up, eNavigation.GoTo_Last}(Tag - eMenuConstants.Navigation_Erste), Optionen.ViewSettings.IsExcludeAddInData)
                 Case eMenuConstants.Lesezeichen_EinAus
                     _Eingabe?.ToggleBookmark()
                 Case eMenuConstants.Lesezeichen_Naechstes, eMenuConstants.Lesezeichen_Vorheriges

@@ -141,6 +141,13 @@ Public Class ObservationTests
         Click(Menu.Menu_Gruppe)
         Dim grid = Control(Of DataGridView)("gridGruppe")
         Assert.That(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("Art").Value), [Is].EquivalentTo({"Myotis myotis", "Parus major"}))
+
+        ' Ctrl+4 in the group view starts a Säugetiere observation of this group.
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(_Form, {New KeyEventArgs(Keys.D4 Or Keys.Control)})
+        Application.DoEvents()
+        Control(Of ComboBox)("cboArt").SelectedIndex = 0
+        Click(Menu.Eingabe_Speichern)
+        Assert.That(CLng(Sql("SELECT COUNT(*) FROM tblDaten WHERE GUID_Group = 'g1'")), [Is].EqualTo(3))
     End Sub
     <Test>
     Public Sub SwitchedFieldAndKeptValue_AreStoredAndTakenOver()
@@ -161,5 +168,21 @@ Public Class ObservationTests
         DirectCast(DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "cmdKategorie4"), Button).PerformClick()
         Assert.That(Control(Of TextBox)("txtBestimmer").Text, [Is].EqualTo("B. Kundig"))
         Assert.That(Control(Of ComboBox)("cboArt").SelectedIndex, [Is].EqualTo(-1))
+    End Sub
+    <Test>
+    Public Sub InputKeys_PageDownGoesToTheNextAndCtrlDigitStartsANewObservationOfTheCategory()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Anzahl, Bemerkung) VALUES ('d1', 4, 1, 1, 'erste'), ('d2', 3, 2, 2, 'zweite')")
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Eingabe)
+        Click(Menu.Navigation_Erste)
+        Dim Press = Sub(Key As Keys)
+                        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(_Form, {New KeyEventArgs(Key)})
+                        Application.DoEvents()
+                    End Sub
+        Press(Keys.PageDown)
+        Assert.That(Control(Of TextBox)("txtBemerkung").Text, [Is].EqualTo("zweite"))
+        Press(Keys.D3 Or Keys.Control)
+        Assert.That(Control(Of Label)("lblBeobachtung").Text, [Is].EqualTo("Neue Beobachtung"))
+        Assert.That(Control(Of ComboBox)("cboKategorie").Text, [Is].EqualTo("Vögel"))
     End Sub
 End Class

@@ -164,13 +164,9 @@ Namespace DevEx
       DoEingabeAddNew(ID_Kategorie, ShortcutBar.eModule.Eingabe)
     End Sub
 
-    ''' <summary>Starts a new entry as the nav bar's new-entry links do: in a group, or in the input with the category Index (1 to 7).</summary>
+    ''' <summary>Starts a new observation of the category Index (1 to 7) as the new-entry buttons do; from the group view it joins the group shown (ID_Gruppe 1).</summary>
     Public Sub DoEingabeAddNew(ByVal Index As Integer, ByVal Modul As ShortcutBar.eModule)
-      If Modul = ShortcutBar.eModule.Gruppen Then
-        RaiseEvent GruppeAddNew()
-      Else
-        RaiseEvent EingabeAddNew(Index, 0, 0)
-      End If
+      RaiseEvent EingabeAddNew(Index, If(Modul = ShortcutBar.eModule.Gruppen, 1, 0), 0)
     End Sub
 
     Public ReadOnly Property LastShortcut() As ShortcutBar.eModule

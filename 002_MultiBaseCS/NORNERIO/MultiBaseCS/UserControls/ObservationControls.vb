@@ -58,8 +58,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _Grid.BringToFront()
             _Grid.ContextMenuStrip = _Menu
             _Menu.Items.Add("Beobachtung öffnen", Nothing, Sub() OpenSelected())
-            _Menu.Items.Add("Ort anzeigen", Nothing, Sub() If SelectedValues("GUID_Ort") IsNot Nothing Then RaiseEvent ShowOrt(SelectedValues("GUID_Ort").ToString()))
-            _Menu.Items.Add("In der Karte anzeigen", Nothing, Sub() If SelectedValues("GUID_Daten") IsNot Nothing Then RaiseEvent ShowInMap(SelectedValues("GUID_Daten").ToString(), Standard.Components.NZ(SelectedValues("GUID_Ort"), "").ToString()))
+            _Menu.Items.Add("Ort anzeigen", Nothing, Sub() If Not IsDBNull(SelectedValues("GUID_Ort")) Then RaiseEvent ShowOrt(SelectedValues("GUID_Ort").ToString()))
+            _Menu.Items.Add("In der Karte anzeigen", Nothing, Sub() If Not IsDBNull(SelectedValues("GUID_Daten")) Then RaiseEvent ShowInMap(SelectedValues("GUID_Daten").ToString(), SelectedValues("GUID_Ort").ToString()))
             _Menu.Items.Add("Ausgewählte in der Übersichtskarte zeichnen", Nothing, Sub() RaiseEvent ShowInOverViewMap(SelectedListItems))
             _Menu.Items.Add("Ausgewählte zum Etikettendruck hinzufügen", Nothing, Sub() RaiseEvent AddToEtikettendruck(SelectedListItems.Select(Function(b) b.GUID_Daten).ToList()))
             _Menu.Items.Add("Stammdaten der Filterabfrage anzeigen", Nothing, Sub() RaiseEvent ShowMasterDataSQL())
@@ -83,7 +83,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         ''' <summary>Opens the selected observation: in its add-in where it belongs to one, else in the input.</summary>
         Private Sub OpenSelected()
-            If SelectedValues("GUID_Daten") Is Nothing Then Exit Sub
+            If IsDBNull(SelectedValues("GUID_Daten")) Then Exit Sub
             Dim ID_AddIn As Integer = CInt(Standard.Components.NZ(SelectedValues("ID_AddIn"), 0))
             If ID_AddIn > 0 Then
                 RaiseEvent ShowAddIn(SelectedValues("GUID_Daten").ToString(), ID_AddIn)
@@ -92,12 +92,11 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             End If
         End Sub
 
-        ''' <summary>The value of a column in the selected row (Nothing where no row is selected).</summary>
+        ''' <summary>The value of a column in the selected row (DBNull where it has none or no row is selected).</summary>
         Public ReadOnly Property SelectedValues(Column As String) As Object
             Get
-                If _Grid.CurrentRow Is Nothing OrElse Not _Grid.Columns.Contains(Column) Then Return Nothing
-                Dim Value As Object = _Grid.CurrentRow.Cells(Column).Value
-                Return If(Value Is DBNull.Value, Nothing, Value)
+                If _Grid.CurrentRow Is Nothing OrElse Not _Grid.Columns.Contains(Column) Then Return DBNull.Value
+                Return If(_Grid.CurrentRow.Cells(Column).Value, DBNull.Value)
             End Get
         End Property
 
@@ -288,8 +287,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Select Case Navigation
                 Case clsEnums.eNavigation.GoTo_First : Position = 0
                 Case clsEnums.eNavigation.GoTo_Last : Position = _IDs.Count - 1
-                Case clsEnums.eNavigation.Up : Position = Math.Max(0, Position - 1)
-                Case clsEnums.eNavigation.Down : Position = Math.Min(_IDs.Count - 1, Position + 1)
+                Case clsEnums.eNavigation.Up : Position = Math.Min(_IDs.Count - 1, Position + 1)
+                Case clsEnums.eNavigation.Down : Position = Math.Max(0, Position - 1)
                 Case Else : If Position < 0 OrElse Position >= _IDs.Count Then Position = _IDs.Count - 1
             End Select
             LoadRecord()
@@ -556,8 +555,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Select Case Navigation
                 Case clsEnums.eNavigation.GoTo_First : Index = 0
                 Case clsEnums.eNavigation.GoTo_Last : Index = Groups.Count - 1
-                Case clsEnums.eNavigation.Up : Index = Math.Max(0, Index - 1)
-                Case clsEnums.eNavigation.Down : Index = Math.Min(Groups.Count - 1, Index + 1)
+                Case clsEnums.eNavigation.Up : Index = Math.Min(Groups.Count - 1, Index + 1)
+                Case clsEnums.eNavigation.Down : Index = Math.Max(0, Index - 1)
                 Case Else : If Index < 0 Then Index = 0
             End Select
             GUID_Group = Groups(Index)
