@@ -83,10 +83,10 @@ Partial Public Class frmMain
 
     End Sub
 
-    ''' <summary>Opens the master data module; the master data table comes with that module.</summary>
+    ''' <summary>Opens the master data module with the list Stammdatei.</summary>
     Friend Sub ShowStammdaten(Stammdatei As clsEnums.eMasterData, ID As Integer, Filter As String)
 
-        Select_Modul(ShortcutBar.eModule.Stammdaten)
+        If Select_Modul(ShortcutBar.eModule.Stammdaten) Then _Stammdaten?.ShowMasterData(Stammdatei)
 
     End Sub
 

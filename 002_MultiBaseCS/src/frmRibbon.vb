@@ -1636,6 +1636,15 @@ Partial Public Class frmMain
                     End If
 
                 Case eModule.Stammdaten
+                    If _Stammdaten Is Nothing Then
+                        arrphValidatorInfo(0).Controls.Clear()
+                        _Stammdaten = New ctlMasterData With {.Application = _App, .Dock = DockStyle.Fill}
+                        arrphValidatorInfo(0).Controls.Add(_Stammdaten)
+                        _Stammdaten.ShowMasterData(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eMasterData.Artnamen)
+                    ElseIf _Stammdaten.Application.Database.DataBasePath <> _App.Database.DataBasePath Then
+                        _Stammdaten.Application = _App
+                        _Stammdaten.RefreshGrid(True, False)
+                    End If
 
                 Case eModule.Erweiterungen
                     ' These modules are built in Init_Modul with CloseWait False, because the

@@ -45,6 +45,13 @@ CREATE TABLE IF NOT EXISTS tblBeobachter (
     Name varchar(255) NOT NULL
 );
 
+-- Biotope types (master data).
+CREATE TABLE IF NOT EXISTS tblBiotope (
+    ID_Biotop serial PRIMARY KEY,
+    Code varchar(50),
+    Bezeichnung varchar(255)
+);
+
 -- Places.
 CREATE TABLE IF NOT EXISTS tblGeometrie (
     GUID_Ort varchar(38) PRIMARY KEY,

@@ -532,6 +532,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             <Description("Artenbaum")> Artenbaum = 2
             <Description("Biotope")> Biotope = 3
             <Description("SQL-Funktionen")> SQLFunctions = 4
+            <Description("Beobachter")> Beobachter = 5
         End Enum
 
         ''' <summary>The text of an enum value's Description attribute, else its name.</summary>

@@ -454,22 +454,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
     End Class
 
-    Public Class ctlMasterData
-        Inherits ctlModul
-        Public Event ShowInGMapMap(IDs_GeographicItems As List(Of String))
-        Public Event ItemDeleted(GUIDItem As String, IDItem As Integer)
-        Public Event SearchFiles(GUIDs As List(Of String))
-        Public Event SearchBeobachtungen(WhereClause As String)
-        Public Property NumFilteredRows As Integer
-        Public Property NumSelected As Integer
-        Public Sub New()
-            MyBase.New("Stammdaten")
-        End Sub
-        Public ReadOnly Property Data As New clsMasterDataInfo
-        Public Property MaxListCount As Integer
-        Public Sub RefreshGrid(Reload As Boolean, KeepPosition As Boolean)
-        End Sub
-    End Class
 
     ''' <summary>The master data list shown.</summary>
     Public Class clsMasterDataInfo
