@@ -584,6 +584,23 @@ Partial Public Class frmMain
                     ' Erste, Vorher, Nächste, Letzte in the order of their numbers.
                     ' Up goes to the next observation (as PageDown in KeyDownExt), Down to the previous one.
                     _Eingabe?.Navigate({eNavigation.GoTo_First, eNavigation.Down, eNavigation.Up, eNavigation.GoTo_Last}(Tag - eMenuConstants.Navigation_Erste), Optionen.ViewSettings.IsExcludeAddInData)
+                Case eMenuConstants.Ort_Neu
+                    _OrteUndGebiete?.NewOrt()
+                Case eMenuConstants.Ort_Bearbeiten
+                    _OrteUndGebiete?.EditOrt()
+                Case eMenuConstants.Ort_Loeschen
+                    _OrteUndGebiete?.DeleteOrt()
+                Case eMenuConstants.Ort_InKarte
+                    _OrteUndGebiete?.ShowSelectedInMap()
+                Case eMenuConstants.Ort_Suchen
+                    If _OrteUndGebiete IsNot Nothing Then
+                        Dim Text As String = InputBox("Ortsbezeichnung oder ein Teil davon:", "Ort suchen").Trim()
+                        If Text <> "" AndAlso Not _OrteUndGebiete.SearchOrt(Text) Then _App.ShowMsgBox_Info("Es wurde kein Ort gefunden.")
+                    End If
+                Case eMenuConstants.Orte_Aktualisieren
+                    _OrteUndGebiete?.RefreshList()
+                Case eMenuConstants.Orte_AlsListe, eMenuConstants.Orte_AlsBaum
+                    If _OrteUndGebiete IsNot Nothing Then _OrteUndGebiete.DisplayType = If(Tag = eMenuConstants.Orte_AlsBaum, eOrteDisplayType.Treelist, eOrteDisplayType.List)
                 Case eMenuConstants.Lesezeichen_EinAus
                     _Eingabe?.ToggleBookmark()
                 Case eMenuConstants.Lesezeichen_Naechstes, eMenuConstants.Lesezeichen_Vorheriges
@@ -1476,6 +1493,15 @@ Partial Public Class frmMain
 
                 Case eModule.OrteGebiete
                     ShowWaitBar("Orte und Gebiete werden geladen... Bitte warten...")
+                    If _OrteUndGebiete Is Nothing Then
+                        arrphValidatorInfo(0).Controls.Clear()
+                        _OrteUndGebiete = New ctlOrteUndGebiete With {.Application = _App, .Dock = DockStyle.Fill}
+                        arrphValidatorInfo(0).Controls.Add(_OrteUndGebiete)
+                        _OrteUndGebiete.RefreshList()
+                    ElseIf _OrteUndGebiete.Application.Database.DataBasePath <> _App.Database.DataBasePath Then
+                        _OrteUndGebiete.Application = _App
+                        _OrteUndGebiete.RefreshList()
+                    End If
 
                     ' The list or tree is reloaded only while the LoadBundeslandObjects refresh
                     ' item is pending. The item is removed afterwards, so the reload happens once

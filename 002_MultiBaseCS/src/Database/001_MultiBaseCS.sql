@@ -55,7 +55,10 @@ CREATE TABLE IF NOT EXISTS tblBiotope (
 -- Places.
 CREATE TABLE IF NOT EXISTS tblGeometrie (
     GUID_Ort varchar(38) PRIMARY KEY,
-    Ortsbezeichnung varchar(255) NOT NULL
+    Ortsbezeichnung varchar(255) NOT NULL,
+    GUID_Parent varchar(38) REFERENCES tblGeometrie (GUID_Ort),   -- the place this one lies in
+    ID_Ortstyp integer NOT NULL DEFAULT 0,
+    ID_Geometrietyp integer NOT NULL DEFAULT 0                     -- 1 point, 3 line, 5 area
 );
 
 -- Observations. A deleted observation stays in the recycle bin (Flag_Deleted).

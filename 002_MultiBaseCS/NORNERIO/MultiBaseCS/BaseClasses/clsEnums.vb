@@ -156,7 +156,15 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             cmdVVK_ResetFilter = 3116
             cmdVVK_ShowSQLFilterText = 3117
             cmdVVK_OpenFilterAssistent = 3118
+            Ort_Neu = 4001
+            Ort_Bearbeiten = 4002
+            Ort_Loeschen = 4003
+            Ort_InKarte = 4004
+            Ort_Suchen = 4005
             cmdResetFilter = 4007
+            Orte_Aktualisieren = 4008
+            Orte_AlsListe = 4010
+            Orte_AlsBaum = 4011
             cmdOpenFilterAssistent = 4009
             cmdShowReportFilterRow = 4013
             cmdResetReportFliterData = 4014

@@ -404,31 +404,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
     End Class
 
-    Public Class ctlOrteUndGebiete
-        Inherits ctlModul
-        Public Event DatasetChanged()
-        Public Event DisplayTypeChanged()
-        Public Event OrtSelected(GUID_Ort As String)
-        Public Event RefreshButtons()
-        Public Event ShowInGMapMap(ItemsKey As String, LayerCaption As String)
-        Public Property List_NumFilteredRows As Integer
-        Public Property List_NumSelected As Integer
-        Public Property LastServerResponseTime As Double
-        Public Property DisplayType As clsEnums.eOrteDisplayType
-        Public Property List_Filter_ID_Ortstyp As Integer
-        Public Property List_Filter_ID_Geometrietyp As Integer
-        Public Property MaxListCount As Integer
-        Public Sub RefreshList(Reload As Boolean)
-        End Sub
-        Public Sub New()
-            MyBase.New("Orte und Gebiete")
-        End Sub
-        Public Property GUID_SelectedOrt As String = ""
-        Public Sub RefreshList()
-        End Sub
-        Public Sub RefreshTreeList()
-        End Sub
-    End Class
 
     Public Class ctlRegionen
         Inherits ctlModul
@@ -668,16 +643,6 @@ Namespace NORNERIO.MultiBaseCS.Forms
         Inherits Form
     End Class
 
-    ''' <summary>Edits a place (content comes with its module issue).</summary>
-    Public Class frmEditOrt
-        Inherits Form
-        Public Property Application As clsApplication
-        Public Property GUID_Ort As String
-        Public Sub New(Application As clsApplication, GUID_Ort As String)
-            Me.Application = Application
-            Me.GUID_Ort = GUID_Ort
-        End Sub
-    End Class
 
     ''' <summary>Creates species that the reference lists lack (content comes with its module issue).</summary>
     Public Class frmCreateMissingSpecies
