@@ -29,12 +29,19 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             MyBase.New("Orte und Gebiete")
             Controls.Add(_Grid)
             Controls.Add(_Tree)
+            _Tree.BringToFront()
             _Grid.BringToFront()
             AddHandler _Grid.SelectionChanged, Sub()
                                                    List_NumSelected = _Grid.SelectedRows.Count
                                                    If GUID_SelectedOrt <> "" Then RaiseEvent OrtSelected(GUID_SelectedOrt)
                                                End Sub
             AddHandler _Grid.CellDoubleClick, Sub(sender, e) If e.RowIndex >= 0 Then EditOrt()
+            ' The keys stay in the rows for the actions but are not shown.
+            AddHandler _Grid.DataBindingComplete, Sub()
+                                                      For Each Column As DataGridViewColumn In _Grid.Columns
+                                                          Column.Visible = Not Column.Name.StartsWith("GUID_")
+                                                      Next
+                                                  End Sub
             AddHandler _Tree.AfterSelect, Sub(sender, e) RaiseEvent OrtSelected(CStr(e.Node.Tag))
         End Sub
 
