@@ -156,4 +156,109 @@ Partial Public Class frmMain
 
     End Sub
 
+    ''' <summary>The commands of the application menu.</summary>
+    Private Sub ApplicationMenu_Clicked(Command As clsEnums.eMenuConstants)
+
+        Try
+            Select Case Command
+                Case clsEnums.eMenuConstants.Datenbank_Wechseln, clsEnums.eMenuConstants.Benutzer_Wechseln
+                    ' A switch of the user is a new connection to the same database with other credentials.
+                    Using frm As New NORNERIO.Standard.Components.Forms.DevEx.frmConnectionString
+                        Dim Current As New Npgsql.NpgsqlConnectionStringBuilder(_App.Database.OLEDBConnection.ConnectionString)
+                        frm.Controls.Find("txtServer", True)(0).Text = Current.Host
+                        frm.Controls.Find("txtPort", True)(0).Text = Current.Port.ToString()
+                        frm.Controls.Find("txtDataBase", True)(0).Text = Current.Database
+                        If Command = clsEnums.eMenuConstants.Datenbank_Wechseln Then frm.Controls.Find("txtUser", True)(0).Text = Current.Username
+                        If frm.ShowDialog(Me) <> DialogResult.OK OrElse frm.ConnectionString = "" Then Exit Sub
+                        If ChangeDataBasePath("Provider=Npgsql;" & frm.ConnectionString) AndAlso _Liste IsNot Nothing Then _Liste.MustReload = True
+                    End Using
+
+                Case clsEnums.eMenuConstants.Kennwort_Aendern
+                    Dim Password As String = InputBox("Neues Kennwort für " & _App.User.Login & ":", "Kennwort ändern")
+                    If Password = "" Then Exit Sub
+                    If InputBox("Neues Kennwort wiederholen:", "Kennwort ändern") <> Password Then
+                        _App.ShowMsgBox_Error("Die beiden Kennwörter stimmen nicht überein; das Kennwort wurde nicht geändert.")
+                        Exit Sub
+                    End If
+                    _App.Database.Execute(CStr(_App.Database.GetDataTable("SELECT format('ALTER ROLE %I PASSWORD %L', current_user, @p0)", Password).Rows(0)(0)))
+                    _App.ShowMsgBox_Info("Das Kennwort wurde geändert.")
+
+                Case clsEnums.eMenuConstants.Benutzerverwaltung
+                    If _App.User.UserGroup <> clsEnums.eUserGroup.Administrator Then
+                        _App.ShowMsgBox_Error("Die Benutzerverwaltung steht nur Administratoren offen.")
+                        Exit Sub
+                    End If
+                    Using frm As New Form With {.Text = "Benutzerverwaltung", .Width = 640, .Height = 420, .StartPosition = FormStartPosition.CenterParent}
+                        Dim Users As New ctlMasterData With {.Application = _App, .Dock = DockStyle.Fill}
+                        frm.Controls.Add(Users)
+                        Users.ShowMasterData(clsEnums.eMasterData.Benutzer)
+                        frm.ShowDialog(Me)
+                    End Using
+
+                Case clsEnums.eMenuConstants.Optionen
+                    Using frm As New Form With {.Text = "Optionen", .Width = 520, .Height = 480, .StartPosition = FormStartPosition.CenterParent}
+                        frm.Controls.Add(New PropertyGrid With {.Dock = DockStyle.Fill, .SelectedObject = _App.Optionen.Options, .Name = "gridOptionen"})
+                        frm.ShowDialog(Me)
+                    End Using
+                    SetOptionenToApplication(True)
+
+                Case clsEnums.eMenuConstants.Datenbank_Sichern
+                    Dim Current As New Npgsql.NpgsqlConnectionStringBuilder(_App.Database.OLEDBConnection.ConnectionString)
+                    Dim FileName As String = _App.ShowSaveFileDialog("Datenbank sichern", cRegistryName, "LastBackup", "Sicherungen (*.sql)|*.sql", 1, ".sql", Current.Database & ".sql")
+                    If FileName = "" Then Exit Sub
+                    Dim Info As New ProcessStartInfo("pg_dump", "--host=" & Current.Host & " --port=" & Current.Port & " --username=" & Current.Username & " --file=""" & FileName & """ " & Current.Database) With {.UseShellExecute = False}
+                    Info.EnvironmentVariables("PGPASSWORD") = Current.Password
+                    Using Dump As Process = Process.Start(Info)
+                        Dump.WaitForExit()
+                        If Dump.ExitCode <> 0 Then Throw New ApplicationException("Die Sicherung ist fehlgeschlagen (pg_dump: " & Dump.ExitCode & ").")
+                    End Using
+                    _App.ShowMsgBox_Info("Die Datenbank wurde gesichert: " & FileName)
+
+                Case clsEnums.eMenuConstants.Datenbank_Verkleinern
+                    _App.Database.Execute("VACUUM FULL")
+                    _App.ShowMsgBox_Info("Die Datenbank wurde verkleinert.")
+
+                Case clsEnums.eMenuConstants.Datenbank_Neu
+                    Dim Name As String = InputBox("Name der neuen Datenbank:", "Neue Datenbank anlegen").Trim()
+                    If Name = "" Then Exit Sub
+                    _App.Database.Execute(CStr(_App.Database.GetDataTable("SELECT format('CREATE DATABASE %I', @p0)", Name).Rows(0)(0)))
+                    Dim Target As New Npgsql.NpgsqlConnectionStringBuilder(_App.Database.OLEDBConnection.ConnectionString) With {.Database = Name}
+                    If ChangeDataBasePath("Provider=Npgsql;" & Target.ConnectionString) Then
+                        InitialiseDataBase()
+                        _App.ShowMsgBox_Info("Die Datenbank " & Name & " wurde angelegt und ist geöffnet.")
+                    End If
+
+                Case clsEnums.eMenuConstants.Datenbank_Neu_LocalDB
+                    CheckAndCreateStandardDataBase()
+
+                Case clsEnums.eMenuConstants.Datenbank_Initialisieren
+                    If MessageBox.Show(Me, "Sollen der Datenbank " & _App.Database.DataBaseName & " die fehlenden Tabellen hinzugefügt werden?", _App.Version.AppTitle,
+                                       MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Sub
+                    InitialiseDataBase()
+                    _App.ShowMsgBox_Info("Die Datenbank wurde initialisiert.")
+
+                Case clsEnums.eMenuConstants.Hilfe
+                    _App.System.ShowHelp(_HelpContext, "")
+
+                Case clsEnums.eMenuConstants.Support_TeamViewer
+                    Process.Start(IO.Path.Combine(_App.Version.AppPath, cTeamViewer))
+
+                Case clsEnums.eMenuConstants.Support_RustDesk
+                    Process.Start("rustdesk")
+            End Select
+        Catch ex As Exception
+            ShowErrorMessage(ex, "")
+        End Try
+
+    End Sub
+
+    ''' <summary>Adds the tables of the program's schema (the files of its Database folder) that the database lacks.</summary>
+    Private Sub InitialiseDataBase()
+
+        For Each File As String In IO.Directory.GetFiles(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(frmMain).Assembly.Location), "Database"), "*.sql").OrderBy(Function(f) f)
+            _App.Database.Execute(IO.File.ReadAllText(File))
+        Next
+
+    End Sub
+
 End Class

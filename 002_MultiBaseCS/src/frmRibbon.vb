@@ -633,6 +633,8 @@ Partial Public Class frmMain
                     ' The entries follow clsEnums.eArtDisplayModus from NachArt (1) on.
                     Optionen.Options.ArtDisplayModus = CType(Tag - eMenuConstants.Artenauswahl_NachArt + 1, eArtDisplayModus)
                     _Eingabe?.RefreshCombo_Arten()
+                Case eMenuConstants.Datenbank_Wechseln To eMenuConstants.Support_RustDesk
+                    ApplicationMenu_Clicked(CType(Tag, eMenuConstants))
                 Case eMenuConstants.MultiBaseCSCloud
                     Browser_Navigate(NavBarControlEx.GetBrowserLink(eMenuConstants.OpenWebsite))
                 Case eMenuConstants.Browser_Reload

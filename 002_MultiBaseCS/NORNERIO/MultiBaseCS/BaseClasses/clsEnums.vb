@@ -57,6 +57,19 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Menu_Importe = 575
             Menu_Korrekturliste = 576
             Menu_KartenFischkataster = 577
+            Datenbank_Wechseln = 500
+            Benutzer_Wechseln = 501
+            Kennwort_Aendern = 502
+            Benutzerverwaltung = 503
+            Optionen = 505
+            Datenbank_Sichern = 506
+            Datenbank_Verkleinern = 508
+            Datenbank_Neu = 510
+            Datenbank_Neu_LocalDB = 511
+            Datenbank_Initialisieren = 512
+            Hilfe = 513
+            Support_TeamViewer = 514
+            Support_RustDesk = 515
             _Modulauswahl_Anzeigen = 550
             _Browser = Menu_Startseite
             _Explorer = Menu_Explorer
@@ -541,6 +554,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             <Description("Biotope")> Biotope = 3
             <Description("SQL-Funktionen")> SQLFunctions = 4
             <Description("Beobachter")> Beobachter = 5
+            <Description("Benutzer")> Benutzer = 6
         End Enum
 
         ''' <summary>The text of an enum value's Description attribute, else its name.</summary>

@@ -48,6 +48,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                         Return {"tblArten", "ID_Art", "SELECT ID_Art, ID_Kategorie, SystemCode, Art_Wissenschaftlich, Art_Deutsch FROM tblArten ORDER BY Art_Wissenschaftlich"}
                     Case clsEnums.eMasterData.Beobachter
                         Return {"tblBeobachter", "GUID_Beobachter", "SELECT GUID_Beobachter, Name FROM tblBeobachter ORDER BY Name"}
+                    Case clsEnums.eMasterData.Benutzer
+                        Return {"tblBenutzer", "Login", "SELECT Login, Benutzername, Benutzergruppe, UserSQL FROM tblBenutzer ORDER BY Login"}
                     Case clsEnums.eMasterData.Biotope
                         Return {"tblBiotope", "ID_Biotop", "SELECT ID_Biotop, Code, Bezeichnung FROM tblBiotope ORDER BY Code"}
                 End Select
