@@ -459,6 +459,7 @@ Partial Public Class frmMain
         Dim BrowserComboBox As BarEditItem = RibbonControl.Pages.Cast(Of DevExpress.XtraBars.Ribbon.RibbonPage)().SelectMany(Function(p) p.Groups.Cast(Of DevExpress.XtraBars.Ribbon.RibbonPageGroup)()).
             SelectMany(Function(g) g.ItemLinks.Cast(Of BarItemLink)()).Select(Function(l) l.Item).OfType(Of BarEditItem)().First(Function(i) i.Name = "BrowserComboBox")
         AddHandler BrowserComboBox.EditValueChanged, AddressOf BrowserComboBox_EditValueChanged
+        AddHandler _MainRibbon.Eingabe_SearchBox.EditValueChanged, Sub() If CStr(_MainRibbon.Eingabe_SearchBox.EditValue) <> "" Then SearchData(CStr(_MainRibbon.Eingabe_SearchBox.EditValue).Trim())
         _MainRibbon.CreateStatusBar(RibbonStatusBar)
 
         StartPosition = FormStartPosition.CenterScreen

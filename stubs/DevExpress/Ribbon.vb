@@ -122,7 +122,9 @@ Namespace DevExpress.XtraBars.Ribbon
                     AddHandler DirectCast(c, ComboBox).SelectionChangeCommitted, Sub() ed.EditValue = DirectCast(c, ComboBox).SelectedItem
                     AddHandler c.KeyDown, Sub(s, e) If e.KeyCode = Keys.Enter Then ed.EditValue = c.Text
                 Else
-                    AddHandler c.TextChanged, Sub() If c.Focused Then ed.EditValue = c.Text
+                    ' A text box's value is taken when it is confirmed with Enter or the box is left.
+                    AddHandler c.KeyDown, Sub(s, e) If e.KeyCode = Keys.Enter Then ed.EditValue = c.Text
+                    AddHandler c.Validated, Sub() If Not Equals(ed.EditValue, c.Text) Then ed.EditValue = c.Text
                 End If
             Else
                 Dim b As New CheckBox With {.Appearance = Appearance.Button, .AutoSize = True, .AutoCheck = False,

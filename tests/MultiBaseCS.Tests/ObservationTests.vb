@@ -185,4 +185,19 @@ Public Class ObservationTests
         Assert.That(Control(Of Label)("lblBeobachtung").Text, [Is].EqualTo("Neue Beobachtung"))
         Assert.That(Control(Of ComboBox)("cboKategorie").Text, [Is].EqualTo("Vögel"))
     End Sub
+    <Test>
+    Public Sub IdSearch_OpensTheObservationOrSaysThatNoneWasFound()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Anzahl, Bemerkung) VALUES ('d1', 4, 1, 1, 'erste'), ('d2', 3, 2, 2, 'zweite')")
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Eingabe)
+        Dim SearchBox = DirectCast(_Form.RibbonControl.Items.First(Function(i) i.Name = "Eingabe_SearchBox"), DevExpress.XtraBars.BarEditItem)
+        SearchBox.EditValue = "1"
+        Application.DoEvents()
+        Assert.That(Control(Of TextBox)("txtBemerkung").Text, [Is].EqualTo("erste"))
+        Using answers As New DialogAnswers(DialogAnswers.Click("OK"))
+            SearchBox.EditValue = "99"
+            Assert.That(answers.Texts, Has.Count.EqualTo(1), "the note that nothing was found")
+        End Using
+        Assert.That(Control(Of TextBox)("txtBemerkung").Text, [Is].EqualTo("erste"))
+    End Sub
 End Class

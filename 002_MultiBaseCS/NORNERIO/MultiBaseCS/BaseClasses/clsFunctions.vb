@@ -85,23 +85,32 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         End Sub
 
         Private Shared Function NotYet() As Exception
-            Return New NotSupportedException("Die Beobachtungsdaten stehen in dieser Version noch nicht zur Verfügung.")
+            Return New NotSupportedException("Die Koordinaten der Beobachtungen und Orte stehen in dieser Version noch nicht zur Verfügung.")
         End Function
 
+        ''' <summary>The IDs of all observations that are not deleted.</summary>
         Public Function AllIDsToListOfInteger(App As clsApplication, Progress As Object) As List(Of Integer)
-            Throw NotYet()
+            Return App.Database.GetDataTable("SELECT ID_Daten FROM tblDaten WHERE Flag_Deleted = false ORDER BY ID_Daten").Rows.Cast(Of DataRow)().Select(Function(r) CInt(r(0))).ToList()
         End Function
 
         Public Function AllGUIDsToGUIDCollection(App As clsApplication, Progress As Object) As clsGUIDCollection
-            Throw NotYet()
+            Dim Result As New clsGUIDCollection
+            Result.AddDataTable(App.Database.GetDataTable("SELECT GUID_Daten FROM tblDaten WHERE Flag_Deleted = false ORDER BY ID_Daten"), "GUID_Daten")
+            Return Result
         End Function
 
+        ''' <summary>Whether an observation exists, and whether it lies in the recycle bin.</summary>
         Public Function GetStatus_Daten(GUID_Daten As String, App As clsApplication) As clsEnums.eDataStatus
-            Throw NotYet()
+            Return Status(App.Database.GetDataTable("SELECT Flag_Deleted FROM tblDaten WHERE GUID_Daten = @p0", GUID_Daten))
         End Function
 
         Public Function GetStatus_Daten(ID_Daten As Integer, App As clsApplication) As clsEnums.eDataStatus
-            Throw NotYet()
+            Return Status(App.Database.GetDataTable("SELECT Flag_Deleted FROM tblDaten WHERE ID_Daten = @p0", ID_Daten))
+        End Function
+
+        Private Shared Function Status(Rows As DataTable) As clsEnums.eDataStatus
+            If Rows.Rows.Count = 0 Then Return clsEnums.eDataStatus.NotFound
+            Return If(CBool(Rows.Rows(0)(0)), clsEnums.eDataStatus.Recyclebin, clsEnums.eDataStatus.Active)
         End Function
 
         Public Function GetFundpunktFromGUID_Daten(App As clsApplication, GUID_Daten As String) As NetTopologySuite.Geometries.Coordinate

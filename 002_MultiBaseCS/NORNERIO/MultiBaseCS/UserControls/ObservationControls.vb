@@ -213,8 +213,21 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Private _DescriptionText As String = ""
 
         Public Property GUID_Group As String = ""
-        Public Property ID_Daten As Integer
         Public Property Beobachtung_IsNew As Boolean
+        Private _ID_Daten As Integer
+
+        ''' <summary>The ID of the observation shown; setting it loads that observation.</summary>
+        Public Property ID_Daten As Integer
+            Get
+                Return _ID_Daten
+            End Get
+            Set(value As Integer)
+                _ID_Daten = value
+                If value = 0 Then Exit Property
+                Dim Found As DataTable = Application.Database.GetDataTable("SELECT GUID_Daten FROM tblDaten WHERE ID_Daten = @p0", value)
+                If Found.Rows.Count > 0 Then GUID_Daten = Found.Rows(0)(0).ToString()
+            End Set
+        End Property
 
         Public Sub New()
             MyBase.New("Eingabe")
@@ -302,7 +315,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             End If
             If _Art.Items.Count = 0 Then ReLoadCombos()
             Dim Row As DataRow = Application.Database.GetDataTable("SELECT * FROM tblDaten WHERE GUID_Daten = @p0", _IDs(Position)).Rows(0)
-            ID_Daten = CInt(Row("ID_Daten"))
+            _ID_Daten = CInt(Row("ID_Daten"))
             GUID_Group = Standard.Components.NZ(Row("GUID_Group"), "").ToString()
             _Kategorie.SelectedItem = CType(CInt(Standard.Components.NZ(Row("ID_Kategorie"), 1)), clsEnums.eKategorie)
             SelectValue(_Art, Row("ID_Art"))
@@ -329,7 +342,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             If _Art.Items.Count = 0 Then ReLoadCombos()
             Beobachtung_IsNew = True
             _GUID_New = Guid.NewGuid().ToString()
-            ID_Daten = 0
+            _ID_Daten = 0
             If ID_Gruppe = 0 Then GUID_Group = ""
             _Kategorie.SelectedItem = CType(If(ID_Kategorie > 0, ID_Kategorie, 1), clsEnums.eKategorie)
             If Not _KeepFields.Contains("Art") Then _Art.SelectedIndex = -1
@@ -445,7 +458,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub Duplicate()
             Beobachtung_IsNew = True
             _GUID_New = Guid.NewGuid().ToString()
-            ID_Daten = 0
+            _ID_Daten = 0
             DescriptionText = "Neue Beobachtung (Kopie)"
         End Sub
 
