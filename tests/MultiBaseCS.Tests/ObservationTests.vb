@@ -200,4 +200,16 @@ Public Class ObservationTests
         End Using
         Assert.That(Control(Of TextBox)("txtBemerkung").Text, [Is].EqualTo("erste"))
     End Sub
+    <Test>
+    Public Sub Export_WritesTheFilteredObservationsToTheFile()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Anzahl, Bemerkung) VALUES ('d1', 4, 1, 1, 'erste'), ('d2', 3, 2, 2, 'zweite')")
+        Sql("INSERT INTO tblBenutzer (Login, Benutzergruppe) VALUES (current_user, 1)")
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Liste)
+        Dim FileName As String = IO.Path.Combine(IO.Path.GetTempPath(), "mbcs_export_test.csv")
+        Assert.That(_Form.ExportData(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eExportTypes.CSV_OBS, bSoftwareTest:=True, sTestFileName:=FileName), [Is].True)
+        Dim Lines As String() = IO.File.ReadAllLines(FileName)
+        Assert.That(Lines(0), Does.StartWith("ID_Daten;GUID_Daten;Art"))
+        Assert.That(Lines.Skip(1).Select(Function(l) l.Split(";"c)(2)), [Is].EqualTo({"""Myotis myotis""", """Parus major"""}))
+    End Sub
 End Class

@@ -102,10 +102,7 @@ Namespace NORNERIO.MultiBaseCS.Interfaces
         Public Property UsedSammlung As Boolean
     End Class
 
-    ''' <summary>
-    ''' Exports data from the MultiBaseCS database. The exporters come with the export issues; until then
-    ''' StartExport says that the export cannot run.
-    ''' </summary>
+    ''' <summary>Exports observations of the MultiBaseCS database to a file.</summary>
     Public Class clsExport
         Public Event ShowWaitBar(Text As String)
         Public Event CloseWaitBar()
@@ -132,13 +129,84 @@ Namespace NORNERIO.MultiBaseCS.Interfaces
         Public ReadOnly Property Properties_Export_Table As New clsExport_Table_Properties
         Public ReadOnly Property Properties_Export_XML_Beobachtungen As New clsExport_XML_Beobachtungen_Properties
 
-        ''' <summary>The export's own dialog; there is none yet, so the export goes on with its settings.</summary>
+        ''' <summary>
+        ''' The export's dialog: which observations (the filtered list, the selected ones or the whole table)
+        ''' and the file to write. False where the user cancels.
+        ''' </summary>
         Public Function ShowAssistent() As Boolean
-            Return True
+            Using frm As New Form With {.Text = "Export: " & Type.ToString(), .Width = 360, .Height = 200, .StartPosition = FormStartPosition.CenterParent}
+                Dim Sources As New Dictionary(Of RadioButton, BaseClasses.clsEnums.eDataSourceMode) From {
+                    {New RadioButton With {.Text = "Gefilterte Beobachtungen der Liste", .Checked = True, .Name = "optFilter"}, BaseClasses.clsEnums.eDataSourceMode.FilterItems},
+                    {New RadioButton With {.Text = "Ausgewählte Beobachtungen der Liste", .Name = "optAuswahl"}, BaseClasses.clsEnums.eDataSourceMode.ListeAusgewaehlteEintraege},
+                    {New RadioButton With {.Text = "Alle Beobachtungen", .Name = "optAlle"}, BaseClasses.clsEnums.eDataSourceMode.KompletteTabelle}}
+                Dim Panel As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .FlowDirection = FlowDirection.TopDown}
+                For Each Choice In Sources.Keys
+                    Choice.AutoSize = True
+                    Panel.Controls.Add(Choice)
+                Next
+                Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
+                frm.Controls.AddRange({Panel, ok})
+                frm.AcceptButton = ok
+                If frm.ShowDialog(Application.System.MainWindow) <> DialogResult.OK Then Return False
+                DataSourceMode = Sources.First(Function(s) s.Key.Checked).Value
+            End Using
+            FileName = Application.ShowSaveFileDialog("Export", "Export", "LastExport", If(IsXML, "XML-Dateien (*.xml)|*.xml", "CSV-Dateien (*.csv)|*.csv"), 1,
+                                                      If(IsXML, ".xml", ".csv"), "Beobachtungen" & If(IsXML, ".xml", ".csv"))
+            Return FileName <> ""
         End Function
 
+        ''' <summary>The types written as XML; the others that this program writes are CSV.</summary>
+        Private ReadOnly Property IsXML As Boolean
+            Get
+                Return {BaseClasses.clsEnums.eExportTypes.XML, BaseClasses.clsEnums.eExportTypes.Export_XML_MBCE}.Contains(Type)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Writes the observations (Observations, Observations_IDs, else all) with species, date, observer, place,
+        ''' count and remark to FileName. Formats of other programs (Access, shape files, portals) cannot be
+        ''' written here: ErrorMessage says so and nothing is written.
+        ''' </summary>
         Public Function StartExport(ByRef ErrorMessage As String, IsSoftwareTest As Boolean) As Boolean
-            Throw New NotSupportedException("Der Export " & Type.ToString() & " steht in dieser Version nicht zur Verfügung.")
+            Select Case Type
+                Case BaseClasses.clsEnums.eExportTypes.OBST_MDB, BaseClasses.clsEnums.eExportTypes.SAC_MDB, BaseClasses.clsEnums.eExportTypes.Shape_Covenio,
+                     BaseClasses.clsEnums.eExportTypes.Shape_Covenio_Anhaenge, BaseClasses.clsEnums.eExportTypes.Shape_Projekte, BaseClasses.clsEnums.eExportTypes.GeoDBTable,
+                     BaseClasses.clsEnums.eExportTypes.Export_Rest_Batlas, BaseClasses.clsEnums.eExportTypes.REST_Werbeo, BaseClasses.clsEnums.eExportTypes.IbisMonitoring,
+                     BaseClasses.clsEnums.eExportTypes.IbisMonitoring_Patch, BaseClasses.clsEnums.eExportTypes.Kartenausschnitt
+                    ErrorMessage = "Das Format " & Type.ToString() & " (Access-Datenbank, Shape-Datei oder Online-Portal) kann auf diesem System nicht geschrieben werden."
+                    Return False
+            End Select
+            RaiseEvent ShowWaitBar("Beobachtungen werden exportiert... Bitte warten...")
+            Try
+                Dim SQL As String = "SELECT d.ID_Daten, d.GUID_Daten, a.Art_Wissenschaftlich AS Art, a.Art_Deutsch, d.Datum, b.Name AS Beobachter, o.Ortsbezeichnung AS Ort, d.Anzahl, d.Bemerkung " &
+                    "FROM tblDaten d LEFT JOIN tblArten a ON a.ID_Art = d.ID_Art LEFT JOIN tblBeobachter b ON b.GUID_Beobachter = d.GUID_Beobachter " &
+                    "LEFT JOIN tblGeometrie o ON o.GUID_Ort = d.GUID_Ort WHERE d.Flag_Deleted = false"
+                Dim Table As DataTable
+                If Observations_IDs.Count > 0 Then
+                    Table = Application.Database.GetDataTable(SQL & " AND d.ID_Daten = ANY(@p0) ORDER BY d.ID_Daten", New Object() {Observations_IDs.ToArray()})
+                ElseIf Observations.GUIDs.Count > 0 Then
+                    Table = Application.Database.GetDataTable(SQL & " AND d.GUID_Daten = ANY(@p0) ORDER BY d.ID_Daten", New Object() {Observations.GUIDs.ToArray()})
+                Else
+                    Table = Application.Database.GetDataTable(SQL & " ORDER BY d.ID_Daten")
+                End If
+                Dim Columns As String() = {"ID_Daten", "GUID_Daten", "Art", "Art_Deutsch", "Datum", "Beobachter", "Ort", "Anzahl", "Bemerkung"}
+                Dim ToText As Func(Of Object, String) = Function(v) If(v Is DBNull.Value, "", If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd"), v.ToString()))
+                If IsXML Then
+                    Dim Doc As New XElement("MBCS_Beobachtungen", Table.Rows.Cast(Of DataRow)().Select(Function(r) New XElement("Beobachtung", Columns.Select(Function(c, i) New XElement(c, ToText(r(i)))))))
+                    Doc.Save(FileName)
+                Else
+                    Dim Lines As New List(Of String) From {String.Join(";", Columns)}
+                    Lines.AddRange(Table.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(";", Enumerable.Range(0, Columns.Length).Select(Function(i) """" & ToText(r(i)).Replace("""", """""") & """"))))
+                    IO.File.WriteAllLines(FileName, Lines, Text.Encoding.UTF8)
+                End If
+                NumWorkDone = Table.Rows.Count
+                Return True
+            Catch ex As Exception
+                ErrorMessage = ex.Message
+                Return False
+            Finally
+                RaiseEvent CloseWaitBar()
+            End Try
         End Function
     End Class
 
