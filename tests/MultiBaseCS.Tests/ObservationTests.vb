@@ -212,4 +212,18 @@ Public Class ObservationTests
         Assert.That(Lines(0), Does.StartWith("ID_Daten;GUID_Daten;Art"))
         Assert.That(Lines.Skip(1).Select(Function(l) l.Split(";"c)(2)), [Is].EqualTo({"""Myotis myotis""", """Parus major"""}))
     End Sub
+    <Test>
+    Public Sub ImportList_OpensTheObservationsOfAnImport()
+        Sql("INSERT INTO tblImporte (GUID_Import, FileName, ID_Importtyp, DateImport) VALUES ('0b0f7d9e-6a7c-4c8e-9e21-1d2f3a4b5c6d', 'fledermaus.xlsx', 3, '2024-05-03')")
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Anzahl, Bemerkung, GUID_Import) VALUES ('d1', 4, 1, 1, 'importiert', '0b0f7d9e-6a7c-4c8e-9e21-1d2f3a4b5c6d'), ('d2', 3, 2, 2, 'eingegeben', NULL)")
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Importe)
+        Dim ImportGrid = Control(Of DataGridView)("gridListe")
+        Assert.That(ImportGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("Datei").Value), [Is].EqualTo({"fledermaus.xlsx"}))
+        ImportGrid.Rows(0).Selected = True
+        ImportGrid.ContextMenuStrip.Items(0).PerformClick()
+        Application.DoEvents()
+        Dim Liste = Control(Of DataGridView)("gridBeobachtungen")
+        Assert.That(Liste.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("Bemerkung").Value), [Is].EqualTo({"importiert"}))
+    End Sub
 End Class

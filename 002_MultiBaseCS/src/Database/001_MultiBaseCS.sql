@@ -61,6 +61,15 @@ CREATE TABLE IF NOT EXISTS tblGeometrie (
     ID_Geometrietyp integer NOT NULL DEFAULT 0                     -- 1 point, 3 line, 5 area
 );
 
+-- The imports (clsImport.Store): file, type (clsEnums.eImportTypes), date, taken over or not.
+CREATE TABLE IF NOT EXISTS tblImporte (
+    GUID_Import varchar(38) PRIMARY KEY,
+    FileName text,
+    ID_Importtyp integer,
+    DateImport timestamp,
+    Flag_Commit boolean NOT NULL DEFAULT false
+);
+
 -- Observations. A deleted observation stays in the recycle bin (Flag_Deleted).
 CREATE TABLE IF NOT EXISTS tblDaten (
     ID_Daten serial UNIQUE,

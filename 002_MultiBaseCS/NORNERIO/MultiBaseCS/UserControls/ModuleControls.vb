@@ -16,18 +16,39 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
     End Class
 
-    ''' <summary>A module that lists rows.</summary>
+    ''' <summary>A module that lists rows of the query SelectSQL, restricted by WhereClause and Conditions, at most MaxItems.</summary>
     Public MustInherit Class ctlListModul
         Inherits ctlModul
+        Protected ReadOnly Grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .Name = "gridListe",
+                                                          .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .ContextMenuStrip = New ContextMenuStrip}
         Public Property MaxItems As Integer
         Public Property WhereClause As String = ""
         Public Property NumRows As Integer
         Public Property NumSelected As Integer
         Protected Sub New(ModulName As String)
             MyBase.New(ModulName)
+            Controls.Add(Grid)
+            Grid.BringToFront()
+            AddHandler Grid.SelectionChanged, Sub() NumSelected = Grid.SelectedRows.Count
         End Sub
+
+        ''' <summary>The query of the list ("" for a list this database does not hold) and its own conditions.</summary>
+        Protected Overridable ReadOnly Property SelectSQL As String = ""
+        Protected Overridable ReadOnly Property Conditions As List(Of String) = New List(Of String)
+
         Public Sub RefreshData(ShowWait As Boolean)
+            If Application Is Nothing OrElse SelectSQL = "" Then Exit Sub
+            Dim Where As List(Of String) = Conditions.ToList()
+            If WhereClause.Trim() <> "" Then Where.Add("(" & WhereClause & ")")
+            Grid.DataSource = Application.Database.GetDataTable(SelectSQL & If(Where.Count > 0, " WHERE " & String.Join(" AND ", Where), "") &
+                                                                 If(MaxItems > 0, " LIMIT " & MaxItems, ""))
+            NumRows = Grid.Rows.Count
         End Sub
+
+        ''' <summary>The values of a column in the selected rows.</summary>
+        Protected Function SelectedValues(Column As String) As List(Of String)
+            Return Grid.SelectedRows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(Column).Value.ToString()).ToList()
+        End Function
     End Class
 
     Public Class ctlZusatzmodule
@@ -347,9 +368,29 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Event SearchFilesExtended(GUIDs_Import As List(Of String))
         Public Sub New()
             MyBase.New("Importe")
+            Grid.ContextMenuStrip.Items.Add("Beobachtungen des Imports anzeigen", Nothing, Sub() RaiseEvent SearchBeobachtungen(SelectedValues("GUID_Import")))
+            Grid.ContextMenuStrip.Items.Add("Beobachtungen der Ringnummern des Imports anzeigen", Nothing, Sub() RaiseEvent SearchBeobachtungenRingnummern(SelectedValues("GUID_Import")))
+            Grid.ContextMenuStrip.Items.Add("Dateien des Imports anzeigen", Nothing, Sub() RaiseEvent SearchFiles(SelectedValues("GUID_Import")))
         End Sub
         Public Property List_Filter_Jahr As Integer
         Public Property List_Filter_ID_Importtyp As Integer
+
+        ''' <summary>The imports recorded in tblImporte, newest first; the names are quoted, as PostgreSQL gives them in lower case otherwise.</summary>
+        Protected Overrides ReadOnly Property SelectSQL As String
+            Get
+                Return "SELECT * FROM (SELECT GUID_Import AS ""GUID_Import"", DateImport AS ""Importiert am"", ID_Importtyp AS ""Importtyp"", FileName AS ""Datei"", " &
+                       "Flag_Commit AS ""Übernommen"" FROM tblImporte ORDER BY DateImport DESC) AS Importe"
+            End Get
+        End Property
+
+        Protected Overrides ReadOnly Property Conditions As List(Of String)
+            Get
+                Dim Result As New List(Of String)
+                If List_Filter_Jahr > 0 Then Result.Add("EXTRACT(YEAR FROM ""Importiert am"") = " & List_Filter_Jahr)
+                If List_Filter_ID_Importtyp > 0 Then Result.Add("""Importtyp"" = " & List_Filter_ID_Importtyp)
+                Return Result
+            End Get
+        End Property
     End Class
 
     Public Class ctlImportBirdBase
