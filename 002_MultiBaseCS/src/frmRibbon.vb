@@ -1487,6 +1487,7 @@ Partial Public Class frmMain
                     End Select
 
                 Case eModule.WebTileKarte
+                    Init_Modul(eModule.WebTileKarte, False, True)
 
                 Case eModule.BatBase
                     ShowWaitBar("BatBase wird geladen... Bitte warten...")

@@ -74,4 +74,10 @@ Public Class ModuleEventTests
         Raise(zusatzmodule, "AddInTypeChanged")
         Assert.That(Texts(), Does.Contain("Erweiterungen: Monitoring Wolf"))
     End Sub
+
+    <Test>
+    Public Sub WebTileMap_IsCreatedWhenItsModuleIsSelected()
+        Dim Map = OpenModule(Menu.Menu_WebTileKarte)
+        Assert.That(Map, [Is].TypeOf(Of GMapMap)())
+    End Sub
 End Class
