@@ -226,4 +226,17 @@ Public Class ObservationTests
         Dim Liste = Control(Of DataGridView)("gridBeobachtungen")
         Assert.That(Liste.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("Bemerkung").Value), [Is].EqualTo({"importiert"}))
     End Sub
+    <Test>
+    Public Sub Analysis_CountsBySpeciesAndListsTheObservationsOfACount()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Anzahl, Datum) VALUES ('11111111-1111-1111-1111-111111111111', 4, 1, 1, '2023-05-01'), " &
+            "('22222222-2222-2222-2222-222222222222', 4, 1, 3, '2024-05-01'), ('33333333-3333-3333-3333-333333333333', 3, 2, 2, '2024-06-01')")
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_KATIS)
+        Dim Counts = Control(Of DataGridView)("gridAuswertung")
+        Assert.That(Counts.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("Art").Value & "=" & r.Cells("Anzahl").Value), [Is].EqualTo({"Myotis myotis=2", "Parus major=1"}))
+
+        GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Counts, {New DataGridViewCellEventArgs(0, 0)})
+        Application.DoEvents()
+        Assert.That(Control(Of DataGridView)("gridBeobachtungen").Rows.Count, [Is].EqualTo(2))
+    End Sub
 End Class

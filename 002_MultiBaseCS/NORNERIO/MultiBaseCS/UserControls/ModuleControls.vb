@@ -128,17 +128,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
     End Class
 
-    Public Class ctlAnalysis
-        Inherits ctlModul
-        Public Event SearchBeobachtungen(GUIDs_Daten As List(Of String))
-        Public Event RefreshStatusBar(sStatusText As String)
-        Public Sub New()
-            MyBase.New("Auswertung")
-        End Sub
-        Public Property CountSeries As Integer
-        Public Sub RefreshStatusBarEx()
-        End Sub
-    End Class
 
     Public Class ctlExportMap
         Inherits ctlModul
