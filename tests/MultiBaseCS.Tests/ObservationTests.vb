@@ -239,4 +239,16 @@ Public Class ObservationTests
         Application.DoEvents()
         Assert.That(Control(Of DataGridView)("gridBeobachtungen").Rows.Count, [Is].EqualTo(2))
     End Sub
+    <Test>
+    Public Sub LabelsChosenInTheList_AppearInTheLabelModule()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Anzahl) VALUES ('11111111-1111-1111-1111-111111111111', 4, 1, 1), ('22222222-2222-2222-2222-222222222222', 3, 2, 2)")
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Liste)
+        Dim Liste = Control(Of DataGridView)("gridBeobachtungen")
+        Liste.ClearSelection()
+        Liste.Rows(1).Selected = True
+        Liste.ContextMenuStrip.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text.Contains("Etikettendruck")).PerformClick()
+        Application.DoEvents()
+        Assert.That(Control(Of DataGridView)("gridEtiketten").Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("Art").Value), [Is].EqualTo({"Parus major"}))
+    End Sub
 End Class

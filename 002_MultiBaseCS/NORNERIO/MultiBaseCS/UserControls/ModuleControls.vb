@@ -150,19 +150,88 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
     End Class
 
+    ''' <summary>The observations chosen for labels, in a list; "Drucken" shows the labels in a print preview, from which they are printed.</summary>
     Public Class ctlEtiketten
         Inherits ctlModul
+        Private ReadOnly _Grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .Name = "gridEtiketten",
+                                                         .SelectionMode = DataGridViewSelectionMode.FullRowSelect}
+        Private ReadOnly _Tools As New FlowLayoutPanel With {.Dock = DockStyle.Top, .Height = 34}
+        Private _Labels As New DataTable
+        Private _NextLabel As Integer
+
         Public Sub New()
             MyBase.New("Etikettendruck")
+            Controls.Add(_Grid)
+            Controls.Add(_Tools)
+            _Grid.BringToFront()
         End Sub
+
         ''' <summary>The observations chosen for labels.</summary>
         Public ReadOnly Property GUIDs_Daten As New List(Of String)
+
         Public Sub Add_GUID_Daten(GUID_Daten As String)
             If Not GUIDs_Daten.Contains(GUID_Daten) Then GUIDs_Daten.Add(GUID_Daten)
+            RefreshGrid()
         End Sub
+
+        ''' <summary>The buttons of the module: print (preview), remove the selected labels, remove all.</summary>
         Public Sub InitControl()
+            If _Tools.Controls.Count > 0 Then Exit Sub
+            For Each Entry In {Tuple.Create(Of String, Action)("Drucken", AddressOf PrintPreview),
+                               Tuple.Create(Of String, Action)("Entfernen", Sub()
+                                                                                 For Each Row As DataGridViewRow In _Grid.SelectedRows
+                                                                                     GUIDs_Daten.Remove(Row.Cells("GUID_Daten").Value.ToString())
+                                                                                 Next
+                                                                                 RefreshGrid()
+                                                                             End Sub),
+                               Tuple.Create(Of String, Action)("Alle entfernen", Sub()
+                                                                                      GUIDs_Daten.Clear()
+                                                                                      RefreshGrid()
+                                                                                  End Sub)}
+                Dim Button As New Button With {.Text = Entry.Item1, .AutoSize = True, .Name = "cmd" & Entry.Item1.Replace(" ", "")}
+                Dim Run As Action = Entry.Item2
+                AddHandler Button.Click, Sub() Run()
+                _Tools.Controls.Add(Button)
+            Next
         End Sub
+
         Public Sub RefreshGrid()
+            If Application Is Nothing Then Exit Sub
+            _Labels = Application.Database.GetDataTable("SELECT a.Art_Wissenschaftlich AS ""Art"", d.Datum AS ""Datum"", o.Ortsbezeichnung AS ""Ort"", " &
+                "b.Name AS ""Beobachter"", d.Anzahl AS ""Anzahl"", d.GUID_Daten AS ""GUID_Daten"" FROM tblDaten d LEFT JOIN tblArten a ON a.ID_Art = d.ID_Art " &
+                "LEFT JOIN tblGeometrie o ON o.GUID_Ort = d.GUID_Ort LEFT JOIN tblBeobachter b ON b.GUID_Beobachter = d.GUID_Beobachter " &
+                "WHERE d.GUID_Daten = ANY(@p0) ORDER BY d.ID_Daten", New Object() {GUIDs_Daten.ToArray()})
+            _Grid.DataSource = _Labels
+        End Sub
+
+        ''' <summary>The labels, three across, in the system's print preview.</summary>
+        Public Sub PrintPreview()
+            If _Labels.Rows.Count = 0 Then Exit Sub
+            Using Document As New Drawing.Printing.PrintDocument, Preview As New PrintPreviewDialog With {.Document = Document, .Width = 800, .Height = 600}
+                _NextLabel = 0
+                AddHandler Document.PrintPage, AddressOf PrintLabels
+                Preview.ShowDialog(Me)
+            End Using
+        End Sub
+
+        Private Sub PrintLabels(sender As Object, e As Drawing.Printing.PrintPageEventArgs)
+            Dim Width As Single = e.MarginBounds.Width / 3.0F
+            Const Height As Single = 90
+            Dim Y As Single = e.MarginBounds.Top
+            While _NextLabel < _Labels.Rows.Count AndAlso Y + Height <= e.MarginBounds.Bottom
+                For Column As Integer = 0 To 2
+                    If _NextLabel >= _Labels.Rows.Count Then Exit For
+                    Dim Row As DataRow = _Labels.Rows(_NextLabel)
+                    Dim Box As New RectangleF(e.MarginBounds.Left + Column * Width, Y, Width - 6, Height - 6)
+                    e.Graphics.DrawRectangle(Pens.Black, Box.X, Box.Y, Box.Width, Box.Height)
+                    e.Graphics.DrawString(Row("Art").ToString() & vbNewLine & If(Row("Datum") Is DBNull.Value, "", CDate(Row("Datum")).ToShortDateString()) & vbNewLine &
+                                          Row("Ort").ToString() & vbNewLine & Row("Beobachter").ToString() & If(Row("Anzahl") Is DBNull.Value, "", ", " & Row("Anzahl").ToString() & " Ind."),
+                                          Font, Brushes.Black, RectangleF.Inflate(Box, -4, -4))
+                    _NextLabel += 1
+                Next
+                Y += Height
+            End While
+            e.HasMorePages = _NextLabel < _Labels.Rows.Count
         End Sub
     End Class
 
