@@ -14,6 +14,12 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Controls.Add(New Label With {.Text = ModulName, .Name = "ModulName", .AutoSize = True, .Location = New Point(12, 12),
                                          .Font = New Font(SystemFonts.DefaultFont.FontFamily, 14)})
         End Sub
+
+        ''' <summary>The name stays only while the module shows nothing else.</summary>
+        Protected Overrides Sub OnControlAdded(e As ControlEventArgs)
+            MyBase.OnControlAdded(e)
+            If e.Control.Name <> "ModulName" AndAlso Controls.ContainsKey("ModulName") Then Controls("ModulName").Visible = False
+        End Sub
     End Class
 
     ''' <summary>A module that lists rows of the query SelectSQL, restricted by WhereClause and Conditions, at most MaxItems.</summary>
@@ -164,6 +170,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Controls.Add(_Grid)
             Controls.Add(_Tools)
             _Grid.BringToFront()
+            AddHandler _Grid.DataBindingComplete, Sub() If _Grid.Columns.Contains("GUID_Daten") Then _Grid.Columns("GUID_Daten").Visible = False
         End Sub
 
         ''' <summary>The observations chosen for labels.</summary>

@@ -24,7 +24,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _Mode.Items.AddRange({"Anzahl der Beobachtungen je Art", "Anzahl der Beobachtungen je Jahr"})
             Controls.AddRange({_Chart, _Grid, _Mode})
             _Chart.BringToFront()
-            Controls("ModulName").SendToBack()
             AddHandler _Mode.SelectedIndexChanged, Sub() RefreshData()
             AddHandler _Grid.CellDoubleClick, Sub(sender, e) If e.RowIndex >= 0 Then SearchGroup(_Counts(e.RowIndex).Key)
             AddHandler _Chart.Paint, AddressOf PaintChart
