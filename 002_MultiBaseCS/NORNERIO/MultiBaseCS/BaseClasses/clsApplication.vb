@@ -151,18 +151,8 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             System.AddSystemError(Message & If(Cause <> "", " (" & Cause.Replace(vbNewLine, "; ") & ")", ""))
             If Database.OLEDBConnection Is Nothing Then Exit Sub
             Try
-                Using cmd As DbCommand = Database.OLEDBConnection.CreateCommand()
-                    cmd.CommandText = "INSERT INTO tblFehlerprotokoll (Meldung, Klasse, Methode, Ursache, Aufrufliste, Info, Benutzer) " &
-                                      "VALUES (@Meldung, @Klasse, @Methode, @Ursache, @Aufrufliste, @Info, @Benutzer)"
-                    For Each p In {({"@Meldung", Message}), ({"@Klasse", ClassName}), ({"@Methode", MethodName}), ({"@Ursache", Cause}),
-                                   ({"@Aufrufliste", CallStack}), ({"@Info", DebugInfo}), ({"@Benutzer", User.Login})}
-                        Dim param As DbParameter = cmd.CreateParameter()
-                        param.ParameterName = p(0)
-                        param.Value = If(p(1), "")
-                        cmd.Parameters.Add(param)
-                    Next
-                    cmd.ExecuteNonQuery()
-                End Using
+                Database.Execute("INSERT INTO tblFehlerprotokoll (Meldung, Klasse, Methode, Ursache, Aufrufliste, Info, Benutzer) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)",
+                                 {Message, ClassName, MethodName, Cause, CallStack, DebugInfo, User.Login}.Select(Function(v) CObj(If(v, ""))).ToArray())
             Catch ex As DbException
                 System.AddSystemError(ex.Message)
             End Try

@@ -1,5 +1,3 @@
-Imports System.Data.Common
-
 Namespace NORNERIO.MultiBaseCS.BaseClasses
     ''' <summary>A species of tblArten, read by its ID_Art.</summary>
     Public Class clsArt
@@ -12,26 +10,14 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
 
         Public Sub New(App As clsApplication, ID_Art As Integer)
             Me.ID_Art = ID_Art
-            Using cmd As DbCommand = App.Database.OLEDBConnection.CreateCommand()
-                cmd.CommandText = "SELECT * FROM tblArten WHERE ID_Art = @ID_Art"
-                Dim param As DbParameter = cmd.CreateParameter()
-                param.ParameterName = "@ID_Art"
-                param.Value = ID_Art
-                cmd.Parameters.Add(param)
-                Using reader As DbDataReader = cmd.ExecuteReader()
-                    If Not reader.Read() Then Exit Sub
-                    For i As Integer = 0 To reader.FieldCount - 1
-                        Dim value As String = Standard.Components.NZ(reader(i), "").ToString()
-                        Select Case reader.GetName(i).ToLowerInvariant()
-                            Case "art_deutsch" : Art_Deutsch = value
-                            Case "art_wissenschaftlich" : Art_Wissenschaftlich = value
-                            Case "art_wissenschaftlich_autor" : Art_Wissenschaftlich_Autor = value
-                            Case "art_subgenus" : Art_Subgenus = value
-                            Case "art_subgenus_autor" : Art_Subgenus_Autor = value
-                        End Select
-                    Next
-                End Using
-            End Using
+            For Each Row As DataRow In App.Database.GetDataTable("SELECT Art_Deutsch, Art_Wissenschaftlich, Art_Wissenschaftlich_Autor, Art_Subgenus, Art_Subgenus_Autor " &
+                                                                 "FROM tblArten WHERE ID_Art = @p0", ID_Art).Rows
+                Art_Deutsch = Standard.Components.NZ(Row("Art_Deutsch"), "").ToString()
+                Art_Wissenschaftlich = Standard.Components.NZ(Row("Art_Wissenschaftlich"), "").ToString()
+                Art_Wissenschaftlich_Autor = Standard.Components.NZ(Row("Art_Wissenschaftlich_Autor"), "").ToString()
+                Art_Subgenus = Standard.Components.NZ(Row("Art_Subgenus"), "").ToString()
+                Art_Subgenus_Autor = Standard.Components.NZ(Row("Art_Subgenus_Autor"), "").ToString()
+            Next
         End Sub
     End Class
 

@@ -1,5 +1,4 @@
 Imports System.Data
-Imports System.Data.Common
 Imports NORNERIO.MultiBaseCS.Tables
 
 Namespace NORNERIO.MultiBaseCS.BaseClasses
@@ -43,19 +42,10 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
 
         Public Function GetModulData(App As clsApplication, GUID_Daten As String) As udtModulData
             Dim Data As New udtModulData With {.GUID_Daten = GUID_Daten, .GUID_Group = ""}
-            Using cmd As DbCommand = App.Database.OLEDBConnection.CreateCommand()
-                cmd.CommandText = "SELECT ID_AddIn, GUID_Group FROM tblDaten WHERE GUID_Daten = @GUID_Daten"
-                Dim param As DbParameter = cmd.CreateParameter()
-                param.ParameterName = "@GUID_Daten"
-                param.Value = GUID_Daten
-                cmd.Parameters.Add(param)
-                Using reader As DbDataReader = cmd.ExecuteReader()
-                    If reader.Read() Then
-                        Data.ID_AddIn = CInt(Standard.Components.NZ(reader("ID_AddIn"), 0))
-                        Data.GUID_Group = Standard.Components.NZ(reader("GUID_Group"), "").ToString()
-                    End If
-                End Using
-            End Using
+            For Each Row As DataRow In App.Database.GetDataTable("SELECT ID_AddIn, GUID_Group FROM tblDaten WHERE GUID_Daten = @p0", GUID_Daten).Rows
+                Data.ID_AddIn = CInt(Standard.Components.NZ(Row("ID_AddIn"), 0))
+                Data.GUID_Group = Standard.Components.NZ(Row("GUID_Group"), "").ToString()
+            Next
             Return Data
         End Function
 

@@ -1,4 +1,3 @@
-Imports System.Data.Common
 Imports NORNERIO.MultiBaseCS.Assistents
 Imports NORNERIO.MultiBaseCS.BaseClasses
 
@@ -51,22 +50,9 @@ Namespace NORNERIO.MultiBaseCS.Forms
         ''' <summary>Lists the species whose name holds the search text, below Root_SystemCode where one is set.</summary>
         Public Sub RefreshForm()
             _Liste.SelectionMode = If(MultiSelect, SelectionMode.MultiExtended, SelectionMode.One)
-            Dim ds As New DataSet
-            Using cmd As DbCommand = Application.Database.OLEDBConnection.CreateCommand(),
-                  adapter As DbDataAdapter = DbProviderFactories.GetFactory(Application.Database.OLEDBConnection).CreateDataAdapter()
-                cmd.CommandText = "SELECT SystemCode, Art_Wissenschaftlich || COALESCE(' (' || Art_Deutsch || ')', '') AS Art FROM tblArten " &
-                                  "WHERE (Art_Wissenschaftlich ILIKE @Suche OR Art_Deutsch ILIKE @Suche) AND SystemCode LIKE @Root ORDER BY Art_Wissenschaftlich"
-                For Each p In {({"@Suche", "%" & _Suche.Text & "%"}), ({"@Root", Root_SystemCode & "%"})}
-                    Dim param As DbParameter = cmd.CreateParameter()
-                    param.ParameterName = p(0)
-                    param.Value = p(1)
-                    cmd.Parameters.Add(param)
-                Next
-                adapter.SelectCommand = cmd
-                adapter.Fill(ds)
-            End Using
             _Liste.DisplayMember = "Art"
-            _Liste.DataSource = ds.Tables(0).DefaultView
+            _Liste.DataSource = Application.Database.GetDataTable("SELECT SystemCode, Art_Wissenschaftlich || COALESCE(' (' || Art_Deutsch || ')', '') AS Art FROM tblArten " &
+                "WHERE (Art_Wissenschaftlich ILIKE @p0 OR Art_Deutsch ILIKE @p0) AND SystemCode LIKE @p1 ORDER BY Art_Wissenschaftlich", "%" & _Suche.Text & "%", Root_SystemCode & "%").DefaultView
         End Sub
     End Class
 

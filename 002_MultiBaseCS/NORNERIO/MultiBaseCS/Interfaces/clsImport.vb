@@ -24,17 +24,8 @@ Namespace NORNERIO.MultiBaseCS.Interfaces
         End Sub
 
         Public Sub Store()
-            Using cmd As Data.Common.DbCommand = Application.Database.OLEDBConnection.CreateCommand()
-                cmd.CommandText = "INSERT INTO tblImporte (GUID_Import, FileName, ID_Importtyp, DateImport, Flag_Commit) VALUES (@GUID_Import, @FileName, @ID_Importtyp, @DateImport, @Flag_Commit)"
-                For Each p In {({"@GUID_Import", CObj(GUID_Import)}), ({"@FileName", CObj(FileName)}), ({"@ID_Importtyp", CObj(ID_Importtyp)}),
-                               ({"@DateImport", CObj(DateImport)}), ({"@Flag_Commit", CObj(Flag_Commit)})}
-                    Dim param As Data.Common.DbParameter = cmd.CreateParameter()
-                    param.ParameterName = CStr(p(0))
-                    param.Value = p(1)
-                    cmd.Parameters.Add(param)
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
+            Application.Database.Execute("INSERT INTO tblImporte (GUID_Import, FileName, ID_Importtyp, DateImport, Flag_Commit) VALUES (@p0, @p1, @p2, @p3, @p4)",
+                                         GUID_Import, FileName, ID_Importtyp, DateImport, Flag_Commit)
         End Sub
         Public Property FileName As String = ""
         Public Property ShowImportErrors As Boolean

@@ -20,6 +20,22 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             MyBase.OnControlAdded(e)
             If e.Control.Name <> "ModulName" AndAlso Controls.ContainsKey("ModulName") Then Controls("ModulName").Visible = False
         End Sub
+
+        ''' <summary>The key columns stay in the grid's rows for the actions but are not shown.</summary>
+        Protected Shared Sub HideColumns(Grid As DataGridView, ParamArray Names() As String)
+            AddHandler Grid.DataBindingComplete, Sub()
+                                                     For Each Column As DataGridViewColumn In Grid.Columns
+                                                         Column.Visible = Not Names.Contains(Column.Name)
+                                                     Next
+                                                 End Sub
+        End Sub
+
+        ''' <summary>Adds a button of the module's tool bar, named "cmd" and its text without spaces.</summary>
+        Protected Shared Sub AddToolButton(Tools As Control, Text As String, Click As Action)
+            Dim Button As New Button With {.Text = Text, .AutoSize = True, .Name = "cmd" & Text.Replace(" ", "")}
+            AddHandler Button.Click, Sub() Click()
+            Tools.Controls.Add(Button)
+        End Sub
     End Class
 
     ''' <summary>A module that lists rows of the query SelectSQL, restricted by WhereClause and Conditions, at most MaxItems.</summary>
@@ -170,7 +186,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Controls.Add(_Grid)
             Controls.Add(_Tools)
             _Grid.BringToFront()
-            AddHandler _Grid.DataBindingComplete, Sub() If _Grid.Columns.Contains("GUID_Daten") Then _Grid.Columns("GUID_Daten").Visible = False
+            HideColumns(_Grid, "GUID_Daten")
         End Sub
 
         ''' <summary>The observations chosen for labels.</summary>
@@ -184,22 +200,17 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         ''' <summary>The buttons of the module: print (preview), remove the selected labels, remove all.</summary>
         Public Sub InitControl()
             If _Tools.Controls.Count > 0 Then Exit Sub
-            For Each Entry In {Tuple.Create(Of String, Action)("Drucken", AddressOf PrintPreview),
-                               Tuple.Create(Of String, Action)("Entfernen", Sub()
-                                                                                 For Each Row As DataGridViewRow In _Grid.SelectedRows
-                                                                                     GUIDs_Daten.Remove(Row.Cells("GUID_Daten").Value.ToString())
-                                                                                 Next
-                                                                                 RefreshGrid()
-                                                                             End Sub),
-                               Tuple.Create(Of String, Action)("Alle entfernen", Sub()
-                                                                                      GUIDs_Daten.Clear()
-                                                                                      RefreshGrid()
-                                                                                  End Sub)}
-                Dim Button As New Button With {.Text = Entry.Item1, .AutoSize = True, .Name = "cmd" & Entry.Item1.Replace(" ", "")}
-                Dim Run As Action = Entry.Item2
-                AddHandler Button.Click, Sub() Run()
-                _Tools.Controls.Add(Button)
-            Next
+            AddToolButton(_Tools, "Drucken", AddressOf PrintPreview)
+            AddToolButton(_Tools, "Entfernen", Sub()
+                                                   For Each Row As DataGridViewRow In _Grid.SelectedRows
+                                                       GUIDs_Daten.Remove(Row.Cells("GUID_Daten").Value.ToString())
+                                                   Next
+                                                   RefreshGrid()
+                                               End Sub)
+            AddToolButton(_Tools, "Alle entfernen", Sub()
+                                                        GUIDs_Daten.Clear()
+                                                        RefreshGrid()
+                                                    End Sub)
         End Sub
 
         Public Sub RefreshGrid()

@@ -63,12 +63,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _Menu.Items.Add("Ausgewählte in der Übersichtskarte zeichnen", Nothing, Sub() RaiseEvent ShowInOverViewMap(SelectedListItems))
             _Menu.Items.Add("Ausgewählte zum Etikettendruck hinzufügen", Nothing, Sub() RaiseEvent AddToEtikettendruck(SelectedListItems.Select(Function(b) b.GUID_Daten).ToList()))
             _Menu.Items.Add("Stammdaten der Filterabfrage anzeigen", Nothing, Sub() RaiseEvent ShowMasterDataSQL())
-            ' The keys stay in the rows for the actions but are not shown.
-            AddHandler _Grid.DataBindingComplete, Sub()
-                                                      For Each Column As DataGridViewColumn In _Grid.Columns
-                                                          Column.Visible = Not {"GUID_Daten", "GUID_Ort", "GUID_Group", "ID_AddIn"}.Contains(Column.Name)
-                                                      Next
-                                                  End Sub
+            HideColumns(_Grid, "GUID_Daten", "GUID_Ort", "GUID_Group", "ID_AddIn")
             AddHandler _Grid.CellDoubleClick, Sub(sender, e) If e.RowIndex >= 0 Then OpenSelected()
             AddHandler _Grid.SelectionChanged, Sub()
                                                    SelectedListItems = _Grid.SelectedRows.Cast(Of DataGridViewRow)().OrderBy(Function(r) r.Index).Select(Function(r) ToData(r)).ToList()

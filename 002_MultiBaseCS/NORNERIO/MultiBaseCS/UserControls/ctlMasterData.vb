@@ -26,14 +26,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         Public Sub New()
             MyBase.New("Stammdaten")
-            Dim Commands As New List(Of Tuple(Of String, Action)) From {Tuple.Create(Of String, Action)("Speichern", Sub() Store()),
-                Tuple.Create(Of String, Action)("Löschen", AddressOf DeleteSelected), Tuple.Create(Of String, Action)("Beobachtungen suchen", AddressOf SearchSelected)}
-            For Each Entry In Commands
-                Dim Button As New Button With {.Text = Entry.Item1, .AutoSize = True, .Name = "cmd" & Entry.Item1.Replace(" ", "")}
-                Dim Run As Action = Entry.Item2
-                AddHandler Button.Click, Sub() Run()
-                _Tools.Controls.Add(Button)
-            Next
+            AddToolButton(_Tools, "Speichern", Sub() Store())
+            AddToolButton(_Tools, "Löschen", AddressOf DeleteSelected)
+            AddToolButton(_Tools, "Beobachtungen suchen", AddressOf SearchSelected)
             Controls.Add(_Grid)
             Controls.Add(_Tools)
             _Grid.BringToFront()

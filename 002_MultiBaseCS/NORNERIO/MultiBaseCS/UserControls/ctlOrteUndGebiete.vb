@@ -36,12 +36,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                                                    If GUID_SelectedOrt <> "" Then RaiseEvent OrtSelected(GUID_SelectedOrt)
                                                End Sub
             AddHandler _Grid.CellDoubleClick, Sub(sender, e) If e.RowIndex >= 0 Then EditOrt()
-            ' The keys stay in the rows for the actions but are not shown.
-            AddHandler _Grid.DataBindingComplete, Sub()
-                                                      For Each Column As DataGridViewColumn In _Grid.Columns
-                                                          Column.Visible = Not Column.Name.StartsWith("GUID_")
-                                                      Next
-                                                  End Sub
+            HideColumns(_Grid, "GUID_Ort", "GUID_Parent")
             AddHandler _Tree.AfterSelect, Sub(sender, e) RaiseEvent OrtSelected(CStr(e.Node.Tag))
         End Sub
 
@@ -73,7 +68,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         Private Function Query() As DataTable
             Dim Watch As Stopwatch = Stopwatch.StartNew()
-            Dim Table As DataTable = Application.Database.GetDataTable("SELECT o.GUID_Ort, o.Ortsbezeichnung, p.Ortsbezeichnung AS Uebergeordnet, o.GUID_Parent, o.ID_Ortstyp, o.ID_Geometrietyp " &
+            ' The names are quoted, as PostgreSQL gives them in lower case otherwise.
+            Dim Table As DataTable = Application.Database.GetDataTable("SELECT o.GUID_Ort AS ""GUID_Ort"", o.Ortsbezeichnung AS ""Ortsbezeichnung"", p.Ortsbezeichnung AS ""Übergeordneter Ort"", " &
+                "o.GUID_Parent AS ""GUID_Parent"", o.ID_Ortstyp AS ""ID_Ortstyp"", o.ID_Geometrietyp AS ""ID_Geometrietyp"" " &
                 "FROM tblGeometrie o LEFT JOIN tblGeometrie p ON p.GUID_Ort = o.GUID_Parent WHERE (@p0 = 0 OR o.ID_Ortstyp = @p0) AND (@p1 = 0 OR o.ID_Geometrietyp = @p1) " &
                 "ORDER BY o.Ortsbezeichnung" & If(MaxListCount > 0, " LIMIT " & MaxListCount, ""), List_Filter_ID_Ortstyp, List_Filter_ID_Geometrietyp)
             LastServerResponseTime = Watch.Elapsed.TotalSeconds
@@ -87,11 +84,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         Public Sub RefreshList()
             If Application Is Nothing Then Exit Sub
-            Dim Table As DataTable = Query()
-            For Each Column As DataColumn In Table.Columns
-                Column.ColumnName = {"GUID_Ort", "Ortsbezeichnung", "Übergeordneter Ort", "GUID_Parent", "ID_Ortstyp", "ID_Geometrietyp"}(Column.Ordinal)
-            Next
-            _Grid.DataSource = Table
+            _Grid.DataSource = Query()
             RaiseEvent DatasetChanged()
         End Sub
 
