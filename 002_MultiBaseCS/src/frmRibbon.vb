@@ -579,6 +579,23 @@ Partial Public Class frmMain
                     StoreAndSelect_Modul(eModule.OrteUndGebiete)
                 Case eMenuConstants.Eingabe_Artensteckbrief
                     Browser_Navigate(NavBarControlEx.GetBrowserLink(eMenuConstants.OpenArtensteckbrief))
+                Case eMenuConstants.Map_ShowOccurrencePoint
+                    ' The find spot of the observation shown, with its place; a point set in the map goes into the input.
+                    If NavBarControlEx.SelectedPage = eModule.OrteUndGebiete Then
+                        _OrteUndGebiete?.ShowSelectedInMap()
+                    ElseIf _Eingabe IsNot Nothing Then
+                        ShowPointInMap(_Eingabe.GUID_Ort, gcStringEmpty, _Eingabe.GUID_Daten, 0, 0, 4326, Not _Eingabe.IsWriteProtected)
+                    End If
+                Case eMenuConstants.Map_FileBased, eMenuConstants.Map_WebTileServer_EPSG3857, eMenuConstants.Map_WMS_MapServer
+                    Optionen.MapViewSettings.MapType = Tag
+                Case eMenuConstants.Map_FactoryReset
+                    Optionen.MapViewSettings.MapType = 0
+                Case 100000000 + NORNERIO.Standard.GIS.clsCoordinateSystems.eKnownEPSGSystems.ETRS89_LAEA To 100000000 + NORNERIO.Standard.GIS.clsCoordinateSystems.eKnownEPSGSystems.DHDN_GK4
+                    ' The reference system for coordinates: the entry's number less 100000000 is its EPSG code.
+                    Optionen.ViewSettings.EPSG = Tag - 100000000
+                    Optionen.ViewSettings.Store()
+                    SetOptionenToApplication(True)
+                    RefreshButtons()
                 Case eMenuConstants.Eingabe_Schreibschutz
                     If _Eingabe IsNot Nothing Then _Eingabe.IsWriteProtected = _MainRibbon.Eingabe_Schreibschutz.Down
                 Case eMenuConstants.Navigation_Erste To eMenuConstants.Navigation_Letzte
@@ -1485,6 +1502,12 @@ Partial Public Class frmMain
                         Case Else
 
                     End Select
+
+                    ' The list's "Ausgewählte in der Übersichtskarte zeichnen" (_Liste_ShowInOverViewMap) draws its selected rows.
+                    If _DrawOnlyMarkierte Then
+                        _DrawOnlyMarkierte = False
+                        ShowFundPunkte("Beobachtungen", eModule.Fundortkarte, eDataSourceMode.AktuelleListe)
+                    End If
 
                 Case eModule.WebTileKarte
                     Init_Modul(eModule.WebTileKarte, False, True)

@@ -121,7 +121,7 @@ Public Class LizenzmanagerTests
     Public Sub ExportDataBase_WritesIdentityOfCheckedDatabase()
         CreateStructure()
         Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")
-        Using frm As New MultiBaseCS_Lizenzmanager.frmMain, dlg As New DialogAnswers(SaveAs(file), DialogAnswers.Click("OK"))
+        Using frm As New MultiBaseCS_Lizenzmanager.frmMain, dlg As New DialogAnswers(DialogAnswers.SaveAs(file), DialogAnswers.Click("OK"))
             Button(frm, Menu.ExportDataBase).PerformClick()
             Assert.That(dlg.Texts.Last(), Does.Contain("Export erfolgreich"))
         End Using
@@ -130,12 +130,6 @@ Public Class LizenzmanagerTests
         Assert.That(xml.Root.Element("LicenseDataBase").Element("CheckSum").Value, Has.Length.EqualTo(64))
     End Sub
 
-    Private Shared Function SaveAs(file As String) As Action(Of Form)
-        Return Sub(f)
-                   DialogAnswers.AllControls(f).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-                   DialogAnswers.AllControls(f).OfType(Of Button)().First(Function(x) x.Text.Replace("&", "") = "Save" OrElse x.Text.Replace("&", "") = "Open").PerformClick()
-               End Sub
-    End Function
 
     ''' <summary>Starts the licence-server stand-in and points the INI file at it.</summary>
     Private Function StartLicenseServer() As Process
@@ -176,7 +170,7 @@ Public Class LizenzmanagerTests
         CreateStructure()
         Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "Lizenz.melrevikLicense")
         IO.File.WriteAllText(file, "<License><Product>MultiBaseCS</Product><Key>" & Guid.NewGuid().ToString() & "</Key><Signature>AAAA</Signature></License>")
-        Using frm As New MultiBaseCS_Lizenzmanager.frmMain, dlg As New DialogAnswers(SaveAs(file), DialogAnswers.Click("OK"))
+        Using frm As New MultiBaseCS_Lizenzmanager.frmMain, dlg As New DialogAnswers(DialogAnswers.SaveAs(file), DialogAnswers.Click("OK"))
             Button(frm, Menu.ImportDataBase_File).PerformClick()
             Assert.That(dlg.Texts.Last(), Does.Contain("Fehler beim Import"))
             Assert.That(frm.txtDataBaseStatus.Text, Does.Contain("keine Lizenz für MultiBaseCS"))

@@ -49,6 +49,14 @@ Friend Class DialogAnswers
                End Sub
     End Function
 
+    ''' <summary>An answer that types the file name into a save or open dialog and confirms it.</summary>
+    Public Shared Function SaveAs(file As String) As Action(Of Form)
+        Return Sub(f)
+                   AllControls(f).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+                   AllControls(f).OfType(Of Button)().First(Function(x) x.Text.Replace("&", "") = "Save" OrElse x.Text.Replace("&", "") = "Open").PerformClick()
+               End Sub
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         _Timer.Dispose()
     End Sub

@@ -58,7 +58,8 @@ CREATE TABLE IF NOT EXISTS tblGeometrie (
     Ortsbezeichnung varchar(255) NOT NULL,
     GUID_Parent varchar(38) REFERENCES tblGeometrie (GUID_Ort),   -- the place this one lies in
     ID_Ortstyp integer NOT NULL DEFAULT 0,
-    ID_Geometrietyp integer NOT NULL DEFAULT 0                     -- 1 point, 3 line, 5 area
+    ID_Geometrietyp integer NOT NULL DEFAULT 0,                    -- 1 point, 3 line, 5 area
+    Geometrie text                                                 -- the outline as WKT in WGS 84 (EPSG:4326)
 );
 
 -- The imports (clsImport.Store): file, type (clsEnums.eImportTypes), date, taken over or not.
@@ -81,6 +82,8 @@ CREATE TABLE IF NOT EXISTS tblDaten (
     GUID_Ort varchar(38) REFERENCES tblGeometrie (GUID_Ort),
     Anzahl integer,
     Bemerkung text,
+    X double precision,                   -- the find spot in WGS 84 (EPSG:4326): longitude
+    Y double precision,                   -- and latitude; NULL where it has no coordinates
     GUID_Group varchar(38),               -- the group the observation belongs to
     ID_AddIn integer NOT NULL DEFAULT 0,  -- clsEnums.eAddInType of an add-in record
     Ringnummer varchar(50),

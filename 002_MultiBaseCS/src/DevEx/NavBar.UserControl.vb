@@ -366,6 +366,16 @@ Namespace DevEx
             _NavBarControl.Items.Add(item)
             NavBarGroup.ItemLinks.Add(item)
 
+          Case ShortcutBar.eModule.WebTileKarte, ShortcutBar.eModule.Kartenexport
+            ' Draws the filtered observations of the list on this map.
+            Dim ZielModul As ShortcutBar.eModule = index
+            Dim item As New DevExpress.XtraNavBar.NavBarItem("Beobachtungen zeichnen")
+            item.Name = "BeobachtungenZeichnen" & index.ToString
+            AddHandler item.LinkClicked, Sub() RaiseEvent ShowInMap(BaseClasses.clsEnums.eDataSourceMode.Filter, ZielModul, "Beobachtungen",
+                                                                    NORNERIO.Standard.RessourcenFiles.eFundpunkte.kreisSchwarz, Color.Empty, 10)
+            _NavBarControl.Items.Add(item)
+            NavBarGroup.ItemLinks.Add(item)
+
         End Select
 
         _NavBarControl.Items.Add()

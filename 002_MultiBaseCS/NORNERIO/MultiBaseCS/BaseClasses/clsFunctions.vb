@@ -74,10 +74,6 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
                                           Bundesland As NORNERIO.Standard.BaseClasses.Enums.eBundeslaender, IsSilent As Boolean)
         End Sub
 
-        Private Shared Function NotYet() As Exception
-            Return New NotSupportedException("Die Koordinaten der Beobachtungen und Orte stehen in dieser Version noch nicht zur Verfügung.")
-        End Function
-
         ''' <summary>The IDs of all observations that are not deleted.</summary>
         Public Function AllIDsToListOfInteger(App As clsApplication, Progress As Object) As List(Of Integer)
             Return App.Database.GetDataTable("SELECT ID_Daten FROM tblDaten WHERE Flag_Deleted = false ORDER BY ID_Daten").Rows.Cast(Of DataRow)().Select(Function(r) CInt(r(0))).ToList()
@@ -103,12 +99,20 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Return If(CBool(Rows.Rows(0)(0)), clsEnums.eDataStatus.Recyclebin, clsEnums.eDataStatus.Active)
         End Function
 
+        ''' <summary>The find spot of an observation in WGS 84 (EPSG:4326), or Nothing where it has no coordinates.</summary>
         Public Function GetFundpunktFromGUID_Daten(App As clsApplication, GUID_Daten As String) As NetTopologySuite.Geometries.Coordinate
-            Throw NotYet()
+            Dim Found As DataTable = App.Database.GetDataTable("SELECT X, Y FROM tblDaten WHERE GUID_Daten = @p0 AND X IS NOT NULL AND Y IS NOT NULL", GUID_Daten)
+            If Found.Rows.Count = 0 Then Return Nothing
+            Return New NetTopologySuite.Geometries.Coordinate(CDbl(Found.Rows(0)(0)), CDbl(Found.Rows(0)(1)))
         End Function
 
+        ''' <summary>The outline of a place in WGS 84 (EPSG:4326), or Nothing where it has none.</summary>
         Public Function GetGeometryFromGUID_Ort(Database As clsDatabase, GUID_Ort As String) As NetTopologySuite.Geometries.Geometry
-            Throw NotYet()
+            Dim Found As DataTable = Database.GetDataTable("SELECT Geometrie FROM tblGeometrie WHERE GUID_Ort = @p0 AND Geometrie IS NOT NULL", GUID_Ort)
+            If Found.Rows.Count = 0 Then Return Nothing
+            Dim Geometry As NetTopologySuite.Geometries.Geometry = New NetTopologySuite.IO.WKTReader().Read(Found.Rows(0)(0).ToString())
+            Geometry.SRID = 4326
+            Return Geometry
         End Function
     End Class
 

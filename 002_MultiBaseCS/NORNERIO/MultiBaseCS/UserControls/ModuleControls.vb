@@ -151,24 +151,42 @@ Namespace NORNERIO.MultiBaseCS.UserControls
     End Class
 
 
+    ''' <summary>The map for export: the observations drawn with the caption, written to an image file.</summary>
     Public Class ctlExportMap
-        Inherits ctlModul
+        Inherits ctlMapModul
         Public Sub New(Application As clsApplication)
             MyBase.New("Kartenexport")
             Me.Application = Application
+            Dim Tools As New FlowLayoutPanel With {.Dock = DockStyle.Top, .Height = 34}
+            AddToolButton(Tools, "Karte speichern", Sub()
+                                                        Using Dialog As New SaveFileDialog With {.Filter = "PNG-Bild (*.png)|*.png|JPEG-Bild (*.jpg)|*.jpg|Bitmap (*.bmp)|*.bmp", .FileName = "Verbreitungskarte.png"}
+                                                            If Dialog.ShowDialog(Me) = DialogResult.OK Then SaveImage(Dialog.FileName)
+                                                        End Using
+                                                    End Sub)
+            Controls.Add(Tools)
         End Sub
         Public Property Caption_Text As String = ""
-        Public ReadOnly Property Beobachtungen As New List(Of clsBeobachtungData)
+        Public ReadOnly Property Beobachtungen As List(Of clsBeobachtungData)
+            Get
+                Return If(_Layers.Values.FirstOrDefault(), New List(Of clsBeobachtungData))
+            End Get
+        End Property
         Public Sub ClearData()
-            Beobachtungen.Clear()
+            For Each Key As String In _Layers.Keys.ToList()
+                Clear_Layer(Key)
+            Next
         End Sub
         ''' <summary>Takes the observations for the map; Count is how many there are.</summary>
-        Public Function Add_Beobachtungen(Items As List(Of clsBeobachtungData), ByRef Count As Integer) As Boolean
-            If Items IsNot Nothing Then Beobachtungen.AddRange(Items)
-            Count = Beobachtungen.Count
-            Return True
+        Public Overloads Function Add_Beobachtungen(Items As List(Of clsBeobachtungData), ByRef Count As Integer) As Boolean
+            Return Add_Beobachtungen("Beobachtungen", Items, Count)
         End Function
         Public Sub CreateMap(Reload As Boolean)
+            View.Title = Caption_Text
+            DrawLayers(True)
+        End Sub
+        ''' <summary>Writes the map with its points to an image file.</summary>
+        Public Sub SaveImage(FileName As String)
+            View.SaveImage(FileName)
         End Sub
     End Class
 
@@ -253,14 +271,37 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
     End Class
 
-    ''' <summary>A map module: its layers of observations, each with its drawing properties.</summary>
+    ''' <summary>
+    ''' A map module: its layers of observations, each with its drawing properties, and its places, drawn
+    ''' by ctlMapView in the coordinate system EPSG from the coordinates stored with them (tblDaten.X/Y,
+    ''' tblGeometrie.Geometrie).
+    ''' </summary>
     Public MustInherit Class ctlMapModul
         Inherits ctlModul
         Protected ReadOnly _Layers As New Dictionary(Of String, List(Of clsBeobachtungData))
         Private ReadOnly _LayerProperties As New Dictionary(Of String, clsLayerProperties)
+        ''' <summary>The places shown, by the caption of their layer.</summary>
+        Protected ReadOnly _Orte As New Dictionary(Of String, List(Of String))
+        Protected ReadOnly View As New ctlMapView
+        Private _LayersChanged As Boolean
         Public Property MapLayers As New Global.NORNERIO.MultiBaseCS.UserControls.MapLayers
+        Private _EPSG As Integer
+        ''' <summary>The coordinate system the map is drawn in.</summary>
+        Public Property EPSG As Integer
+            Get
+                Return _EPSG
+            End Get
+            Set(value As Integer)
+                _EPSG = value
+                View.SetEPSG(value)
+            End Set
+        End Property
         Protected Sub New(ModulName As String)
             MyBase.New(ModulName)
+            EPSG = Standard.GIS.clsCoordinateSystems.eKnownEPSGSystems.ETRS89_UTM32N
+            Controls.Add(View)
+            View.BringToFront()
+            AddHandler View.ItemClicked, Sub(Item) If _Orte.Values.Any(Function(l) l.Contains(Item.Key)) Then OnOrtClicked(Item.Key) Else OnPointClicked(Item.Key)
         End Sub
         Public ReadOnly Property LayerCount As Integer
             Get
@@ -281,11 +322,73 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             If Not _Layers.ContainsKey(LayerKey) Then _Layers(LayerKey) = New List(Of clsBeobachtungData)
             If Items IsNot Nothing Then _Layers(LayerKey).AddRange(Items)
             Count = _Layers(LayerKey).Count
+            _LayersChanged = True
             Return True
         End Function
         Public Sub Clear_Layer(LayerKey As String)
             _Layers.Remove(LayerKey)
             _LayerProperties.Remove(LayerKey)
+            _Orte.Remove(LayerKey)
+            _LayersChanged = True
+        End Sub
+
+        Protected Overridable Sub OnPointClicked(GUID_Daten As String)
+        End Sub
+        Protected Overridable Sub OnOrtClicked(GUID_Ort As String)
+        End Sub
+
+        Private Shared Function FundpunktColor(Icon As Standard.RessourcenFiles.eFundpunkte) As Color
+            Select Case Icon
+                Case Standard.RessourcenFiles.eFundpunkte.IconRot : Return Color.Red
+                Case Standard.RessourcenFiles.eFundpunkte.IconGelb : Return Color.Gold
+                Case Standard.RessourcenFiles.eFundpunkte.IconGrau : Return Color.Gray
+                Case Standard.RessourcenFiles.eFundpunkte.IconViolett : Return Color.DarkViolet
+                Case Standard.RessourcenFiles.eFundpunkte.IconGruen : Return Color.Green
+                Case Standard.RessourcenFiles.eFundpunkte.IconBlau : Return Color.Blue
+                Case Standard.RessourcenFiles.eFundpunkte.IconGelbgruen : Return Color.YellowGreen
+                Case Standard.RessourcenFiles.eFundpunkte.IconNatur : Return Color.Tan
+                Case Standard.RessourcenFiles.eFundpunkte.IconHellgruen : Return Color.LightGreen
+                Case Standard.RessourcenFiles.eFundpunkte.IconPistazin : Return Color.FromArgb(147, 197, 114)
+                Case Standard.RessourcenFiles.eFundpunkte.kreisWeiss : Return Color.White
+                Case Else : Return Color.Black
+            End Select
+        End Function
+
+        ''' <summary>
+        ''' Draws the layers anew: each observation with coordinates as a point in its layer's colour and size,
+        ''' each place with an outline. The status line counts the points and the observations without
+        ''' coordinates, or says that the map's coordinate system is not known.
+        ''' </summary>
+        Protected Sub DrawLayers(ZoomToExtent As Boolean)
+            View.Items.Clear()
+            If Not View.SetEPSG(EPSG) Then
+                View.StatusText = "Das Koordinatensystem EPSG:" & EPSG & " ist nicht bekannt; die Karte kann nicht gezeichnet werden."
+            ElseIf Application IsNot Nothing Then
+                Dim Missing As Integer
+                For Each Layer In _Layers
+                    For Each Row As DataRow In Application.Database.GetDataTable("SELECT GUID_Daten, X, Y FROM tblDaten WHERE GUID_Daten = ANY(@p0)",
+                                                                                 New Object() {Layer.Value.Select(Function(b) b.GUID_Daten).ToArray()}).Rows
+                        If Row("X") Is DBNull.Value OrElse Row("Y") Is DBNull.Value Then
+                            Missing += 1
+                        Else
+                            View.AddItem(Row("GUID_Daten").ToString(), Layer.Key, New NetTopologySuite.Geometries.Point(CDbl(Row("X")), CDbl(Row("Y"))),
+                                         FundpunktColor(LayerProperties(Layer.Key).Icon_Farbe), LayerProperties(Layer.Key).IconSize)
+                        End If
+                    Next
+                Next
+                For Each Layer In _Orte
+                    For Each Row As DataRow In Application.Database.GetDataTable("SELECT GUID_Ort, Ortsbezeichnung, Geometrie FROM tblGeometrie WHERE GUID_Ort = ANY(@p0) AND Geometrie IS NOT NULL",
+                                                                                 New Object() {Layer.Value.ToArray()}).Rows
+                        View.AddItem(Row(0).ToString(), Row(1).ToString(), New NetTopologySuite.IO.WKTReader().Read(Row(2).ToString()), Color.SeaGreen, 10)
+                    Next
+                Next
+                View.StatusText = View.Items.Count & " Objekte" & If(Missing > 0, ", " & Missing & " Beobachtungen ohne Koordinaten nicht gezeichnet", "")
+            End If
+            MapLayers.Layers = _Layers.Keys.Concat(_Orte.Keys).ToList()
+            If Not MapLayers.Layers.Contains(MapLayers.SelectedLayer) Then MapLayers.SetSelectedLayer(MapLayers.Layers.FirstOrDefault())
+            If ZoomToExtent OrElse _LayersChanged Then View.ZoomToItems()
+            _LayersChanged = False
+            View.Invalidate()
         End Sub
     End Class
 
@@ -327,6 +430,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Property Zeitraum_4_Icon_Groesse As Integer
     End Class
 
+    ''' <summary>The web map (WGS 84 / Pseudo-Mercator): observations and places on a blank background, as tiles cannot be fetched here.</summary>
     Public Class GMapMap
         Inherits ctlMapModul
         Public Event MapRefreshed()
@@ -337,6 +441,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Property IdentifyLayerKey As String = ""
         Public Sub New()
             MyBase.New("WebTile-Karte")
+            EPSG = Standard.GIS.clsCoordinateSystems.eKnownEPSGSystems.WGS84_Pseudo_Mercator
         End Sub
         ''' <summary>The tile provider chosen; tiles cannot be fetched here, the points are drawn on a blank map.</summary>
         Public Property MapProvider As GMap.NET.MapProviders.GMapProvider
@@ -347,25 +452,58 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Clear_Layer(LayerKey)
         End Sub
         Public Sub ZoomToGeometries()
+            View.ZoomToItems()
         End Sub
+        ''' <summary>The place and the places within it, as the layer Caption.</summary>
         Public Sub Add_Orte(ItemsKey As String, Caption As String)
+            _Orte(Caption) = Application.Database.GetDataTable("SELECT GUID_Ort FROM tblGeometrie WHERE GUID_Ort = @p0 OR GUID_Parent = @p0", ItemsKey).
+                Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToList()
+            RaiseEvent RefreshButtons()
         End Sub
         Public Sub Add_GeographicItems(IDs As Object)
+            _Orte("Geographische Objekte") = CType(IDs, IEnumerable(Of String)).ToList()
+            RaiseEvent RefreshButtons()
         End Sub
         Public Sub ZoomToLayer(LayerKey As String)
+            View.ZoomToItems(View.Items.Where(Function(i) i.Caption = LayerKey OrElse (_Orte.ContainsKey(LayerKey) AndAlso _Orte(LayerKey).Contains(i.Key))))
         End Sub
+        ''' <summary>The observations of the layer as a table.</summary>
         Public Sub ShowTable(LayerKey As String)
+            If Not _Layers.ContainsKey(LayerKey) Then Exit Sub
+            Using frm As New Form With {.Text = LayerKey, .Width = 600, .Height = 400, .StartPosition = FormStartPosition.CenterParent}
+                frm.Controls.Add(New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .DataSource = Application.Database.GetDataTable(
+                    "SELECT d.ID_Daten AS ""ID"", a.Art_Wissenschaftlich AS ""Art"", d.Datum AS ""Datum"", d.X AS ""X"", d.Y AS ""Y"" FROM tblDaten d " &
+                    "LEFT JOIN tblArten a ON a.ID_Art = d.ID_Art WHERE d.GUID_Daten = ANY(@p0) ORDER BY d.ID_Daten", New Object() {_Layers(LayerKey).Select(Function(b) b.GUID_Daten).ToArray()})})
+                frm.ShowDialog(Me)
+            End Using
         End Sub
         Public Sub RefreshWMSServices()
         End Sub
         Public Sub RefreshWMTSProvider()
         End Sub
+        ''' <summary>Germany, as the providers' start view.</summary>
         Public Sub ZoomToProviderExtent()
+            Dim Corner1 As Double() = {5.5, 47}, Corner2 As Double() = {15.5, 55.5}
+            Dim Transform = Standard.GIS.clsProjection.Transformation(4326, EPSG)
+            If Transform Is Nothing Then Exit Sub
+            Corner1 = Transform.MathTransform.Transform(Corner1)
+            Corner2 = Transform.MathTransform.Transform(Corner2)
+            View.Extent = New NetTopologySuite.Geometries.Envelope(Corner1(0), Corner2(0), Corner1(1), Corner2(1))
+            View.Invalidate()
         End Sub
         Public Sub RefreshMap(Reload As Boolean, ZoomToExtent As Boolean, ShowWait As Boolean)
+            DrawLayers(ZoomToExtent)
+            RaiseEvent MapRefreshed()
+        End Sub
+        Protected Overrides Sub OnPointClicked(GUID_Daten As String)
+            RaiseEvent ShowInMap(GUID_Daten)
+        End Sub
+        Protected Overrides Sub OnOrtClicked(GUID_Ort As String)
+            RaiseEvent EditOrt(GUID_Ort)
         End Sub
     End Class
 
+    ''' <summary>The overview map: the layers of observations in the coordinate system EPSG (ETRS89 / UTM 32N), with the TK25 grid where IsShowRaster is set.</summary>
     Public Class OverViewMap
         Inherits ctlMapModul
         Public Event ShowBeobachtung(GUID_Daten As String)
@@ -382,11 +520,27 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Property IsShowRaster As Boolean
         Public Property IsShowProgressBar As Boolean
         Public Property MaxLayers As Integer
+        Private _MenuItem As ctlMapView.clsMapItem
         Public Sub New(Application As clsApplication)
             MyBase.New("Karte")
             Me.Application = Application
+            View.ContextMenuStrip = New ContextMenuStrip
+            View.ContextMenuStrip.Items.Add("Fundpunkt in Karte anzeigen", Nothing, Sub() If _MenuItem IsNot Nothing Then RaiseEvent ShowInMap(_MenuItem.Key))
+            View.ContextMenuStrip.Items.Add("Beobachtung öffnen", Nothing, Sub() If _MenuItem IsNot Nothing Then RaiseEvent ShowBeobachtung(_MenuItem.Key))
+            View.ContextMenuStrip.Items.Add("Gesamtansicht", Nothing, Sub() View.ZoomToItems())
+            AddHandler View.ContextMenuStrip.Opening, Sub(sender, e)
+                                                          _MenuItem = View.ItemAt(View.PointToClient(Cursor.Position))
+                                                          e.Cancel = Not IsShowContextMenu
+                                                      End Sub
         End Sub
         Public Sub RefreshMap(Reload As Boolean)
+            View.Title = Caption_Text
+            View.ShowGrid = IsShowRaster
+            DrawLayers(Reload)
+            RaiseEvent MapRefreshed()
+        End Sub
+        Protected Overrides Sub OnPointClicked(GUID_Daten As String)
+            RaiseEvent ShowBeobachtung(GUID_Daten)
         End Sub
     End Class
 
@@ -562,8 +716,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Inherits UserControl
         Public Property Application As clsApplication
         Public Property SelectedLayer As String = ""
+        Public Property Layers As New List(Of String)
         Public Sub SetSelectedLayer(LayerKey As String)
-            SelectedLayer = LayerKey
+            SelectedLayer = If(LayerKey, "")
         End Sub
     End Class
 
@@ -598,7 +753,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             End If
         End Sub
 
+        ''' <summary>The find spot, given in the system EPSG, kept in WGS 84.</summary>
         Public Sub SetFundpunkt(X As Double, Y As Double, EPSG As Integer)
+            If EPSG <> 4326 Then Call New Standard.GIS.clsProjection().ProjectPoint(X, Y, EPSG, 4326)
             Fundpunkt_X = X
             Fundpunkt_Y = Y
         End Sub
@@ -607,14 +764,35 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             If Geometry IsNot Nothing Then _Geometries.Add(Geometry)
         End Sub
 
-        ''' <summary>Shows the find spot and the geometries (the map itself comes with the map issue); True on OK.</summary>
+        ''' <summary>
+        ''' Shows the find spot (WGS 84) and the geometries on a map in the reference system of the options (in WGS 84
+        ''' where that is not known); where AllowEdit is set, a click on the map or the fields move the find spot. True on OK.
+        ''' </summary>
         Public Function ShowDialog(Owner As IWin32Window) As Boolean
-            Using frm As New Form With {.Text = "Karte", .Width = 480, .Height = 320, .StartPosition = FormStartPosition.CenterParent}
-                Dim x As New NumericUpDown With {.DecimalPlaces = 6, .Minimum = -100000000, .Maximum = 100000000, .Value = CDec(Fundpunkt_X), .Enabled = AllowEdit, .Dock = DockStyle.Top}
-                Dim y As New NumericUpDown With {.DecimalPlaces = 6, .Minimum = -100000000, .Maximum = 100000000, .Value = CDec(Fundpunkt_Y), .Enabled = AllowEdit, .Dock = DockStyle.Top}
-                Dim list As New TextBox With {.Multiline = True, .ReadOnly = True, .Dock = DockStyle.Fill, .Text = String.Join(vbNewLine, _Geometries.Select(Function(g) g.AsText()))}
+            Using frm As New Form With {.Text = "Karte", .Width = 640, .Height = 520, .StartPosition = FormStartPosition.CenterParent}
+                Dim x As New NumericUpDown With {.DecimalPlaces = 6, .Minimum = -180, .Maximum = 180, .Value = CDec(Fundpunkt_X), .Enabled = AllowEdit, .Dock = DockStyle.Top, .Name = "numX"}
+                Dim y As New NumericUpDown With {.DecimalPlaces = 6, .Minimum = -90, .Maximum = 90, .Value = CDec(Fundpunkt_Y), .Enabled = AllowEdit, .Dock = DockStyle.Top, .Name = "numY"}
+                Dim Map As New ctlMapView
+                If Application Is Nothing OrElse Not Map.SetEPSG(Application.Optionen.ViewSettings.EPSG) Then Map.SetEPSG(4326)
+                Dim Draw = Sub()
+                               Map.Items.Clear()
+                               For Each Geometry In _Geometries
+                                   Map.AddItem("", "", Geometry, Color.SeaGreen, 10)
+                               Next
+                               If x.Value <> 0 OrElse y.Value <> 0 Then Map.AddItem("Fundpunkt", "", New NetTopologySuite.Geometries.Point(x.Value, y.Value), Color.Red, 12)
+                               Map.Invalidate()
+                           End Sub
+                Draw()
+                Map.ZoomToItems()
+                AddHandler x.ValueChanged, Sub() Draw()
+                AddHandler y.ValueChanged, Sub() Draw()
+                AddHandler Map.MapClicked, Sub(Lon, Lat)
+                                               If Not AllowEdit Then Exit Sub
+                                               x.Value = CDec(Math.Round(Lon, 6))
+                                               y.Value = CDec(Math.Round(Lat, 6))
+                                           End Sub
                 Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
-                frm.Controls.AddRange({list, y, x, ok})
+                frm.Controls.AddRange({Map, y, x, ok})
                 frm.AcceptButton = ok
                 If frm.ShowDialog(Owner) <> DialogResult.OK Then Return False
                 Fundpunkt_X = x.Value

@@ -49,8 +49,19 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Property LastServerResponseTime As Double
         Public Property TrefferText As String = ""
         ''' <summary>The observations the filter lets through, and those the user selected.</summary>
-        Public Property FilterItems As New List(Of clsBeobachtungData)
-        Public Property SelectedListItems As New List(Of clsBeobachtungData)
+        Private _FilterItems As New List(Of clsBeobachtungData)
+        Private _SelectedListItems As New List(Of clsBeobachtungData)
+        ''' <summary>The filtered observations; a copy each time, as the maps empty the list they are given.</summary>
+        Public ReadOnly Property FilterItems As List(Of clsBeobachtungData)
+            Get
+                Return _FilterItems.ToList()
+            End Get
+        End Property
+        Public ReadOnly Property SelectedListItems As List(Of clsBeobachtungData)
+            Get
+                Return _SelectedListItems.ToList()
+            End Get
+        End Property
 
         Public Sub New()
             MyBase.New("Liste")
@@ -66,7 +77,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             HideColumns(_Grid, "GUID_Daten", "GUID_Ort", "GUID_Group", "ID_AddIn")
             AddHandler _Grid.CellDoubleClick, Sub(sender, e) If e.RowIndex >= 0 Then OpenSelected()
             AddHandler _Grid.SelectionChanged, Sub()
-                                                   SelectedListItems = _Grid.SelectedRows.Cast(Of DataGridViewRow)().OrderBy(Function(r) r.Index).Select(Function(r) ToData(r)).ToList()
+                                                   _SelectedListItems = _Grid.SelectedRows.Cast(Of DataGridViewRow)().OrderBy(Function(r) r.Index).Select(Function(r) ToData(r)).ToList()
                                                    NumSelected = SelectedListItems.Count
                                                    RaiseEvent SelectionChanged()
                                                End Sub
@@ -143,7 +154,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Try
                 NumRecordsAll = CInt(Query("SELECT COUNT(*) FROM tblDaten WHERE Flag_Deleted = false", Timeout).Rows(0)(0))
                 Dim All As DataTable = Query(cSelect & "WHERE " & WhereClause & " ORDER BY tblDaten.ID_Daten", Timeout)
-                FilterItems = All.Rows.Cast(Of DataRow)().Select(Function(r) New clsBeobachtungData With {.GUID_Daten = r("GUID_Daten").ToString(), .ID_Daten = CInt(r("ID_Daten"))}).ToList()
+                _FilterItems = All.Rows.Cast(Of DataRow)().Select(Function(r) New clsBeobachtungData With {.GUID_Daten = r("GUID_Daten").ToString(), .ID_Daten = CInt(r("ID_Daten"))}).ToList()
                 NumFilteredRows = All.Rows.Count
                 Table = All.Clone()
                 For Each Row As DataRow In All.Rows.Cast(Of DataRow)().Take(If(MaxListCount > 0, MaxListCount, Integer.MaxValue))
@@ -191,6 +202,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Private ReadOnly _Beobachter As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 300, .Name = "cboBeobachter"}
         Private ReadOnly _Ort As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 300, .Name = "cboOrt"}
         Private ReadOnly _Anzahl As New NumericUpDown With {.Maximum = 1000000, .Width = 100, .Name = "numAnzahl"}
+        ''' <summary>The find spot in WGS 84 (longitude, latitude); 0/0 is none.</summary>
+        Private ReadOnly _X As New NumericUpDown With {.Minimum = -180, .Maximum = 180, .DecimalPlaces = 6, .Width = 120, .Name = "numX"}
+        Private ReadOnly _Y As New NumericUpDown With {.Minimum = -90, .Maximum = 90, .DecimalPlaces = 6, .Width = 120, .Name = "numY"}
         Private ReadOnly _Bemerkung As New TextBox With {.Multiline = True, .Width = 300, .Height = 60, .Name = "txtBemerkung"}
         Private ReadOnly _Kopf As New Label With {.AutoSize = True, .Name = "lblBeobachtung"}
         ''' <summary>The further fields of an observation (tblDatenDetails), by name; the first ones are shown only when switched on.</summary>
@@ -229,7 +243,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _Kategorie.Items.AddRange([Enum].GetValues(GetType(clsEnums.eKategorie)).Cast(Of clsEnums.eKategorie)().Where(Function(k) k > 0).Distinct().Cast(Of Object)().ToArray())
             AddHandler _Kategorie.Format, Sub(sender, e) e.Value = clsEnums.GetEnumDescription(CType(e.ListItem, clsEnums.eKategorie))
             AddHandler _Kategorie.SelectedIndexChanged, Sub() RefreshCombo_Arten()
-            For Each Field In {({"Kategorie", _Kategorie}), ({"Art *", _Art}), ({"Datum", _Datum}), ({"Beobachter", _Beobachter}), ({"Ort", _Ort}), ({"Anzahl", _Anzahl}), ({"Bemerkung", _Bemerkung})}
+            For Each Field In {({"Kategorie", _Kategorie}), ({"Art *", _Art}), ({"Datum", _Datum}), ({"Beobachter", _Beobachter}), ({"Ort", _Ort}), ({"Fundpunkt Länge (WGS 84)", _X}), ({"Fundpunkt Breite (WGS 84)", _Y}), ({"Anzahl", _Anzahl}), ({"Bemerkung", _Bemerkung})}
                 _Form.Controls.Add(New Label With {.Text = CStr(Field(0)), .AutoSize = True, .Margin = New Padding(3, 6, 3, 3)})
                 _Form.Controls.Add(CType(Field(1), Control))
             Next
@@ -317,6 +331,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _Datum.Value = CDate(Standard.Components.NZ(Row("Datum"), Today))
             SelectValue(_Beobachter, Row("GUID_Beobachter"))
             SelectValue(_Ort, Row("GUID_Ort"))
+            Set_Fundpunkt(CDbl(Standard.Components.NZ(Row("X"), 0)), CDbl(Standard.Components.NZ(Row("Y"), 0)), clsEnums.eToleranz.NoTolerance, 0)
             _Anzahl.Value = CDec(Standard.Components.NZ(Row("Anzahl"), 0))
             _Bemerkung.Text = Standard.Components.NZ(Row("Bemerkung"), "").ToString()
             For Each Field As TextBox In _Fields.Values
@@ -343,7 +358,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             If Not _KeepFields.Contains("Art") Then _Art.SelectedIndex = -1
             If Not _KeepFields.Contains("Datum") Then _Datum.Value = Today
             If Not _KeepFields.Contains("Beobachter") Then _Beobachter.SelectedIndex = -1
-            If Not _KeepFields.Contains("Ort") Then _Ort.SelectedIndex = -1
+            If Not _KeepFields.Contains("Ort") Then
+                _Ort.SelectedIndex = -1
+                Set_Fundpunkt(0, 0, clsEnums.eToleranz.NoTolerance, 0)
+            End If
             If Not _KeepFields.Contains("Anzahl") Then _Anzahl.Value = 1
             If Not _KeepFields.Contains("Bemerkung") Then _Bemerkung.Text = ""
             For Each Field In _Fields
@@ -363,13 +381,14 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Return False
             End If
             Dim Values As Object() = {GUID_Daten, CInt(_Kategorie.SelectedItem), _Art.SelectedValue, _Datum.Value.Date, _Beobachter.SelectedValue, _Ort.SelectedValue,
-                                      CInt(_Anzahl.Value), _Bemerkung.Text, If(GUID_Group = "", Nothing, GUID_Group)}
+                                      CInt(_Anzahl.Value), _Bemerkung.Text, If(GUID_Group = "", Nothing, GUID_Group),
+                                      If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CDbl(_X.Value)), If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CDbl(_Y.Value))}
             If Beobachtung_IsNew Then
-                Application.Database.Execute("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Datum, GUID_Beobachter, GUID_Ort, Anzahl, Bemerkung, GUID_Group) " &
-                                             "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8)", Values)
+                Application.Database.Execute("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Datum, GUID_Beobachter, GUID_Ort, Anzahl, Bemerkung, GUID_Group, X, Y) " &
+                                             "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10)", Values)
             Else
                 Application.Database.Execute("UPDATE tblDaten SET ID_Kategorie = @p1, ID_Art = @p2, Datum = @p3, GUID_Beobachter = @p4, GUID_Ort = @p5, Anzahl = @p6, " &
-                                             "Bemerkung = @p7, GUID_Group = @p8 WHERE GUID_Daten = @p0", Values)
+                                             "Bemerkung = @p7, GUID_Group = @p8, X = @p9, Y = @p10 WHERE GUID_Daten = @p0", Values)
             End If
             Application.Database.Execute("DELETE FROM tblDatenDetails WHERE GUID_Daten = @p0", Values(0))
             For Each Field In _Fields.Where(Function(f) f.Value.Text.Trim() <> "")
@@ -516,8 +535,16 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         Public Sub Daten_Details_RefreshButtons()
         End Sub
+        ''' <summary>Puts the find spot (WGS 84) into the form; it is stored with the observation.</summary>
         Public Sub Set_Fundpunkt(X As Double, Y As Double, Toleranz As clsEnums.eToleranz, Genauigkeit As Integer)
+            _X.Value = CDec(X)
+            _Y.Value = CDec(Y)
         End Sub
+        Public ReadOnly Property GUID_Ort As String
+            Get
+                Return If(_Ort.SelectedValue, "").ToString()
+            End Get
+        End Property
         Public Sub RefreshMap()
         End Sub
         Public Sub RefreshDesign()
@@ -576,7 +603,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 "FROM tblDaten LEFT JOIN tblArten ON tblArten.ID_Art = tblDaten.ID_Art WHERE tblDaten.GUID_Group = @p0 AND tblDaten.Flag_Deleted = false ORDER BY tblDaten.ID_Daten", _GUID_Group)
         End Sub
 
+        ''' <summary>The find spot (WGS 84) of the group: it is stored with each of its observations.</summary>
         Public Sub Set_Fundpunkt(X As Double, Y As Double, Toleranz As clsEnums.eToleranz, Genauigkeit As Integer)
+            Application.Database.Execute("UPDATE tblDaten SET X = @p1, Y = @p2 WHERE GUID_Group = @p0", _GUID_Group, X, Y)
         End Sub
         Public Sub RefreshDesign()
         End Sub

@@ -33,7 +33,7 @@ Namespace NORNERIO.Standard.GIS
             Return Nothing
         End Function
 
-        Private Shared Function Transformation(FromEPSG As Integer, ToEPSG As Integer) As ICoordinateTransformation
+        Public Shared Function Transformation(FromEPSG As Integer, ToEPSG As Integer) As ICoordinateTransformation
             Dim source As CoordinateSystem = CoordinateSystem(FromEPSG)
             Dim target As CoordinateSystem = CoordinateSystem(ToEPSG)
             If source Is Nothing OrElse target Is Nothing Then Return Nothing
