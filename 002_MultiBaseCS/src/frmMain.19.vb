@@ -261,4 +261,23 @@ Partial Public Class frmMain
 
     End Sub
 
+    ''' <summary>
+    ''' The point colour menu of the Karte's layer list: Handler_ContextMenu_Fundpunktfarbe_Opening ticks the colour of the
+    ''' selected layer, a click gives the layer that colour.
+    ''' </summary>
+    Private Sub AddMenuFundpunktfarbe()
+        Dim Farben As New ContextMenuStrip
+        For Each Constant As clsEnums.eMenuConstants In [Enum].GetValues(GetType(clsEnums.eMenuConstants)).Cast(Of clsEnums.eMenuConstants)().Distinct().
+            Where(Function(c) c >= clsEnums.eMenuConstants.FPM_Farbe_Rot AndAlso c <= clsEnums.eMenuConstants.FPM_Farbe_Pistazin)
+            Dim Farbe As NORNERIO.Standard.RessourcenFiles.eFundpunkte = Constant - clsEnums.eMenuConstants.FPM_Farbe_Rot
+            Call New NORNERIO.Standard.Components.clsControls().AddToolStripMenuItem(Farben, Constant.ToString, Farbe.ToString.Replace("Icon", ""), Constant, Nothing, "", ToolStripItemDisplayStyle.Text,
+                Sub()
+                    _Karte.LayerProperties(_ShortcutBar.SelectedLayerKey(ShortcutBar.eModule.Fundpunkte)).Icon_Farbe = Farbe
+                    _Karte.RefreshMap(False)
+                End Sub)
+        Next
+        AddHandler Farben.Opening, AddressOf Handler_ContextMenu_Fundpunktfarbe_Opening
+        _Karte.MapLayers.Controls("lstLayer").ContextMenuStrip.Items.Add(New ToolStripMenuItem("Fundpunktfarbe") With {.DropDown = Farben})
+    End Sub
+
 End Class

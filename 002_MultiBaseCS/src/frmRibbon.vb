@@ -1487,6 +1487,7 @@ Partial Public Class frmMain
                             .RefreshMap(True)
 
                         End With
+                        AddMenuFundpunktfarbe()
                         arrphValidatorInfo(0).Controls.Add(_Karte)
                     Else
                         With _Karte

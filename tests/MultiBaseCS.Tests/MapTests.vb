@@ -66,6 +66,12 @@ Public Class MapTests
             map.Render(g)
             Assert.That(image.GetPixel(CInt(spot.X), CInt(spot.Y)).ToArgb(), [Is].EqualTo(Color.Black.ToArgb()), "the point in the layer's colour")
         End Using
+        Dim colours = DirectCast(map.Parent.Controls.OfType(Of MapLayers)().Single().Controls("lstLayer").ContextMenuStrip.Items.Cast(Of ToolStripItem)().Last(), ToolStripMenuItem).DropDown
+        colours.Items(Menu.FPM_Farbe_Blau.ToString()).PerformClick()
+        Using image As New Bitmap(map.Width, map.Height), g As Graphics = Graphics.FromImage(image)
+            map.Render(g)
+            Assert.That(image.GetPixel(CInt(spot.X), CInt(spot.Y)).ToArgb(), [Is].EqualTo(Color.Blue.ToArgb()), "the colour chosen in the layer's menu")
+        End Using
 
         Mouse(map, "OnMouseDown", spot)
         Mouse(map, "OnMouseUp", spot)
@@ -74,12 +80,20 @@ Public Class MapTests
     End Sub
 
     <Test>
-    Public Sub WebTileKarte_ShowsThePlaceChosenInOrteUndGebiete()
+    Public Sub WebTileKarte_ShowsThePlaceChosenInOrteUndGebiete_AndZoomsToALayer()
+        Click(Menu.Menu_Liste)
         Click(Menu.Menu_OrteUndGebiete)
         Click(Menu.Ort_InKarte)
         Dim map = View(Of GMapMap)()
         Assert.That(map.EPSG, [Is].EqualTo(3857))
         Assert.That(map.Items.Single().Caption, [Is].EqualTo("Auwald"))
+
+        DrawObservations("BeobachtungenZeichnen" & CInt(ShortcutBar.eModule.WebTileKarte))
+        Dim layers = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of ListBox)().Single(Function(l) l.Name = "lstLayer" AndAlso l.Parent.Parent.Visible)
+        Assert.That(layers.Items, [Is].EquivalentTo({"Orte und Gebiete", "Beobachtungen"}))
+        layers.SelectedItem = "Beobachtungen"
+        layers.ContextMenuStrip.Items(0).PerformClick()
+        Assert.That(map.Extent.Width, [Is].EqualTo(2000).Within(1), "a single point with a margin of 1 km")
     End Sub
 
     <Test>

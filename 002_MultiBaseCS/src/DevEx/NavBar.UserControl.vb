@@ -154,6 +154,12 @@ Namespace DevEx
     ''' <summary>The map's layer list, shown for the module's layer choice (Karte or WebTileKarte).</summary>
     Public Sub SetMapLayers(ByVal Modul As ShortcutBar.eModule, ByVal Layers As UserControls.MapLayers)
       If Layers IsNot Nothing Then Layers.Application = _App
+      ' A new layer list hands its choice, zoom and table on as the bar's Layer_* events.
+      If Layers IsNot Nothing AndAlso Layers IsNot _MapLayersKarte AndAlso Layers IsNot _MapLayersWebTileKarte Then
+        AddHandler Layers.SelectedLayerChanged, Sub() RaiseEvent Layer_SelectedLayerChanged()
+        AddHandler Layers.Zoom, Sub(LayerKey) RaiseEvent Layer_Zoom(LayerKey)
+        AddHandler Layers.ShowTable, Sub(LayerKey) RaiseEvent Layer_ShowTable(LayerKey)
+      End If
       Select Case Modul
         Case ShortcutBar.eModule.Karte : _MapLayersKarte = Layers
         Case ShortcutBar.eModule.WebTileKarte : _MapLayersWebTileKarte = Layers

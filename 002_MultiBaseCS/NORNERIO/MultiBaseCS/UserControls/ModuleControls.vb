@@ -299,6 +299,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Protected Sub New(ModulName As String)
             MyBase.New(ModulName)
             EPSG = Standard.GIS.clsCoordinateSystems.eKnownEPSGSystems.ETRS89_UTM32N
+            Controls.Add(MapLayers)
             Controls.Add(View)
             View.BringToFront()
             AddHandler View.ItemClicked, Sub(Item) If _Orte.Values.Any(Function(l) l.Contains(Item.Key)) Then OnOrtClicked(Item.Key) Else OnPointClicked(Item.Key)
@@ -385,7 +386,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 View.StatusText = View.Items.Count & " Objekte" & If(Missing > 0, ", " & Missing & " Beobachtungen ohne Koordinaten nicht gezeichnet", "")
             End If
             MapLayers.Layers = _Layers.Keys.Concat(_Orte.Keys).ToList()
-            If Not MapLayers.Layers.Contains(MapLayers.SelectedLayer) Then MapLayers.SetSelectedLayer(MapLayers.Layers.FirstOrDefault())
             If ZoomToExtent OrElse _LayersChanged Then View.ZoomToItems()
             _LayersChanged = False
             View.Invalidate()
@@ -711,14 +711,40 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Property
     End Class
 
-    ''' <summary>The layers of a map, for the nav bar.</summary>
+    ''' <summary>The layers of a map as a list beside it; the nav bar passes on the choice of a layer, its zoom and its table.</summary>
     Public Class MapLayers
         Inherits UserControl
+        Public Event SelectedLayerChanged()
+        Public Event Zoom(LayerKey As String)
+        Public Event ShowTable(LayerKey As String)
+        Private ReadOnly _List As New ListBox With {.Dock = DockStyle.Fill, .Name = "lstLayer", .ContextMenuStrip = New ContextMenuStrip, .IntegralHeight = False}
         Public Property Application As clsApplication
-        Public Property SelectedLayer As String = ""
-        Public Property Layers As New List(Of String)
+        Public Sub New()
+            Dock = DockStyle.Left
+            Width = 160
+            Controls.Add(_List)
+            _List.ContextMenuStrip.Items.Add("Auf den Layer zoomen", Nothing, Sub() RaiseEvent Zoom(SelectedLayer))
+            _List.ContextMenuStrip.Items.Add("Tabelle anzeigen", Nothing, Sub() RaiseEvent ShowTable(SelectedLayer))
+            AddHandler _List.SelectedIndexChanged, Sub() RaiseEvent SelectedLayerChanged()
+        End Sub
+        Public ReadOnly Property SelectedLayer As String
+            Get
+                Return If(_List.SelectedItem, "").ToString()
+            End Get
+        End Property
+        Public Property Layers As List(Of String)
+            Get
+                Return _List.Items.Cast(Of String)().ToList()
+            End Get
+            Set(value As List(Of String))
+                Dim Selected As String = SelectedLayer
+                _List.Items.Clear()
+                _List.Items.AddRange(value.ToArray())
+                SetSelectedLayer(If(value.Contains(Selected), Selected, value.FirstOrDefault()))
+            End Set
+        End Property
         Public Sub SetSelectedLayer(LayerKey As String)
-            SelectedLayer = If(LayerKey, "")
+            _List.SelectedItem = LayerKey
         End Sub
     End Class
 
