@@ -586,6 +586,11 @@ Partial Public Class frmMain
                     ElseIf _Eingabe IsNot Nothing Then
                         ShowPointInMap(_Eingabe.GUID_Ort, gcStringEmpty, _Eingabe.GUID_Daten, 0, 0, 4326, Not _Eingabe.IsWriteProtected)
                     End If
+                Case eMenuConstants.Eingabe_Zusatzfelder
+                    _Eingabe?.ShowZusatzfelder(_MainRibbon.Eingabe_ZusatzfelderSichtbarkeit.Down)
+                Case eMenuConstants.Zusatzfelder_Erstes To eMenuConstants.Zusatzfelder_Letztes
+                    ' Each entry names the view it shows beside the input or hides.
+                    _Eingabe?.SetZusatzAnsicht(_Ribbon.GetButton(Tag).Caption, _Ribbon.GetButton(Tag).Down)
                 Case eMenuConstants.Map_FileBased, eMenuConstants.Map_WebTileServer_EPSG3857, eMenuConstants.Map_WMS_MapServer
                     Optionen.MapViewSettings.MapType = Tag
                 Case eMenuConstants.Map_FactoryReset
@@ -1545,6 +1550,14 @@ Partial Public Class frmMain
                     End If
 
                 Case eModule.Dateimanager
+                    If _FileManager Is Nothing Then
+                        arrphValidatorInfo(0).Controls.Clear()
+                        _FileManager = New FileManager With {.Application = _App, .Dock = DockStyle.Fill}
+                        arrphValidatorInfo(0).Controls.Add(_FileManager)
+                    Else
+                        _FileManager.Application = _App
+                    End If
+                    _FileManager.RefreshData(False)
 
                 Case eModule.Regionen
 

@@ -251,4 +251,34 @@ Public Class ObservationTests
         Application.DoEvents()
         Assert.That(Control(Of DataGridView)("gridEtiketten").Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("Art").Value), [Is].EqualTo({"Parus major"}))
     End Sub
+    <Test>
+    Public Sub Zusatzfelder_ShowFurtherFieldsPlacesCorrectionsAndFilesBesideTheInput()
+        Sql("INSERT INTO tblGeometrie (GUID_Ort, Ortsbezeichnung) VALUES ('p', 'Stadtpark'); INSERT INTO tblGeometrie (GUID_Ort, Ortsbezeichnung, GUID_Parent) VALUES ('c', 'Teich', 'p')")
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, GUID_Ort) VALUES ('d', 4, 1, 'c'); INSERT INTO tblDatenDetails VALUES ('d', 'Fundumstände', 'Totfund'); " &
+            "INSERT INTO tblKorrekturElemente (GUID_KorrekturElement, GUID_Daten, Feld, Wert_Alt, Wert_Neu) VALUES ('k', 'd', 'Art', 'Myotis spec.', 'Myotis myotis')")
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Eingabe)
+        Click(Menu.Navigation_Erste)
+        Click(Menu.Eingabe_Zusatzfelder)
+        Dim Views As String() = {"Zusatzfelder", "Geographische Elemente", "Korrekturliste", "Bilder und Dokumente"}
+        For Each View As String In Views
+            Click(_Form.RibbonControl.Items.First(Function(i) i.Caption = View AndAlso i.Id >= Menu.Zusatzfelder_Erstes AndAlso i.Id <= Menu.Zusatzfelder_Letztes).Id)
+        Next
+        Assert.That(Control(Of TabControl)("tabZusatzfelder").TabPages.Cast(Of TabPage)().Select(Function(p) p.Text), [Is].EqualTo(Views))
+        Assert.That(Control(Of DataGridView)("gridZusatzfelder").Rows(0).Cells("Wert").Value, [Is].EqualTo("Totfund"))
+        Dim Places = Control(Of ListBox)("lstGeographischeElemente")
+        Assert.That(Places.Items.Cast(Of Object)().Select(Function(o) Places.GetItemText(o)), [Is].EqualTo({"Stadtpark", "Teich"}))
+        Dim Corrections = DialogAnswers.AllControls(Control(Of TabControl)("tabZusatzfelder")).OfType(Of KorrekturElemente_List)().Single()
+        Assert.That(DialogAnswers.AllControls(Corrections).OfType(Of DataGridView)().Single().Rows(0).Cells("Neuer Wert").Value, [Is].EqualTo("Myotis myotis"))
+
+        Dim File As String = IO.Path.Combine(IO.Path.GetTempPath(), "Foto.txt")
+        IO.File.WriteAllText(File, "Bild")
+        Control(Of TabControl)("tabZusatzfelder").SelectedIndex = 3
+        Using New DialogAnswers(DialogAnswers.SaveAs(File))
+            Control(Of Button)("cmdHinzufügen").PerformClick()
+        End Using
+        Click(Menu.Eingabe_Speichern)
+        Assert.That(Sql("SELECT f.FileName FROM tblFiles f JOIN tblFilesMapping m ON m.GUID_File = f.GUID_File WHERE m.GUID_Parent = 'd'"), [Is].EqualTo("Foto.txt"))
+        Assert.That(Sql("SELECT Wert FROM tblDatenDetails WHERE GUID_Daten = 'd' AND Feld = 'Fundumstände'"), [Is].EqualTo("Totfund"), "kept when the observation is stored")
+    End Sub
 End Class

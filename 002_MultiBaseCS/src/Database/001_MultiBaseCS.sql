@@ -59,7 +59,18 @@ CREATE TABLE IF NOT EXISTS tblGeometrie (
     GUID_Parent varchar(38) REFERENCES tblGeometrie (GUID_Ort),   -- the place this one lies in
     ID_Ortstyp integer NOT NULL DEFAULT 0,
     ID_Geometrietyp integer NOT NULL DEFAULT 0,                    -- 1 point, 3 line, 5 area
-    Geometrie text                                                 -- the outline as WKT in WGS 84 (EPSG:4326)
+    Geometrie text,                                                -- the outline as WKT in WGS 84 (EPSG:4326)
+    GUID_Import varchar(38)
+);
+
+-- The journal and time line of a place, as far as the file search of an import names them.
+CREATE TABLE IF NOT EXISTS tblGeometrieJournal (
+    GUID_GeometrieJournal varchar(38) PRIMARY KEY,
+    GUID_Ort varchar(38) REFERENCES tblGeometrie (GUID_Ort)
+);
+CREATE TABLE IF NOT EXISTS tblGeometrieTimeLine (
+    GUID_GeometrieTimeLine varchar(38) PRIMARY KEY,
+    GUID_Ort varchar(38) REFERENCES tblGeometrie (GUID_Ort)
 );
 
 -- The imports (clsImport.Store): file, type (clsEnums.eImportTypes), date, taken over or not.
@@ -88,6 +99,7 @@ CREATE TABLE IF NOT EXISTS tblDaten (
     ID_AddIn integer NOT NULL DEFAULT 0,  -- clsEnums.eAddInType of an add-in record
     Ringnummer varchar(50),
     GUID_Import varchar(38),
+    GUID_Herkunft varchar(38),            -- the origin (master data) of the observation
     Flag_Deleted boolean NOT NULL DEFAULT false,
     Flag_Geschuetzt boolean NOT NULL DEFAULT false,
     Flag_Intern boolean NOT NULL DEFAULT false,
@@ -101,4 +113,29 @@ CREATE TABLE IF NOT EXISTS tblDatenDetails (
     Feld varchar(100) NOT NULL,
     Wert text,
     PRIMARY KEY (GUID_Daten, Feld)
+);
+
+-- Pictures and documents (the file manager) and what they belong to: observations, places, imports.
+CREATE TABLE IF NOT EXISTS tblFiles (
+    GUID_File varchar(38) PRIMARY KEY,
+    FileName text NOT NULL,
+    Inhalt bytea,
+    GUID_Import varchar(38),
+    DateInsert timestamp NOT NULL DEFAULT now()
+);
+CREATE TABLE IF NOT EXISTS tblFilesMapping (
+    GUID_File varchar(38) NOT NULL REFERENCES tblFiles (GUID_File) ON DELETE CASCADE,
+    GUID_Parent varchar(38) NOT NULL,
+    PRIMARY KEY (GUID_File, GUID_Parent)
+);
+
+-- The corrections made to an observation (ID_Typ 1: a value changed, 2: a note on it), e.g. by an import.
+CREATE TABLE IF NOT EXISTS tblKorrekturElemente (
+    GUID_KorrekturElement varchar(38) PRIMARY KEY,
+    GUID_Daten varchar(38) NOT NULL REFERENCES tblDaten (GUID_Daten),
+    ID_Typ integer NOT NULL DEFAULT 1,
+    Feld varchar(100),
+    Wert_Alt text,
+    Wert_Neu text,
+    Information text
 );

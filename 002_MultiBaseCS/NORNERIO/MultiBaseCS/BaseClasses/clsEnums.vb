@@ -139,6 +139,9 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Eingabe_Aktualisieren = 2206
             Eingabe_OrteUndGebiete = 2207
             Map_ShowOccurrencePoint = 2208
+            Eingabe_Zusatzfelder = 2209
+            Zusatzfelder_Erstes = 30401
+            Zusatzfelder_Letztes = 30406
             Eingabe_Artensteckbrief = 2210
             Lesezeichen_EinAus = 2211
             Lesezeichen_AlleLoeschen = 2212

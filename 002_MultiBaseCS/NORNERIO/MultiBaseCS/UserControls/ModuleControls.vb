@@ -54,17 +54,22 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             AddHandler Grid.SelectionChanged, Sub() NumSelected = Grid.SelectedRows.Count
         End Sub
 
-        ''' <summary>The query of the list ("" for a list this database does not hold) and its own conditions.</summary>
+        ''' <summary>The query of the list ("" for a list this database does not hold) and its own conditions, whose values are the parameters @p0, @p1, ...</summary>
         Protected Overridable ReadOnly Property SelectSQL As String = ""
         Protected Overridable ReadOnly Property Conditions As List(Of String) = New List(Of String)
+        Protected Overridable ReadOnly Property Parameters As Object() = {}
 
         Public Sub RefreshData(ShowWait As Boolean)
             If Application Is Nothing OrElse SelectSQL = "" Then Exit Sub
             Dim Where As List(Of String) = Conditions.ToList()
             If WhereClause.Trim() <> "" Then Where.Add("(" & WhereClause & ")")
             Grid.DataSource = Application.Database.GetDataTable(SelectSQL & If(Where.Count > 0, " WHERE " & String.Join(" AND ", Where), "") &
-                                                                 If(MaxItems > 0, " LIMIT " & MaxItems, ""))
+                                                                 If(MaxItems > 0, " LIMIT " & MaxItems, ""), Parameters)
             NumRows = Grid.Rows.Count
+            OnRefreshed()
+        End Sub
+
+        Protected Overridable Sub OnRefreshed()
         End Sub
 
         ''' <summary>The values of a column in the selected rows.</summary>
@@ -663,15 +668,37 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
     End Class
 
+    ''' <summary>The corrections of the observations (tblKorrekturElemente): values changed and notes, e.g. by an import; of one observation where GUID_Daten is set.</summary>
     Public Class KorrekturElemente_List
-        Inherits ctlModul
+        Inherits ctlListModul
         Public Event Grid_Refreshed()
-        Public Property NumRows As Integer
-        Public Property NumSelected As Integer
+        Public Property GUID_Daten As String = ""
         Public Sub New()
             MyBase.New("Korrekturliste")
+            HideColumns(Grid, "guid_daten")
         End Sub
+        Protected Overrides ReadOnly Property SelectSQL As String
+            Get
+                Return "SELECT * FROM (SELECT d.ID_Daten AS ""ID_Daten"", CASE k.ID_Typ WHEN 1 THEN 'Korrektur' ELSE 'Information' END AS ""Typ"", k.Feld AS ""Feld"", " &
+                       "k.Wert_Alt AS ""Bisheriger Wert"", k.Wert_Neu AS ""Neuer Wert"", k.Information AS ""Information"", k.GUID_Daten FROM tblKorrekturElemente k " &
+                       "JOIN tblDaten d ON d.GUID_Daten = k.GUID_Daten ORDER BY d.ID_Daten) AS Korrekturen"
+            End Get
+        End Property
+        Protected Overrides ReadOnly Property Conditions As List(Of String)
+            Get
+                Return If(GUID_Daten = "", New List(Of String), New List(Of String) From {"guid_daten = @p0"})
+            End Get
+        End Property
+        Protected Overrides ReadOnly Property Parameters As Object()
+            Get
+                Return {GUID_Daten}
+            End Get
+        End Property
         Public Sub FillGrid(Reload As Boolean)
+            RefreshData(False)
+        End Sub
+        Protected Overrides Sub OnRefreshed()
+            RaiseEvent Grid_Refreshed()
         End Sub
     End Class
 
@@ -685,19 +712,84 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
     End Class
 
+    ''' <summary>
+    ''' The pictures and documents stored in the database (tblFiles), with what they belong to (tblFilesMapping); of one
+    ''' observation, place or import where GUID_Parent is set, to which a new file is then attached. A double click opens a file.
+    ''' </summary>
     Public Class FileManager
-        Inherits ctlModul
-        Public Property NumFilteredRows As Integer
-        Public Property NumSelected As Integer
+        Inherits ctlListModul
         Public Property WhereClauseCaption As String = ""
+        Public Property GUID_Parent As String = ""
         Public Sub New()
             MyBase.New("Bilder und Dokumente")
+            HideColumns(Grid, "guid_file", "guid_import")
+            Dim Tools As New FlowLayoutPanel With {.Dock = DockStyle.Top, .Height = 34}
+            AddToolButton(Tools, "Hinzufügen", Sub()
+                                                   Using Dialog As New OpenFileDialog With {.Title = "Datei hinzufügen"}
+                                                       If Dialog.ShowDialog(Me) = DialogResult.OK Then AddFile(Dialog.FileName)
+                                                   End Using
+                                               End Sub)
+            AddToolButton(Tools, "Öffnen", Sub() OpenFile())
+            AddToolButton(Tools, "Löschen", Sub()
+                                                For Each GUID_File As String In SelectedValues("guid_file")
+                                                    Application.Database.Execute("DELETE FROM tblFiles WHERE GUID_File = @p0", GUID_File)
+                                                Next
+                                                RefreshData(False)
+                                            End Sub)
+            Controls.Add(Tools)
+            AddHandler Grid.CellDoubleClick, Sub() OpenFile()
         End Sub
-        Public Property WhereClause As String = ""
+        Public ReadOnly Property NumFilteredRows As Integer
+            Get
+                Return NumRows
+            End Get
+        End Property
         Public Sub SetFilter(WhereClause As String, Caption As String)
             Me.WhereClause = WhereClause
             WhereClauseCaption = Caption
+            RefreshData(False)
         End Sub
+        Protected Overrides ReadOnly Property SelectSQL As String
+            Get
+                Return "SELECT * FROM (SELECT FileName AS ""Datei"", octet_length(Inhalt) AS ""Größe (Bytes)"", DateInsert AS ""Hinzugefügt am"", GUID_File, GUID_Import " &
+                       "FROM tblFiles ORDER BY DateInsert DESC) AS Dateien"
+            End Get
+        End Property
+        Protected Overrides ReadOnly Property Conditions As List(Of String)
+            Get
+                Return If(GUID_Parent = "", New List(Of String), New List(Of String) From {"guid_file IN (SELECT GUID_File FROM tblFilesMapping WHERE GUID_Parent = @p0)"})
+            End Get
+        End Property
+        Protected Overrides ReadOnly Property Parameters As Object()
+            Get
+                Return {GUID_Parent}
+            End Get
+        End Property
+
+        ''' <summary>Stores the file in the database, attached to GUID_Parent where that is set.</summary>
+        Public Sub AddFile(FileName As String)
+            Dim GUID_File As String = Guid.NewGuid().ToString()
+            Application.Database.Execute("INSERT INTO tblFiles (GUID_File, FileName, Inhalt) VALUES (@p0, @p1, @p2)", GUID_File, IO.Path.GetFileName(FileName), IO.File.ReadAllBytes(FileName))
+            If GUID_Parent <> "" Then Application.Database.Execute("INSERT INTO tblFilesMapping (GUID_File, GUID_Parent) VALUES (@p0, @p1)", GUID_File, GUID_Parent)
+            RefreshData(False)
+        End Sub
+
+        ''' <summary>Writes the selected file to a temporary folder and opens it with the program the system gives it; returns its path.</summary>
+        Public Function OpenFile() As String
+            Dim GUID_File As String = SelectedValues("guid_file").FirstOrDefault()
+            If GUID_File Is Nothing Then Return ""
+            Dim Row As DataRow = Application.Database.GetDataTable("SELECT FileName, Inhalt FROM tblFiles WHERE GUID_File = @p0", GUID_File).Rows(0)
+            Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "MultiBaseCS", GUID_File)
+            IO.Directory.CreateDirectory(Folder)
+            Dim Path As String = IO.Path.Combine(Folder, Row("FileName").ToString())
+            IO.File.WriteAllBytes(Path, CType(Row("Inhalt"), Byte()))
+            Try
+                Process.Start(New ProcessStartInfo(Path) With {.UseShellExecute = True})
+            Catch ex As Exception
+                Application.ShowMsgBox_Error("Die Datei kann nicht geöffnet werden: " & ex.Message & vbNewLine & Path)
+            End Try
+            Return Path
+        End Function
     End Class
 
 

@@ -125,10 +125,12 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                     Condition = "tblArten.SystemCode = '" & FilterText.Replace("'", "''") & "'"
                 Case clsBeobachtungenList.eFilterModus.ArtSQLChilds
                     Condition = "tblArten.SystemCode LIKE '" & FilterText.Replace("'", "''") & "%'"
-                Case clsBeobachtungenList.eFilterModus.BeobachtungenImport,
-                     clsBeobachtungenList.eFilterModus.KorrekturElementeNachImport,
-                     clsBeobachtungenList.eFilterModus.KorrekturInformationenNachImport
+                Case clsBeobachtungenList.eFilterModus.BeobachtungenImport
                     Condition = "tblDaten.GUID_Import IN (" & FilterText & ")"
+                Case clsBeobachtungenList.eFilterModus.KorrekturElementeNachImport, clsBeobachtungenList.eFilterModus.KorrekturInformationenNachImport
+                    ' The observations of the imports with corrected values (type 1) or with notes (type 2).
+                    Condition = "tblDaten.GUID_Import IN (" & FilterText & ") AND tblDaten.GUID_Daten IN (SELECT GUID_Daten FROM tblKorrekturElemente WHERE ID_Typ = " &
+                                If(Modus = clsBeobachtungenList.eFilterModus.KorrekturElementeNachImport, 1, 2) & ")"
                 Case clsBeobachtungenList.eFilterModus.BeobachtungenRingnummern
                     Condition = "tblDaten.Ringnummer IN (SELECT Ringnummer FROM tblDaten WHERE GUID_Import IN (" & FilterText & "))"
                 Case Else
@@ -214,6 +216,15 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Private Shared ReadOnly cFields As String() = cSwitchedFields.Concat({"Nachweistyp", "Verhalten", "Reproduktion", "Quartiertyp", "Substrat", "Substratzustand",
             "Trägerbaum", "Deckungsgrad"}).ToArray()
         Private ReadOnly _Fields As New Dictionary(Of String, TextBox)
+        ''' <summary>The views beside the form (Ansicht Zusatzfelder), a tab each, shown while "Sichtbarkeit Zusatzfelder" is on.</summary>
+        Private ReadOnly _Zusatz As New TabControl With {.Dock = DockStyle.Right, .Width = 420, .Visible = False, .Name = "tabZusatzfelder"}
+        ''' <summary>The observation's further fields that the form has no field for; stored with it.</summary>
+        Private ReadOnly _Zusatzfelder As New DataGridView With {.Dock = DockStyle.Fill, .Name = "gridZusatzfelder"}
+        Private _Extras As New DataTable
+        Private ReadOnly _Dateien As New FileManager With {.Dock = DockStyle.Fill}
+        Private ReadOnly _Korrekturen As New KorrekturElemente_List With {.Dock = DockStyle.Fill}
+        Private ReadOnly _Orte As New ListBox With {.Dock = DockStyle.Fill, .Name = "lstGeographischeElemente"}
+        Private ReadOnly _Karte As New ctlMapView
         Private ReadOnly _FieldLabels As New Dictionary(Of String, Label)
         ''' <summary>The fields whose values a new observation takes over from the one shown (the names of the form's fields).</summary>
         Private ReadOnly _KeepFields As New HashSet(Of String)
@@ -255,6 +266,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Next
             _Form.Controls.Add(_Kopf)
             _Form.SetColumnSpan(_Kopf, 2)
+            Controls.Add(_Zusatz)
             Controls.Add(_Form)
             _Form.BringToFront()
         End Sub
@@ -337,10 +349,13 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             For Each Field As TextBox In _Fields.Values
                 Field.Text = ""
             Next
-            For Each Detail As DataRow In Application.Database.GetDataTable("SELECT Feld, Wert FROM tblDatenDetails WHERE GUID_Daten = @p0", _IDs(Position)).Rows
-                If _Fields.ContainsKey(Detail(0).ToString()) Then _Fields(Detail(0).ToString()).Text = Standard.Components.NZ(Detail(1), "").ToString()
+            _Extras = Application.Database.GetDataTable("SELECT Feld AS ""Feld"", Wert AS ""Wert"" FROM tblDatenDetails WHERE GUID_Daten = @p0 AND NOT Feld = ANY(@p1) ORDER BY Feld",
+                                                        _IDs(Position), cFields)
+            For Each Detail As DataRow In Application.Database.GetDataTable("SELECT Feld, Wert FROM tblDatenDetails WHERE GUID_Daten = @p0 AND Feld = ANY(@p1)", _IDs(Position), cFields).Rows
+                _Fields(Detail(0).ToString()).Text = Standard.Components.NZ(Detail(1), "").ToString()
             Next
             DescriptionText = "Beobachtung " & (Position + 1) & " von " & _IDs.Count & " (ID " & ID_Daten & ")" & If(CBool(Row("Flag_Lesezeichen")), " - Lesezeichen", "")
+            RefreshZusatz()
         End Sub
 
         Private Shared Sub SelectValue(Combo As ComboBox, Value As Object)
@@ -367,7 +382,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             For Each Field In _Fields
                 If Not _KeepFields.Contains(Field.Key) Then Field.Value.Text = ""
             Next
+            _Extras = _Extras.Clone()
             DescriptionText = "Neue Beobachtung"
+            RefreshZusatz()
         End Sub
 
         ''' <summary>Stores the observation shown; the species is required. False where nothing was stored.</summary>
@@ -393,6 +410,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Application.Database.Execute("DELETE FROM tblDatenDetails WHERE GUID_Daten = @p0", Values(0))
             For Each Field In _Fields.Where(Function(f) f.Value.Text.Trim() <> "")
                 Application.Database.Execute("INSERT INTO tblDatenDetails (GUID_Daten, Feld, Wert) VALUES (@p0, @p1, @p2)", Values(0), Field.Key, Field.Value.Text.Trim())
+            Next
+            For Each Extra As DataRow In _Extras.Rows.Cast(Of DataRow)().Where(Function(r) r.RowState <> DataRowState.Deleted AndAlso Standard.Components.NZ(r("Feld"), "").ToString().Trim() <> "" AndAlso
+                                                                                       Not _Fields.ContainsKey(r("Feld").ToString().Trim()))
+                Application.Database.Execute("INSERT INTO tblDatenDetails (GUID_Daten, Feld, Wert) VALUES (@p0, @p1, @p2) ON CONFLICT DO NOTHING", Values(0), Extra("Feld").ToString().Trim(), Extra("Wert"))
             Next
             GUID_Daten = CStr(Values(0))
             Return True
@@ -535,6 +556,57 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         Public Sub Daten_Details_RefreshButtons()
         End Sub
+        ''' <summary>Shows or hides the views beside the form (Sichtbarkeit Zusatzfelder).</summary>
+        Public Sub ShowZusatzfelder(Visible As Boolean)
+            _Zusatz.Visible = Visible
+            RefreshZusatz()
+        End Sub
+
+        ''' <summary>
+        ''' Shows or hides a view beside the form (Ansicht Zusatzfelder): the further fields, the place and the places it lies
+        ''' in, the corrections, the pictures and documents, the map; "Weitere Eingabefelder" shows the form's further fields.
+        ''' </summary>
+        Public Sub SetZusatzAnsicht(Ansicht As String, Visible As Boolean)
+            If Ansicht = "Weitere Eingabefelder" Then
+                For Each Name As String In cSwitchedFields
+                    SetFieldVisible(Name, Visible)
+                Next
+                Exit Sub
+            End If
+            Dim Page As TabPage = _Zusatz.TabPages.Cast(Of TabPage)().FirstOrDefault(Function(p) p.Text = Ansicht)
+            If Visible AndAlso Page Is Nothing Then
+                Page = New TabPage(Ansicht)
+                Page.Controls.Add(CType(If(Ansicht = "Zusatzfelder", _Zusatzfelder, If(Ansicht = "Geographische Elemente", _Orte, If(Ansicht = "Korrekturliste", _Korrekturen,
+                                  If(Ansicht = "Bilder und Dokumente", CType(_Dateien, Control), _Karte)))), Control))
+                _Zusatz.TabPages.Add(Page)
+            ElseIf Not Visible AndAlso Page IsNot Nothing Then
+                _Zusatz.TabPages.Remove(Page)
+            End If
+            RefreshZusatz()
+        End Sub
+
+        ''' <summary>Fills the views beside the form for the observation shown.</summary>
+        Private Sub RefreshZusatz()
+            _Zusatzfelder.DataSource = _Extras
+            If Not _Zusatz.Visible OrElse Application Is Nothing Then Exit Sub
+            _Dateien.Application = Application
+            _Dateien.GUID_Parent = GUID_Daten
+            _Dateien.RefreshData(False)
+            _Korrekturen.Application = Application
+            _Korrekturen.GUID_Daten = GUID_Daten
+            _Korrekturen.FillGrid(True)
+            _Orte.DataSource = Application.Database.GetDataTable("WITH RECURSIVE Kette AS (SELECT GUID_Parent, Ortsbezeichnung, 0 AS Ebene FROM tblGeometrie WHERE GUID_Ort = @p0 " &
+                "UNION ALL SELECT g.GUID_Parent, g.Ortsbezeichnung, k.Ebene + 1 FROM tblGeometrie g JOIN Kette k ON g.GUID_Ort = k.GUID_Parent) " &
+                "SELECT Ortsbezeichnung FROM Kette ORDER BY Ebene DESC", GUID_Ort)
+            _Orte.DisplayMember = "ortsbezeichnung"
+            _Karte.Items.Clear()
+            If Not _Karte.SetEPSG(Application.Optionen.ViewSettings.EPSG) Then _Karte.SetEPSG(4326)
+            Dim Outline As NetTopologySuite.Geometries.Geometry = If(GUID_Ort = "", Nothing, New clsFunctions().GetGeometryFromGUID_Ort(Application.Database, GUID_Ort))
+            If Outline IsNot Nothing Then _Karte.AddItem(GUID_Ort, _Ort.Text, Outline, Color.SeaGreen, 10)
+            If _X.Value <> 0 OrElse _Y.Value <> 0 Then _Karte.AddItem(GUID_Daten, "", New NetTopologySuite.Geometries.Point(_X.Value, _Y.Value), Color.Red, 12)
+            _Karte.ZoomToItems()
+        End Sub
+
         ''' <summary>Puts the find spot (WGS 84) into the form; it is stored with the observation.</summary>
         Public Sub Set_Fundpunkt(X As Double, Y As Double, Toleranz As clsEnums.eToleranz, Genauigkeit As Integer)
             _X.Value = CDec(X)
