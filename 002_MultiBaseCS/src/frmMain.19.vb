@@ -86,7 +86,9 @@ Partial Public Class frmMain
     ''' <summary>Opens the master data module with the list Stammdatei.</summary>
     Friend Sub ShowStammdaten(Stammdatei As clsEnums.eMasterData, ID As Integer, Filter As String)
 
+        _Stammdatenauswahl = Stammdatei
         If Select_Modul(ShortcutBar.eModule.Stammdaten) Then _Stammdaten?.ShowMasterData(Stammdatei)
+        ModulBeschriftungStammdaten()
 
     End Sub
 
@@ -145,7 +147,11 @@ Partial Public Class frmMain
     ''' <summary>The nav bar's "Beobachtungen filtern" opens the query of the observations.</summary>
     Private Sub NavBarControlEx_MenuClickedEx(sender As Object, e As EventArgs) Handles NavBarControlEx.MenuClickedEx
 
-        If TypeOf sender Is DevExpress.XtraNavBar.NavBarItem AndAlso DirectCast(sender, DevExpress.XtraNavBar.NavBarItem).Name = "BeobachtungenFiltern" Then DoQueryDetails()
+        If Not TypeOf sender Is DevExpress.XtraNavBar.NavBarItem Then Exit Sub
+        Dim Name As String = DirectCast(sender, DevExpress.XtraNavBar.NavBarItem).Name
+        If Name = "BeobachtungenFiltern" Then DoQueryDetails()
+        ' The master data lists of the Stammdaten group.
+        If Name.StartsWith("Stammdaten_") Then ShowStammdaten(CType(CInt(Name.Substring(11)), clsEnums.eMasterData), 0, "")
 
     End Sub
 
@@ -279,5 +285,18 @@ Partial Public Class frmMain
         AddHandler Farben.Opening, AddressOf Handler_ContextMenu_Fundpunktfarbe_Opening
         _Karte.MapLayers.Controls("lstLayer").ContextMenuStrip.Items.Add(New ToolStripMenuItem("Fundpunktfarbe") With {.DropDown = Farben})
     End Sub
+
+    ''' <summary>The list of the module shown (its grid on screen), for the list commands of the ribbon pages.</summary>
+    Private Function ModulGrid() As DataGridView
+        Dim Controls As New Stack(Of Control)({PanelControlModule})
+        While Controls.Count > 0
+            Dim Current As Control = Controls.Pop()
+            If TypeOf Current Is DataGridView AndAlso Current.Visible Then Return DirectCast(Current, DataGridView)
+            For Each Child As Control In Current.Controls
+                Controls.Push(Child)
+            Next
+        End While
+        Return Nothing
+    End Function
 
 End Class

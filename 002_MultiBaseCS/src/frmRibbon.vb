@@ -622,6 +622,67 @@ Partial Public Class frmMain
                     End If
                 Case eMenuConstants.Orte_Aktualisieren
                     _OrteUndGebiete?.RefreshList()
+                Case eMenuConstants.Stammdaten_Neu
+                    _Stammdaten?.NewItem()
+                Case eMenuConstants.Stammdaten_Bearbeiten
+                    _Stammdaten?.EditItem()
+                Case eMenuConstants.Stammdaten_Loeschen
+                    _Stammdaten?.DeleteSelected()
+                Case eMenuConstants.Stammdaten_Anzeigen, eMenuConstants.Stammdaten_Ausblenden
+                    _Stammdaten?.SetVisibleSelected(Tag = eMenuConstants.Stammdaten_Anzeigen)
+                Case eMenuConstants.Stammdaten_Literaturzitate
+                    _Stammdaten?.ShowLiteraturzitate()
+                Case eMenuConstants.Stammdaten_Artensteckbrief
+                    Browser_Navigate(NavBarControlEx.GetBrowserLink(eMenuConstants.OpenArtensteckbrief))
+                Case eMenuConstants.Artensuche_Saeugetiere To eMenuConstants.Artensuche_Pilze
+                    ' The entries in the order of the Artensuche menu.
+                    _Stammdaten?.SearchArt({eKategorie.Saeugetiere, eKategorie.Voegel, eKategorie.Reptilien, eKategorie.Amphibien, eKategorie.Fische, eKategorie.Pflanzen, eKategorie.Pilze}(Tag - eMenuConstants.Artensuche_Saeugetiere))
+                Case eMenuConstants.Stammdaten_Weitergabe_Export, eMenuConstants.Stammdaten_Weitergabe_Import
+                    If _Stammdaten IsNot Nothing Then
+                        Using Dialog As FileDialog = If(Tag = eMenuConstants.Stammdaten_Weitergabe_Export, CType(New SaveFileDialog, FileDialog), New OpenFileDialog)
+                            Dialog.Filter = "XML-Weitergabedatei (*.xml)|*.xml"
+                            If Dialog.ShowDialog(Me) = DialogResult.OK Then
+                                If Tag = eMenuConstants.Stammdaten_Weitergabe_Export Then
+                                    _Stammdaten.ExportWeitergabe(Dialog.FileName)
+                                Else
+                                    _App.ShowMsgBox_Info(_Stammdaten.ImportWeitergabe(Dialog.FileName) & " neue Einträge wurden importiert.")
+                                End If
+                            End If
+                        End Using
+                    End If
+                Case eMenuConstants.Stammdaten_Spaltenkonfiguration, eMenuConstants.Orte_Spaltenkonfiguration
+                    If ModulGrid() IsNot Nothing Then clsGridTools.ConfigureColumns(ModulGrid(), Me)
+                Case eMenuConstants.Stammdaten_Spaltenbreiten, eMenuConstants.Orte_Spaltenbreiten
+                    If ModulGrid() IsNot Nothing Then clsGridTools.AdjustColumnWidths(ModulGrid())
+                Case eMenuConstants.Stammdaten_Excel, eMenuConstants.Stammdaten_XML
+                    If ModulGrid() IsNot Nothing Then clsGridTools.ExportWithDialog(ModulGrid(), Tag = eMenuConstants.Stammdaten_XML, Me)
+                Case eMenuConstants.cmdVVK_ShowReportFilterRow, eMenuConstants.cmdShowReportFilterRow
+                    If ModulGrid() IsNot Nothing Then clsGridTools.ToggleFilterRow(ModulGrid())
+                Case eMenuConstants.cmdVVK_ResetReportFliterData, eMenuConstants.cmdResetReportFliterData
+                    If ModulGrid() IsNot Nothing Then clsGridTools.ClearFilterRow(ModulGrid())
+                Case eMenuConstants.cmdVVK_ResetFilter, eMenuConstants.cmdResetFilter
+                    If ModulGrid() IsNot Nothing Then clsGridTools.RemoveFilter(ModulGrid())
+                Case eMenuConstants.cmdVVK_ShowSQLFilterText, eMenuConstants.cmdShowSQLFilterText
+                    If ModulGrid() IsNot Nothing Then clsGridTools.ToggleSQLFilter(ModulGrid())
+                Case eMenuConstants.cmdVVK_OpenFilterAssistent, eMenuConstants.cmdOpenFilterAssistent
+                    If ModulGrid() IsNot Nothing Then clsGridTools.FilterAssistant(ModulGrid(), Me)
+                Case eMenuConstants.Orte_Geometrietyp_Keiner To eMenuConstants.Orte_Geometrietyp_Flaeche
+                    ' Keine Auswahl, Punkt, Linie, Fläche: the geometry types 0, 1, 3 and 5 of tblGeometrie.
+                    If _OrteUndGebiete IsNot Nothing Then
+                        _OrteUndGebiete.List_Filter_ID_Geometrietyp = {0, 1, 3, 5}(Tag - eMenuConstants.Orte_Geometrietyp_Keiner)
+                        _OrteUndGebiete.RefreshList()
+                    End If
+                Case eMenuConstants.Orte_Zusatzfelder
+                    _OrteUndGebiete?.ShowZusatzfelder(_Ribbon.GetButton(Tag).Down)
+                Case eMenuConstants.Orte_Zusatzfelder_Erstes To eMenuConstants.Orte_Zusatzfelder_Letztes
+                    ' The entries toggle the view they name beside the list.
+                    If _OrteUndGebiete IsNot Nothing Then
+                        Dim Button = _Ribbon.GetButton(Tag)
+                        Button.Down = Not Button.Down
+                        _OrteUndGebiete.SetZusatzAnsicht(Button.Caption, Button.Down)
+                    End If
+                Case eMenuConstants.Orte_OrdnerZuerst
+                    If _OrteUndGebiete IsNot Nothing Then _OrteUndGebiete.FolderFirst = _Ribbon.GetButton(Tag).Down
                 Case eMenuConstants.Orte_AlsListe, eMenuConstants.Orte_AlsBaum
                     If _OrteUndGebiete IsNot Nothing Then _OrteUndGebiete.DisplayType = If(Tag = eMenuConstants.Orte_AlsBaum, eOrteDisplayType.Treelist, eOrteDisplayType.List)
                 Case eMenuConstants.Lesezeichen_EinAus

@@ -36,20 +36,46 @@ CREATE TABLE IF NOT EXISTS tblArten (
     Art_Wissenschaftlich_Autor varchar(255),
     Art_Subgenus varchar(255),
     Art_Subgenus_Autor varchar(255),
-    Art_Deutsch varchar(255)
+    Art_Deutsch varchar(255),
+    Flag_Ausgeblendet boolean NOT NULL DEFAULT false   -- hidden in the choice lists (Stammdaten: Eintrag ausblenden)
+);
+
+-- The literature citations of a species (Stammdaten: Literaturzitate).
+CREATE TABLE IF NOT EXISTS tblLiteraturzitate (
+    ID_Zitat serial PRIMARY KEY,
+    ID_Art integer NOT NULL REFERENCES tblArten (ID_Art) ON DELETE CASCADE,
+    Zitat text NOT NULL
 );
 
 -- Observers.
 CREATE TABLE IF NOT EXISTS tblBeobachter (
     GUID_Beobachter varchar(38) PRIMARY KEY,
-    Name varchar(255) NOT NULL
+    Name varchar(255) NOT NULL,
+    Flag_Ausgeblendet boolean NOT NULL DEFAULT false
 );
 
 -- Biotope types (master data).
 CREATE TABLE IF NOT EXISTS tblBiotope (
     ID_Biotop serial PRIMARY KEY,
     Code varchar(50),
-    Bezeichnung varchar(255)
+    Bezeichnung varchar(255),
+    Flag_Ausgeblendet boolean NOT NULL DEFAULT false
+);
+
+-- The nets of a catching site (master data Netze).
+CREATE TABLE IF NOT EXISTS tblNetze (
+    GUID_Netz varchar(38) PRIMARY KEY,
+    Bezeichnung varchar(255) NOT NULL,
+    Laenge_m numeric,
+    Bemerkung text,
+    Flag_Ausgeblendet boolean NOT NULL DEFAULT false
+);
+
+-- Stored conditions on the observations (master data SQL-Funktionen), applied to the list.
+CREATE TABLE IF NOT EXISTS tblSQLFunktionen (
+    ID_SQLFunktion serial PRIMARY KEY,
+    Bezeichnung varchar(255) NOT NULL,
+    SQLText text NOT NULL
 );
 
 -- Places.

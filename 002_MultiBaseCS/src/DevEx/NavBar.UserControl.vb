@@ -372,6 +372,17 @@ Namespace DevEx
             _NavBarControl.Items.Add(item)
             NavBarGroup.ItemLinks.Add(item)
 
+          Case ShortcutBar.eModule.Stammdaten
+            ' A link for each master data list (the users are managed from the application menu).
+            For Each List As BaseClasses.clsEnums.eMasterData In [Enum].GetValues(GetType(BaseClasses.clsEnums.eMasterData))
+              If List = BaseClasses.clsEnums.eMasterData.Benutzer Then Continue For
+              Dim item As New DevExpress.XtraNavBar.NavBarItem(BaseClasses.clsEnums.GetEnumDescription(List))
+              item.Name = "Stammdaten_" & CInt(List).ToString
+              AddHandler item.LinkClicked, Sub(sender, e) RaiseEvent MenuClickedEx(sender, e)
+              _NavBarControl.Items.Add(item)
+              NavBarGroup.ItemLinks.Add(item)
+            Next
+
           Case ShortcutBar.eModule.WebTileKarte, ShortcutBar.eModule.Kartenexport
             ' Draws the filtered observations of the list on this map.
             Dim ZielModul As ShortcutBar.eModule = index

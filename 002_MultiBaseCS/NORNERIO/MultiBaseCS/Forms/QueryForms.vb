@@ -11,6 +11,7 @@ Namespace NORNERIO.MultiBaseCS.Forms
         Public Property Application As clsApplication
         Public Property MultiSelect As Boolean
         Public Property Root_SystemCode As String = ""
+        ''' <summary>The category (clsEnums.eKategorie) the species are searched in; 0 for all.</summary>
         Public Property Root_Gruppe As Integer
         Public Property Kategorie_Locked As Boolean
 
@@ -47,12 +48,19 @@ Namespace NORNERIO.MultiBaseCS.Forms
             End Get
         End Property
 
+        Public ReadOnly Property Selected_ID_Art As Integer
+            Get
+                Return If(TryCast(_Liste.SelectedItem, DataRowView) Is Nothing, 0, CInt(DirectCast(_Liste.SelectedItem, DataRowView)("ID_Art")))
+            End Get
+        End Property
+
         ''' <summary>Lists the species whose name holds the search text, below Root_SystemCode where one is set.</summary>
         Public Sub RefreshForm()
             _Liste.SelectionMode = If(MultiSelect, SelectionMode.MultiExtended, SelectionMode.One)
             _Liste.DisplayMember = "Art"
-            _Liste.DataSource = Application.Database.GetDataTable("SELECT SystemCode, Art_Wissenschaftlich || COALESCE(' (' || Art_Deutsch || ')', '') AS Art FROM tblArten " &
-                "WHERE (Art_Wissenschaftlich ILIKE @p0 OR Art_Deutsch ILIKE @p0) AND SystemCode LIKE @p1 ORDER BY Art_Wissenschaftlich", "%" & _Suche.Text & "%", Root_SystemCode & "%").DefaultView
+            _Liste.DataSource = Application.Database.GetDataTable("SELECT ID_Art AS ""ID_Art"", SystemCode, Art_Wissenschaftlich || COALESCE(' (' || Art_Deutsch || ')', '') AS Art FROM tblArten " &
+                "WHERE (Art_Wissenschaftlich ILIKE @p0 OR Art_Deutsch ILIKE @p0) AND COALESCE(SystemCode, '') LIKE @p1 AND (@p2 = 0 OR ID_Kategorie = @p2) ORDER BY Art_Wissenschaftlich",
+                "%" & _Suche.Text & "%", Root_SystemCode & "%", Root_Gruppe).DefaultView
         End Sub
     End Class
 

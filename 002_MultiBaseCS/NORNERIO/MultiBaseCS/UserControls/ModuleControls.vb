@@ -673,25 +673,27 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Inherits ctlListModul
         Public Event Grid_Refreshed()
         Public Property GUID_Daten As String = ""
+        ''' <summary>The place whose observations' corrections are listed, where GUID_Daten is not set.</summary>
+        Public Property GUID_Ort As String = ""
         Public Sub New()
             MyBase.New("Korrekturliste")
-            HideColumns(Grid, "guid_daten")
+            HideColumns(Grid, "guid_daten", "guid_ort")
         End Sub
         Protected Overrides ReadOnly Property SelectSQL As String
             Get
                 Return "SELECT * FROM (SELECT d.ID_Daten AS ""ID_Daten"", CASE k.ID_Typ WHEN 1 THEN 'Korrektur' ELSE 'Information' END AS ""Typ"", k.Feld AS ""Feld"", " &
-                       "k.Wert_Alt AS ""Bisheriger Wert"", k.Wert_Neu AS ""Neuer Wert"", k.Information AS ""Information"", k.GUID_Daten FROM tblKorrekturElemente k " &
+                       "k.Wert_Alt AS ""Bisheriger Wert"", k.Wert_Neu AS ""Neuer Wert"", k.Information AS ""Information"", k.GUID_Daten, d.GUID_Ort FROM tblKorrekturElemente k " &
                        "JOIN tblDaten d ON d.GUID_Daten = k.GUID_Daten ORDER BY d.ID_Daten) AS Korrekturen"
             End Get
         End Property
         Protected Overrides ReadOnly Property Conditions As List(Of String)
             Get
-                Return If(GUID_Daten = "", New List(Of String), New List(Of String) From {"guid_daten = @p0"})
+                Return If(GUID_Daten <> "", New List(Of String) From {"guid_daten = @p0"}, If(GUID_Ort <> "", New List(Of String) From {"guid_ort = @p1"}, New List(Of String)))
             End Get
         End Property
         Protected Overrides ReadOnly Property Parameters As Object()
             Get
-                Return {GUID_Daten}
+                Return {GUID_Daten, GUID_Ort}
             End Get
         End Property
         Public Sub FillGrid(Reload As Boolean)

@@ -216,15 +216,11 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Private Shared ReadOnly cFields As String() = cSwitchedFields.Concat({"Nachweistyp", "Verhalten", "Reproduktion", "Quartiertyp", "Substrat", "Substratzustand",
             "Trägerbaum", "Deckungsgrad"}).ToArray()
         Private ReadOnly _Fields As New Dictionary(Of String, TextBox)
-        ''' <summary>The views beside the form (Ansicht Zusatzfelder), a tab each, shown while "Sichtbarkeit Zusatzfelder" is on.</summary>
-        Private ReadOnly _Zusatz As New TabControl With {.Dock = DockStyle.Right, .Width = 420, .Visible = False, .Name = "tabZusatzfelder"}
+        ''' <summary>The views beside the form (Ansicht Zusatzfelder), shown while "Sichtbarkeit Zusatzfelder" is on.</summary>
+        Private ReadOnly _Zusatz As New ctlZusatzfelder
         ''' <summary>The observation's further fields that the form has no field for; stored with it.</summary>
         Private ReadOnly _Zusatzfelder As New DataGridView With {.Dock = DockStyle.Fill, .Name = "gridZusatzfelder"}
         Private _Extras As New DataTable
-        Private ReadOnly _Dateien As New FileManager With {.Dock = DockStyle.Fill}
-        Private ReadOnly _Korrekturen As New KorrekturElemente_List With {.Dock = DockStyle.Fill}
-        Private ReadOnly _Orte As New ListBox With {.Dock = DockStyle.Fill, .Name = "lstGeographischeElemente"}
-        Private ReadOnly _Karte As New ctlMapView
         Private ReadOnly _FieldLabels As New Dictionary(Of String, Label)
         ''' <summary>The fields whose values a new observation takes over from the one shown (the names of the form's fields).</summary>
         Private ReadOnly _KeepFields As New HashSet(Of String)
@@ -358,7 +354,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             RefreshZusatz()
         End Sub
 
+        ''' <summary>Selects the value; an entry hidden from the choice list is offered while an observation uses it.</summary>
         Private Shared Sub SelectValue(Combo As ComboBox, Value As Object)
+            Dim Rows As DataView = TryCast(Combo.DataSource, DataView)
+            If Rows IsNot Nothing Then Rows.RowFilter = "Ausgeblendet = false" & If(Value Is DBNull.Value, "", " OR Wert = " & If(TypeOf Value Is String, "'" & Value.ToString().Replace("'", "''") & "'", Value.ToString()))
             If Value Is DBNull.Value Then Combo.SelectedIndex = -1 Else Combo.SelectedValue = Value
         End Sub
 
@@ -520,14 +519,14 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         ''' <summary>Fills the choice lists: species of the category, observers and places.</summary>
         Public Sub ReLoadCombos()
-            Fill(_Beobachter, "SELECT GUID_Beobachter AS Wert, Name AS Text FROM tblBeobachter ORDER BY Name")
+            Fill(_Beobachter, "SELECT GUID_Beobachter AS Wert, Name AS Text, Flag_Ausgeblendet AS ""Ausgeblendet"" FROM tblBeobachter ORDER BY Name")
             Fill(_Ort, "SELECT GUID_Ort AS Wert, Ortsbezeichnung AS Text FROM tblGeometrie ORDER BY Ortsbezeichnung")
             RefreshCombo_Arten()
         End Sub
 
         Public Sub RefreshCombo_Arten()
             If Application Is Nothing OrElse _Kategorie.SelectedItem Is Nothing Then
-                If Application IsNot Nothing Then Fill(_Art, "SELECT ID_Art AS Wert, Art_Wissenschaftlich AS Text FROM tblArten ORDER BY Art_Wissenschaftlich")
+                If Application IsNot Nothing Then Fill(_Art, "SELECT ID_Art AS Wert, Art_Wissenschaftlich AS Text, Flag_Ausgeblendet AS ""Ausgeblendet"" FROM tblArten ORDER BY Art_Wissenschaftlich")
                 Exit Sub
             End If
             Dim Current As Object = _Art.SelectedValue
@@ -542,7 +541,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Case Else
                     Text = "Art_Wissenschaftlich"
             End Select
-            Fill(_Art, "SELECT ID_Art AS Wert, " & Text & " AS Text FROM tblArten WHERE ID_Kategorie = @p0 ORDER BY 2", CInt(_Kategorie.SelectedItem))
+            Fill(_Art, "SELECT ID_Art AS Wert, " & Text & " AS Text, Flag_Ausgeblendet AS ""Ausgeblendet"" FROM tblArten WHERE ID_Kategorie = @p0 ORDER BY 2", CInt(_Kategorie.SelectedItem))
             If Current IsNot Nothing Then _Art.SelectedValue = Current
         End Sub
 
@@ -550,7 +549,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Combo.DataSource = Nothing
             Combo.DisplayMember = "Text"
             Combo.ValueMember = "Wert"
-            Combo.DataSource = Application.Database.GetDataTable(SQL, Values)
+            Dim Rows As DataTable = Application.Database.GetDataTable(SQL, Values)
+            ' Entries hidden in the master data (Eintrag ausblenden) are left out of the choice.
+            If Rows.Columns.Contains("Ausgeblendet") Then Rows.DefaultView.RowFilter = "Ausgeblendet = false"
+            Combo.DataSource = If(Rows.Columns.Contains("Ausgeblendet"), CObj(Rows.DefaultView), Rows)
             Combo.SelectedIndex = -1
         End Sub
 
@@ -573,38 +575,16 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Next
                 Exit Sub
             End If
-            Dim Page As TabPage = _Zusatz.TabPages.Cast(Of TabPage)().FirstOrDefault(Function(p) p.Text = Ansicht)
-            If Visible AndAlso Page Is Nothing Then
-                Page = New TabPage(Ansicht)
-                Page.Controls.Add(CType(If(Ansicht = "Zusatzfelder", _Zusatzfelder, If(Ansicht = "Geographische Elemente", _Orte, If(Ansicht = "Korrekturliste", _Korrekturen,
-                                  If(Ansicht = "Bilder und Dokumente", CType(_Dateien, Control), _Karte)))), Control))
-                _Zusatz.TabPages.Add(Page)
-            ElseIf Not Visible AndAlso Page IsNot Nothing Then
-                _Zusatz.TabPages.Remove(Page)
-            End If
+            _Zusatz.SetAnsicht(Ansicht, Visible, _Zusatzfelder)
             RefreshZusatz()
         End Sub
 
         ''' <summary>Fills the views beside the form for the observation shown.</summary>
         Private Sub RefreshZusatz()
             _Zusatzfelder.DataSource = _Extras
-            If Not _Zusatz.Visible OrElse Application Is Nothing Then Exit Sub
-            _Dateien.Application = Application
-            _Dateien.GUID_Parent = GUID_Daten
-            _Dateien.RefreshData(False)
-            _Korrekturen.Application = Application
-            _Korrekturen.GUID_Daten = GUID_Daten
-            _Korrekturen.FillGrid(True)
-            _Orte.DataSource = Application.Database.GetDataTable("WITH RECURSIVE Kette AS (SELECT GUID_Parent, Ortsbezeichnung, 0 AS Ebene FROM tblGeometrie WHERE GUID_Ort = @p0 " &
-                "UNION ALL SELECT g.GUID_Parent, g.Ortsbezeichnung, k.Ebene + 1 FROM tblGeometrie g JOIN Kette k ON g.GUID_Ort = k.GUID_Parent) " &
-                "SELECT Ortsbezeichnung FROM Kette ORDER BY Ebene DESC", GUID_Ort)
-            _Orte.DisplayMember = "ortsbezeichnung"
-            _Karte.Items.Clear()
-            If Not _Karte.SetEPSG(Application.Optionen.ViewSettings.EPSG) Then _Karte.SetEPSG(4326)
-            Dim Outline As NetTopologySuite.Geometries.Geometry = If(GUID_Ort = "", Nothing, New clsFunctions().GetGeometryFromGUID_Ort(Application.Database, GUID_Ort))
-            If Outline IsNot Nothing Then _Karte.AddItem(GUID_Ort, _Ort.Text, Outline, Color.SeaGreen, 10)
-            If _X.Value <> 0 OrElse _Y.Value <> 0 Then _Karte.AddItem(GUID_Daten, "", New NetTopologySuite.Geometries.Point(_X.Value, _Y.Value), Color.Red, 12)
-            _Karte.ZoomToItems()
+            If Application Is Nothing Then Exit Sub
+            _Zusatz.Application = Application
+            _Zusatz.RefreshViews(GUID_Daten, GUID_Ort, If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, New NetTopologySuite.Geometries.Coordinate(_X.Value, _Y.Value)))
         End Sub
 
         ''' <summary>Puts the find spot (WGS 84) into the form; it is stored with the observation.</summary>
@@ -680,6 +660,69 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Application.Database.Execute("UPDATE tblDaten SET X = @p1, Y = @p2 WHERE GUID_Group = @p0", _GUID_Group, X, Y)
         End Sub
         Public Sub RefreshDesign()
+        End Sub
+    End Class
+End Namespace
+
+Namespace NORNERIO.MultiBaseCS.UserControls
+    ''' <summary>
+    ''' The views beside an observation or a place (Ansicht Zusatzfelder), a tab each, shown while "Sichtbarkeit
+    ''' Zusatzfelder" is on: the record's own fields, the place and the places it lies in, the corrections, the pictures
+    ''' and documents, and the map.
+    ''' </summary>
+    Public Class ctlZusatzfelder
+        Inherits TabControl
+        Private ReadOnly _Dateien As New FileManager With {.Dock = DockStyle.Fill}
+        Private ReadOnly _Korrekturen As New KorrekturElemente_List With {.Dock = DockStyle.Fill}
+        Private ReadOnly _Orte As New ListBox With {.Dock = DockStyle.Fill, .Name = "lstGeographischeElemente"}
+        Private ReadOnly _Karte As New ctlMapView
+        Public Property Application As clsApplication
+
+        Public Sub New()
+            Dock = DockStyle.Right
+            Width = 420
+            Visible = False
+            Name = "tabZusatzfelder"
+        End Sub
+
+        ''' <summary>Shows or hides the view of that caption; Own is the view of the record's own fields.</summary>
+        Public Sub SetAnsicht(Ansicht As String, Visible As Boolean, Own As Control)
+            Dim Page As TabPage = TabPages.Cast(Of TabPage)().FirstOrDefault(Function(p) p.Text = Ansicht)
+            If Visible AndAlso Page Is Nothing Then
+                Page = New TabPage(Ansicht)
+                Select Case Ansicht
+                    Case "Geographische Elemente" : Page.Controls.Add(_Orte)
+                    Case "Korrekturliste" : Page.Controls.Add(_Korrekturen)
+                    Case "Bilder und Dokumente" : Page.Controls.Add(_Dateien)
+                    Case "Karte" : Page.Controls.Add(_Karte)
+                    Case Else : Page.Controls.Add(Own)
+                End Select
+                TabPages.Add(Page)
+            ElseIf Not Visible AndAlso Page IsNot Nothing Then
+                TabPages.Remove(Page)
+            End If
+        End Sub
+
+        ''' <summary>Fills the views for the record GUID_Parent (an observation or a place) at the place GUID_Ort, with its find spot (WGS 84) where it has one.</summary>
+        Public Sub RefreshViews(GUID_Parent As String, GUID_Ort As String, Fundpunkt As NetTopologySuite.Geometries.Coordinate)
+            If Not Visible OrElse Application Is Nothing Then Exit Sub
+            _Dateien.Application = Application
+            _Dateien.GUID_Parent = GUID_Parent
+            _Dateien.RefreshData(False)
+            _Korrekturen.Application = Application
+            _Korrekturen.GUID_Daten = If(GUID_Parent = GUID_Ort, "", GUID_Parent)
+            _Korrekturen.GUID_Ort = If(GUID_Parent = GUID_Ort, GUID_Ort, "")
+            _Korrekturen.FillGrid(True)
+            _Orte.DataSource = Application.Database.GetDataTable("WITH RECURSIVE Kette AS (SELECT GUID_Parent, Ortsbezeichnung, 0 AS Ebene FROM tblGeometrie WHERE GUID_Ort = @p0 " &
+                "UNION ALL SELECT g.GUID_Parent, g.Ortsbezeichnung, k.Ebene + 1 FROM tblGeometrie g JOIN Kette k ON g.GUID_Ort = k.GUID_Parent) " &
+                "SELECT Ortsbezeichnung FROM Kette ORDER BY Ebene DESC", GUID_Ort)
+            _Orte.DisplayMember = "ortsbezeichnung"
+            _Karte.Items.Clear()
+            If Not _Karte.SetEPSG(Application.Optionen.ViewSettings.EPSG) Then _Karte.SetEPSG(4326)
+            Dim Outline As NetTopologySuite.Geometries.Geometry = If(GUID_Ort = "", Nothing, New clsFunctions().GetGeometryFromGUID_Ort(Application.Database, GUID_Ort))
+            If Outline IsNot Nothing Then _Karte.AddItem(GUID_Ort, "", Outline, Color.SeaGreen, 10)
+            If Fundpunkt IsNot Nothing Then _Karte.AddItem(GUID_Parent, "", New NetTopologySuite.Geometries.Point(Fundpunkt), Color.Red, 12)
+            _Karte.ZoomToItems()
         End Sub
     End Class
 End Namespace

@@ -16,6 +16,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Private ReadOnly _Grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .Name = "gridOrte",
                                                          .SelectionMode = DataGridViewSelectionMode.FullRowSelect}
         Private ReadOnly _Tree As New TreeView With {.Dock = DockStyle.Fill, .Name = "treeOrte", .Visible = False}
+        ''' <summary>The views beside the list (Ansicht Zusatzfelder) and the place's own data among them.</summary>
+        Private ReadOnly _Zusatz As New ctlZusatzfelder
+        Private ReadOnly _Ortsdaten As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .Name = "gridOrtsdaten"}
         Private _DisplayType As clsEnums.eOrteDisplayType
 
         Public Property List_NumFilteredRows As Integer
@@ -27,6 +30,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         Public Sub New()
             MyBase.New("Orte und Gebiete")
+            Controls.Add(_Zusatz)
             Controls.Add(_Grid)
             Controls.Add(_Tree)
             _Tree.BringToFront()
@@ -34,10 +38,36 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             AddHandler _Grid.SelectionChanged, Sub()
                                                    List_NumSelected = _Grid.SelectedRows.Count
                                                    If GUID_SelectedOrt <> "" Then RaiseEvent OrtSelected(GUID_SelectedOrt)
+                                                   RefreshZusatz()
                                                End Sub
             AddHandler _Grid.CellDoubleClick, Sub(sender, e) If e.RowIndex >= 0 Then EditOrt()
             HideColumns(_Grid, "GUID_Ort", "GUID_Parent")
-            AddHandler _Tree.AfterSelect, Sub(sender, e) RaiseEvent OrtSelected(CStr(e.Node.Tag))
+            AddHandler _Tree.AfterSelect, Sub(sender, e)
+                                              RaiseEvent OrtSelected(CStr(e.Node.Tag))
+                                              RefreshZusatz()
+                                          End Sub
+        End Sub
+
+        ''' <summary>Shows or hides the views beside the list (Sichtbarkeit Zusatzfelder).</summary>
+        Public Sub ShowZusatzfelder(Visible As Boolean)
+            _Zusatz.Visible = Visible
+            RefreshZusatz()
+        End Sub
+
+        ''' <summary>Shows or hides a view beside the list (Ansicht Zusatzfelder); "Ortsdaten / Ortsdetails" is the place's own data.</summary>
+        Public Sub SetZusatzAnsicht(Ansicht As String, Visible As Boolean)
+            _Zusatz.SetAnsicht(Ansicht, Visible, _Ortsdaten)
+            RefreshZusatz()
+        End Sub
+
+        Private Sub RefreshZusatz()
+            If Not _Zusatz.Visible OrElse Application Is Nothing Then Exit Sub
+            Dim GUID_Ort As String = GUID_SelectedOrt
+            _Ortsdaten.DataSource = Application.Database.GetDataTable("SELECT o.Ortsbezeichnung AS ""Bezeichnung"", p.Ortsbezeichnung AS ""Übergeordneter Ort"", o.ID_Ortstyp AS ""Ortstyp"", " &
+                "o.ID_Geometrietyp AS ""Geometrietyp"", o.Geometrie AS ""Geometrie (WKT)"", (SELECT COUNT(*) FROM tblDaten d WHERE d.GUID_Ort = o.GUID_Ort) AS ""Beobachtungen"" " &
+                "FROM tblGeometrie o LEFT JOIN tblGeometrie p ON p.GUID_Ort = o.GUID_Parent WHERE o.GUID_Ort = @p0", GUID_Ort)
+            _Zusatz.Application = Application
+            _Zusatz.RefreshViews(GUID_Ort, GUID_Ort, Nothing)
         End Sub
 
         Public Property DisplayType As clsEnums.eOrteDisplayType
@@ -88,14 +118,27 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             RaiseEvent DatasetChanged()
         End Sub
 
+        Private _FolderFirst As Boolean
+        ''' <summary>Ordner zuerst: in the tree, the places that hold other places come before the others.</summary>
+        Public Property FolderFirst As Boolean
+            Get
+                Return _FolderFirst
+            End Get
+            Set(value As Boolean)
+                _FolderFirst = value
+                If DisplayType = clsEnums.eOrteDisplayType.Treelist Then RefreshTreeList()
+            End Set
+        End Property
+
         ''' <summary>The places under their parent places.</summary>
         Public Sub RefreshTreeList()
             If Application Is Nothing Then Exit Sub
             Dim Rows As List(Of DataRow) = Query().Rows.Cast(Of DataRow)().ToList()
             _Tree.Nodes.Clear()
+            Dim Parents As New HashSet(Of String)(Rows.Where(Function(r) r(3) IsNot DBNull.Value).Select(Function(r) r(3).ToString()))
             Dim Add As Action(Of TreeNodeCollection, Object) = Nothing
             Add = Sub(Nodes, Parent)
-                      For Each Row In Rows.Where(Function(r) Object.Equals(If(r(3) Is DBNull.Value, Nothing, r(3)), Parent))
+                      For Each Row In Rows.Where(Function(r) Object.Equals(If(r(3) Is DBNull.Value, Nothing, r(3)), Parent)).OrderBy(Function(r) If(FolderFirst AndAlso Parents.Contains(r(0).ToString()), 0, 1))
                           Dim Node As TreeNode = Nodes.Add(Row(1).ToString())
                           Node.Tag = Row(0).ToString()
                           Add(Node.Nodes, Row(0).ToString())
