@@ -299,4 +299,13 @@ Partial Public Class frmMain
         Return Nothing
     End Function
 
+    ''' <summary>"Filter entfernen" and "Filterzeile löschen" can be clicked while the list shown is filtered.</summary>
+    Private Sub RefreshFilterButtons()
+        Dim Filtered As Boolean = ModulGrid() IsNot Nothing AndAlso clsGridTools.IsFiltered(ModulGrid())
+        For Each Item As DevExpress.XtraBars.BarItem In RibbonControl.Items.Where(Function(i) {clsEnums.eMenuConstants.cmdVVK_ResetReportFliterData, clsEnums.eMenuConstants.cmdVVK_ResetFilter,
+                                                                                                clsEnums.eMenuConstants.cmdResetReportFliterData, clsEnums.eMenuConstants.cmdResetFilter}.Contains(CType(i.Id, clsEnums.eMenuConstants)))
+            Item.Enabled = Filtered
+        Next
+    End Sub
+
 End Class

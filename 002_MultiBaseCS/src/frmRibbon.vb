@@ -658,14 +658,19 @@ Partial Public Class frmMain
                     If ModulGrid() IsNot Nothing Then clsGridTools.ExportWithDialog(ModulGrid(), Tag = eMenuConstants.Stammdaten_XML, Me)
                 Case eMenuConstants.cmdVVK_ShowReportFilterRow, eMenuConstants.cmdShowReportFilterRow
                     If ModulGrid() IsNot Nothing Then clsGridTools.ToggleFilterRow(ModulGrid())
+                    RefreshFilterButtons()
                 Case eMenuConstants.cmdVVK_ResetReportFliterData, eMenuConstants.cmdResetReportFliterData
                     If ModulGrid() IsNot Nothing Then clsGridTools.ClearFilterRow(ModulGrid())
+                    RefreshFilterButtons()
                 Case eMenuConstants.cmdVVK_ResetFilter, eMenuConstants.cmdResetFilter
                     If ModulGrid() IsNot Nothing Then clsGridTools.RemoveFilter(ModulGrid())
+                    RefreshFilterButtons()
                 Case eMenuConstants.cmdVVK_ShowSQLFilterText, eMenuConstants.cmdShowSQLFilterText
                     If ModulGrid() IsNot Nothing Then clsGridTools.ToggleSQLFilter(ModulGrid())
+                    RefreshFilterButtons()
                 Case eMenuConstants.cmdVVK_OpenFilterAssistent, eMenuConstants.cmdOpenFilterAssistent
                     If ModulGrid() IsNot Nothing Then clsGridTools.FilterAssistant(ModulGrid(), Me)
+                    RefreshFilterButtons()
                 Case eMenuConstants.Orte_Geometrietyp_Keiner To eMenuConstants.Orte_Geometrietyp_Flaeche
                     ' Keine Auswahl, Punkt, Linie, Fläche: the geometry types 0, 1, 3 and 5 of tblGeometrie.
                     If _OrteUndGebiete IsNot Nothing Then

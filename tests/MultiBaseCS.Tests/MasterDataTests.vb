@@ -54,4 +54,83 @@ Public Class MasterDataTests
         ClickButton("cmdLöschen")
         Assert.That(Grid().Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow), [Is].EqualTo(0))
     End Sub
+
+    Private Sub Click(Id As Integer)
+        _Form.RibbonControl.Items.First(Function(i) i.Id = Id).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    Private Sub Sql(Statement As String)
+        Using con As New Npgsql.NpgsqlConnection(_Con)
+            con.Open()
+            Using cmd As New Npgsql.NpgsqlCommand(Statement, con)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>Clicks the nav bar's link of a master data list.</summary>
+    Private Sub ShowList(List As NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eMasterData)
+        Click(Menu.Menu_Stammdaten)
+        Dim link = DialogAnswers.AllControls(_Form).OfType(Of LinkLabel)().First(Function(l) l.Name = "NavBarItem_Stammdaten_" & CInt(List))
+        GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))})
+        Application.DoEvents()
+    End Sub
+
+    Private Function Shown() As IEnumerable(Of Object)
+        Return Grid().Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow AndAlso r.Visible).Select(Function(r) r.Cells("Name").Value)
+    End Function
+
+    <Test>
+    Public Sub ListCommands_HideAnEntryFromTheInput_FilterTheListAndTransferIt()
+        Sql("INSERT INTO tblBeobachter (GUID_Beobachter, Name) VALUES ('a', 'Anna Muster'), ('b', 'Bernd Beispiel')")
+        ShowList(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eMasterData.Beobachter)
+        Grid().CurrentCell = Grid().Rows(1).Cells("Name")
+        Click(Menu.Stammdaten_Ausblenden)
+        Click(Menu.Menu_Eingabe)
+        DirectCast(DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "cmdKategorie4"), Button).PerformClick()
+        Dim observers = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of ComboBox)().First(Function(c) c.Name = "cboBeobachter")
+        Assert.That(observers.Items.Cast(Of Object)().Select(Function(o) observers.GetItemText(o)), [Is].EqualTo({"Anna Muster"}), "the hidden observer is not offered")
+
+        Click(Menu.Menu_Stammdaten)
+        Click(Menu.cmdVVK_ShowReportFilterRow)
+        DialogAnswers.AllControls(_Form.PanelControlModule).First(Function(c) c.Name = "txtFilterzeile").Text = "bern"
+        Assert.That(Shown(), [Is].EqualTo({"Bernd Beispiel"}))
+        Click(Menu.cmdVVK_ResetFilter)
+        Assert.That(Shown(), [Is].EqualTo({"Anna Muster", "Bernd Beispiel"}))
+        Using answers As New DialogAnswers(DialogAnswers.Click("OK"))
+            Assert.That(NORNERIO.MultiBaseCS.UserControls.clsGridTools.SetCondition(Grid(), "Name LIKE"), [Is].False)
+            Assert.That(answers.Texts, Has.Count.EqualTo(1), "the message that the filter is not valid")
+        End Using
+        Assert.That(Shown(), [Is].EqualTo({"Anna Muster", "Bernd Beispiel"}))
+
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")
+        Using New DialogAnswers(DialogAnswers.SaveAs(file))
+            Click(Menu.Stammdaten_Weitergabe_Export)
+        End Using
+        Sql("DELETE FROM tblBeobachter WHERE GUID_Beobachter = 'a'")
+        ShowList(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eMasterData.Beobachter)
+        Using answers As New DialogAnswers(DialogAnswers.SaveAs(file), DialogAnswers.Click("OK"))
+            Click(Menu.Stammdaten_Weitergabe_Import)
+        End Using
+        Assert.That(Shown(), [Is].EqualTo({"Anna Muster", "Bernd Beispiel"}))
+    End Sub
+
+    <Test>
+    Public Sub SqlFunction_ListsTheObservationsMeetingIt_AndTheSpeciesTreeGroupsByGenus()
+        Sql("INSERT INTO tblArten (ID_Kategorie, Art_Wissenschaftlich) VALUES (4, 'Myotis myotis'), (4, 'Myotis daubentonii'); " &
+            "INSERT INTO tblDaten (GUID_Daten, ID_Art, Anzahl) VALUES ('d1', 1, 1), ('d2', 2, 9); " &
+            "INSERT INTO tblSQLFunktionen (Bezeichnung, SQLText) VALUES ('Große Kolonien', 'tblDaten.Anzahl > 5')")
+        ShowList(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eMasterData.SQLFunctions)
+        Grid().CurrentCell = Grid().Rows(0).Cells("Bezeichnung")
+        ClickButton("cmdBeobachtungensuchen")
+        Dim liste = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of NORNERIO.MultiBaseCS.UserControls.ctlListe)().Single()
+        Assert.That(liste.FilterItems.Select(Function(b) b.GUID_Daten), [Is].EqualTo({"d2"}))
+
+        ShowList(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eMasterData.Artenbaum)
+        Dim tree = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of TreeView)().First(Function(t) t.Name = "treeArten")
+        Assert.That(tree.Nodes(0).Text, [Is].EqualTo("Säugetiere"))
+        Assert.That(tree.Nodes(0).Nodes(0).Text, [Is].EqualTo("Myotis"))
+        Assert.That(tree.Nodes(0).Nodes(0).Nodes.Count, [Is].EqualTo(2))
+    End Sub
 End Class

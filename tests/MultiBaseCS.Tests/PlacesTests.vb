@@ -69,4 +69,27 @@ Public Class PlacesTests
         Click(Menu.Ort_Loeschen)
         Assert.That(Names(), [Is].EqualTo({"Stadtpark"}))
     End Sub
+
+    <Test>
+    Public Sub FolderFirst_GeometryFilter_AndThePlacesOwnDataBesideTheList()
+        Using con As New Npgsql.NpgsqlConnection(_Con)
+            con.Open()
+            Using cmd As New Npgsql.NpgsqlCommand("INSERT INTO tblGeometrie (GUID_Ort, Ortsbezeichnung, ID_Geometrietyp) VALUES ('a', 'Aue', 5)", con)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Click(Menu.Orte_AlsBaum)
+        Dim tree = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of TreeView)().Single()
+        Assert.That(tree.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text), [Is].EqualTo({"Aue", "Stadtpark"}))
+        Click(Menu.Orte_OrdnerZuerst)
+        Assert.That(tree.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text), [Is].EqualTo({"Stadtpark", "Aue"}), "the place holding another first")
+
+        Click(Menu.Orte_AlsListe)
+        Click(Menu.Orte_Geometrietyp_Flaeche)
+        Assert.That(Names(), [Is].EqualTo({"Aue"}))
+        Click(Menu.Orte_Zusatzfelder)
+        Click(Menu.Orte_Zusatzfelder_Erstes)
+        Dim Ortsdaten = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of DataGridView)().First(Function(g) g.Name = "gridOrtsdaten")
+        Assert.That(Ortsdaten.Rows(0).Cells("Bezeichnung").Value, [Is].EqualTo("Aue"))
+    End Sub
 End Class

@@ -106,6 +106,12 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             End Using
         End Sub
 
+        ''' <summary>Whether the filter row or the SQL filter is shown or a condition is set.</summary>
+        Public Shared Function IsFiltered(Grid As DataGridView) As Boolean
+            Return If(Box(Grid, "txtFilterzeile")?.Visible, False) OrElse If(Box(Grid, "txtSQLFilter")?.Visible, False) OrElse
+                (_Conditions.ContainsKey(Grid) AndAlso _Conditions(Grid) <> "")
+        End Function
+
         ''' <summary>Filter entfernen: the filter row, the SQL filter and the assistant's condition.</summary>
         Public Shared Sub RemoveFilter(Grid As DataGridView)
             _Conditions.Remove(Grid)
