@@ -677,6 +677,19 @@ Partial Public Class frmMain
                         _OrteUndGebiete.List_Filter_ID_Geometrietyp = {0, 1, 3, 5}(Tag - eMenuConstants.Orte_Geometrietyp_Keiner)
                         _OrteUndGebiete.RefreshList()
                     End If
+                Case eMenuConstants.Regionen_Details
+                    _Regionen?.ShowDetails(_Ribbon.GetButton(Tag).Down)
+                Case eMenuConstants.Regionen_Neu, eMenuConstants.Regionen_Bearbeiten
+                    _Regionen?.EditRegion(Tag = eMenuConstants.Regionen_Neu)
+                Case eMenuConstants.Regionen_Loeschen
+                    _Regionen?.DeleteRegion()
+                Case eMenuConstants.Regionen_Aktualisieren
+                    _Regionen?.RefreshData(False)
+                Case eMenuConstants.Regionen_Suchen
+                    If _Regionen IsNot Nothing Then
+                        Dim Text As String = InputBox("Bezeichnung der räumlichen Einheit oder ein Teil davon:", "Räumliche Einheit suchen").Trim()
+                        If Text <> "" AndAlso Not _Regionen.SearchRegion(Text) Then _App.ShowMsgBox_Info("Es wurde keine räumliche Einheit gefunden.")
+                    End If
                 Case eMenuConstants.Orte_Zusatzfelder
                     _OrteUndGebiete?.ShowZusatzfelder(_Ribbon.GetButton(Tag).Down)
                 Case eMenuConstants.Orte_Zusatzfelder_Erstes To eMenuConstants.Orte_Zusatzfelder_Letztes
@@ -1626,6 +1639,14 @@ Partial Public Class frmMain
                     _FileManager.RefreshData(False)
 
                 Case eModule.Regionen
+                    If _Regionen Is Nothing Then
+                        arrphValidatorInfo(0).Controls.Clear()
+                        _Regionen = New ctlRegionen With {.Application = _App, .Dock = DockStyle.Fill}
+                        arrphValidatorInfo(0).Controls.Add(_Regionen)
+                    Else
+                        _Regionen.Application = _App
+                    End If
+                    _Regionen.RefreshData(False)
 
                 Case eModule.Briefe
                     If _Briefe Is Nothing Then

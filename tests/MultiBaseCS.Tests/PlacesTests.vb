@@ -92,4 +92,20 @@ Public Class PlacesTests
         Dim Ortsdaten = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of DataGridView)().First(Function(g) g.Name = "gridOrtsdaten")
         Assert.That(Ortsdaten.Rows(0).Cells("Bezeichnung").Value, [Is].EqualTo("Aue"))
     End Sub
+
+    <Test>
+    Public Sub Regions_AreAdded_DetailedAndDeleted()
+        Click(Menu.Menu_Regionen)
+        Using New DialogAnswers(DialogAnswers.Fill("txtRegion", "Sachsen"))
+            Click(Menu.Regionen_Neu)
+        End Using
+        Dim Regions = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of NORNERIO.MultiBaseCS.UserControls.ctlRegionen)().Single()
+        Dim List = DialogAnswers.AllControls(Regions).OfType(Of DataGridView)().First(Function(g) g.Name = "gridListe")
+        Assert.That(List.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("Räumliche Einheit").Value), [Is].EqualTo({"Sachsen"}))
+        Click(Menu.Regionen_Details)
+        Assert.That(DialogAnswers.AllControls(Regions).OfType(Of DataGridView)().First(Function(g) g.Name = "gridRegionDetails").Rows(0).Cells("Räumliche Einheit").Value, [Is].EqualTo("Sachsen"))
+        List.Rows(0).Selected = True
+        Click(Menu.Regionen_Loeschen)
+        Assert.That(List.Rows.Count, [Is].EqualTo(0))
+    End Sub
 End Class

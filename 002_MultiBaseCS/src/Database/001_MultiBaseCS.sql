@@ -165,3 +165,12 @@ CREATE TABLE IF NOT EXISTS tblKorrekturElemente (
     Wert_Neu text,
     Information text
 );
+
+-- Spatial units (Räumliche Einheiten); a deleted one stays in the recycle bin (Flag_Deleted).
+CREATE TABLE IF NOT EXISTS tblRegionen (
+    GUID_Region varchar(38) PRIMARY KEY,
+    Region varchar(255) NOT NULL,
+    ID_Regiontyp integer NOT NULL DEFAULT 0,
+    Bemerkung text,
+    Flag_Deleted boolean NOT NULL DEFAULT false
+);

@@ -203,6 +203,12 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Orte_Spaltenkonfiguration = 4016
             Orte_Spaltenbreiten = 4017
             Orte_OrdnerZuerst = 4019
+            Regionen_Details = 4201
+            Regionen_Neu = 4202
+            Regionen_Bearbeiten = 4203
+            Regionen_Loeschen = 4204
+            Regionen_Suchen = 4205
+            Regionen_Aktualisieren = 4206
             Orte_Zusatzfelder = 4006
             Orte_Zusatzfelder_Erstes = 30902
             Orte_Zusatzfelder_Letztes = 30906

@@ -705,13 +705,94 @@ Namespace NORNERIO.MultiBaseCS.UserControls
     End Class
 
 
+    ''' <summary>The spatial units (tblRegionen: states, countries, districts, ...): new, edit, delete (to the recycle bin), search, and their details beside the list.</summary>
     Public Class ctlRegionen
-        Inherits ctlModul
-        Public Property List_NumFilteredRows As Integer
-        Public Property List_NumSelected As Integer
+        Inherits ctlListModul
+        Private ReadOnly _Details As New DataGridView With {.Dock = DockStyle.Right, .Width = 360, .ReadOnly = True, .AllowUserToAddRows = False, .Visible = False, .Name = "gridRegionDetails"}
         Public Sub New()
             MyBase.New("Räumliche Einheiten")
+            HideColumns(Grid, "guid_region")
+            Controls.Add(_Details)
+            Grid.BringToFront()
+            AddHandler Grid.SelectionChanged, Sub() RefreshDetails()
+            AddHandler Grid.CellDoubleClick, Sub(sender, e) If e.RowIndex >= 0 Then EditRegion(False)
         End Sub
+        Public ReadOnly Property List_NumFilteredRows As Integer
+            Get
+                Return NumRows
+            End Get
+        End Property
+        Public ReadOnly Property List_NumSelected As Integer
+            Get
+                Return NumSelected
+            End Get
+        End Property
+        Protected Overrides ReadOnly Property SelectSQL As String
+            Get
+                Return "SELECT * FROM (SELECT Region AS ""Räumliche Einheit"", ID_Regiontyp AS ""Typ"", Bemerkung AS ""Bemerkung"", GUID_Region FROM tblRegionen " &
+                       "WHERE Flag_Deleted = false ORDER BY Region) AS Regionen"
+            End Get
+        End Property
+        Private ReadOnly Property GUID_Region As String
+            Get
+                Return If(SelectedValues("guid_region").FirstOrDefault(), If(Grid.CurrentRow?.Cells("guid_region").Value?.ToString(), ""))
+            End Get
+        End Property
+
+        ''' <summary>Details zum Eintrag: the data of the unit shown beside the list.</summary>
+        Public Sub ShowDetails(Visible As Boolean)
+            _Details.Visible = Visible
+            RefreshDetails()
+        End Sub
+
+        Private Sub RefreshDetails()
+            If Not _Details.Visible OrElse Application Is Nothing Then Exit Sub
+            _Details.DataSource = Application.Database.GetDataTable("SELECT Region AS ""Räumliche Einheit"", ID_Regiontyp AS ""Typ"", Bemerkung AS ""Bemerkung"" FROM tblRegionen WHERE GUID_Region = @p0", GUID_Region)
+        End Sub
+
+        ''' <summary>A new unit (IsNew) or the selected one, in a dialog: name (required), type, remark.</summary>
+        Public Sub EditRegion(IsNew As Boolean)
+            If Not IsNew AndAlso GUID_Region = "" Then Exit Sub
+            Dim Row As DataRow = If(IsNew, Nothing, Application.Database.GetDataTable("SELECT Region, ID_Regiontyp, Bemerkung FROM tblRegionen WHERE GUID_Region = @p0", GUID_Region).Rows(0))
+            Using frm As New Form With {.Text = If(IsNew, "Neue räumliche Einheit", "Räumliche Einheit bearbeiten"), .Width = 380, .Height = 200, .StartPosition = FormStartPosition.CenterParent}
+                Dim Name As New TextBox With {.Dock = DockStyle.Top, .Name = "txtRegion", .Text = If(Row Is Nothing, "", Row(0).ToString())}
+                Dim Typ As New NumericUpDown With {.Dock = DockStyle.Top, .Name = "numRegiontyp", .Value = If(Row Is Nothing, 0, CDec(Standard.Components.NZ(Row(1), 0)))}
+                Dim Bemerkung As New TextBox With {.Dock = DockStyle.Top, .Name = "txtBemerkung", .Text = If(Row Is Nothing, "", Standard.Components.NZ(Row(2), "").ToString())}
+                Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
+                frm.Controls.AddRange({Bemerkung, Typ, Name, ok})
+                frm.AcceptButton = ok
+                AddHandler frm.FormClosing, Sub(sender, e)
+                                                If frm.DialogResult = DialogResult.OK AndAlso Name.Text.Trim() = "" Then
+                                                    Application.ShowMsgBox_Error("Bitte geben Sie eine Bezeichnung für die räumliche Einheit ein.")
+                                                    e.Cancel = True
+                                                End If
+                                            End Sub
+                If frm.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+                If IsNew Then
+                    Application.Database.Execute("INSERT INTO tblRegionen (GUID_Region, Region, ID_Regiontyp, Bemerkung) VALUES (@p0, @p1, @p2, @p3)", Guid.NewGuid().ToString(), Name.Text.Trim(), CInt(Typ.Value), Bemerkung.Text)
+                Else
+                    Application.Database.Execute("UPDATE tblRegionen SET Region = @p1, ID_Regiontyp = @p2, Bemerkung = @p3 WHERE GUID_Region = @p0", GUID_Region, Name.Text.Trim(), CInt(Typ.Value), Bemerkung.Text)
+                End If
+            End Using
+            RefreshData(False)
+        End Sub
+
+        ''' <summary>Moves the selected units to the recycle bin (Flag_Deleted).</summary>
+        Public Sub DeleteRegion()
+            Application.Database.Execute("UPDATE tblRegionen SET Flag_Deleted = true WHERE GUID_Region = ANY(@p0)", New Object() {SelectedValues("guid_region").ToArray()})
+            RefreshData(False)
+        End Sub
+
+        ''' <summary>Selects the first unit whose name holds the text; False where none does.</summary>
+        Public Function SearchRegion(Text As String) As Boolean
+            For Each Row As DataGridViewRow In Grid.Rows
+                If Row.Cells("Räumliche Einheit").Value.ToString().IndexOf(Text, StringComparison.CurrentCultureIgnoreCase) >= 0 Then
+                    Grid.CurrentCell = Row.Cells("Räumliche Einheit")
+                    Return True
+                End If
+            Next
+            Return False
+        End Function
     End Class
 
     ''' <summary>
