@@ -133,4 +133,18 @@ Public Class MasterDataTests
         Assert.That(tree.Nodes(0).Nodes(0).Text, [Is].EqualTo("Myotis"))
         Assert.That(tree.Nodes(0).Nodes(0).Nodes.Count, [Is].EqualTo(2))
     End Sub
+
+    <Test>
+    Public Sub ReferenceList_ValueStored_IsWrittenToTheHistory()
+        Click(Menu.Menu_Referenzlistenpflege)
+        Dim Editor = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of NORNERIO.MultiBaseCS.UserControls.ctlReferenzEditor)().Single()
+        Assert.That(Editor.DisplayType, [Is].EqualTo(NORNERIO.MultiBaseCS.UserControls.ctlReferenzEditor.eDisplayType.HistorieReferenzliste))
+        Editor.SetList(NORNERIO.MultiBaseCS.Tables.clsTables.eTables.tblUserRefList)
+        Dim Values = DialogAnswers.AllControls(Editor).OfType(Of DataGridView)().Single()
+        DirectCast(Values.DataSource, DataTable).Rows.Add(1, "https://handbuch.example")
+        DialogAnswers.AllControls(Editor).OfType(Of Button)().First(Function(b) b.Name = "cmdSpeichern").PerformClick()
+        Editor.DisplayType = NORNERIO.MultiBaseCS.UserControls.ctlReferenzEditor.eDisplayType.HistorieReferenzliste
+        Assert.That(Values.Rows(0).Cells("Aktion").Value, [Is].EqualTo("Neu"))
+        Assert.That(Values.Rows(0).Cells("Wert").Value, [Is].EqualTo("1; https://handbuch.example"))
+    End Sub
 End Class

@@ -174,3 +174,13 @@ CREATE TABLE IF NOT EXISTS tblRegionen (
     Bemerkung text,
     Flag_Deleted boolean NOT NULL DEFAULT false
 );
+
+-- The changes stored in the reference lists (Referenzlistenpflege).
+CREATE TABLE IF NOT EXISTS tblReferenzHistorie (
+    ID_Historie serial PRIMARY KEY,
+    Datum timestamp NOT NULL DEFAULT now(),
+    Tabelle varchar(100) NOT NULL,
+    Aktion varchar(20) NOT NULL,
+    Wert text,
+    Benutzer varchar(255)
+);

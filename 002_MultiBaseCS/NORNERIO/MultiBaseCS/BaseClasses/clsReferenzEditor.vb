@@ -1,14 +1,11 @@
 Imports NORNERIO.MultiBaseCS.Tables
 
 Namespace NORNERIO.MultiBaseCS.BaseClasses
-    ''' <summary>
-    ''' The reference lists the user may edit (the lists themselves come with the reference-list issue; until
-    ''' then the user may edit none).
-    ''' </summary>
+    ''' <summary>The reference lists the user may edit: the user's reference values and the species reference list.</summary>
     Public Class clsReferenzEditor
         Public Property Application As clsApplication
         Public ReadOnly Property DataBase_Tables As New clsTables
-        Public ReadOnly Property User_EditReferenceTables As New List(Of clsTables.eTables)
+        Public ReadOnly Property User_EditReferenceTables As New List(Of clsTables.eTables) From {clsTables.eTables.tblUserRefList, clsTables.eTables.tblArten}
         Public ReadOnly Property User_EditBiotopLists As New List(Of Integer)
         Public ReadOnly Property User_EditUserRefLists As New List(Of Integer)
 

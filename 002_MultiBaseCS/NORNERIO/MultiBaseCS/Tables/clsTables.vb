@@ -9,6 +9,7 @@ Namespace NORNERIO.MultiBaseCS.Tables
             <Description("Fehlerprotokoll")> tblFehlerprotokoll = 2
             <Description("Benutzerdefinierte Referenzlisten")> tblUserRefList = 3
             <Description("Beobachtungen")> BBeobachtungen = 4
+            <Description("Artenreferenzliste")> tblArten = 5
         End Enum
 
         Private ReadOnly _Tables As List(Of clsTable) = [Enum].GetValues(GetType(eTables)).Cast(Of eTables)().Select(Function(t) New clsTable(t)).ToList()

@@ -1,3 +1,4 @@
+Imports System.Data.Common
 Imports NORNERIO.MultiBaseCS.BaseClasses
 
 Namespace NORNERIO.MultiBaseCS.UserControls
@@ -113,46 +114,146 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
     End Class
 
+    ''' <summary>
+    ''' The reference lists the user may edit (clsReferenzEditor.User_EditReferenceTables): the values of the list chosen,
+    ''' in an editable grid stored with "Speichern" (Manipulate_Values); the species of a category (Referenz; Flora: the
+    ''' plants); or the history of the changes stored (HistorieReferenzliste).
+    ''' </summary>
     Public Class ctlReferenzEditor
         Inherits ctlModul
         Public Event RefreshButtonsMinimum()
         Public Enum eDisplayType
-            Manipulate_Values = 0
-            HistorieReferenzliste = 1
-            Referenz = 2
-            Flora = 3
+            <ComponentModel.Description("Werte bearbeiten")> Manipulate_Values = 0
+            <ComponentModel.Description("Historie der Referenzlisten")> HistorieReferenzliste = 1
+            <ComponentModel.Description("Artenreferenzliste")> Referenz = 2
+            <ComponentModel.Description("Flora")> Flora = 3
         End Enum
+        Private ReadOnly _Tools As New FlowLayoutPanel With {.Dock = DockStyle.Top, .Height = 34}
+        Private ReadOnly _Ansicht As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 200, .Name = "cboAnsicht"}
+        Private ReadOnly _Listen As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 240, .Name = "cboReferenzliste"}
+        Private ReadOnly _Grid As New DataGridView With {.Dock = DockStyle.Fill, .Name = "gridReferenz"}
+        Private _Adapter As DbDataAdapter
+        Private _Werte As DataTable
+        Private _DisplayType As eDisplayType
         Public Property MustCheckDataBaseStructure As Boolean
-        Public Property DisplayType As eDisplayType
         Public Property ReferenzEditor As clsReferenzEditor
         Public Property ID_UF As Integer
         Public Property ID_Biotop As Integer
         Public Property Table As Tables.clsTable
         Public Property ID_Bundesland As NORNERIO.Standard.BaseClasses.Enums.eBundeslaender
         Public Property Kategorie As clsEnums.eKategorie
+        Public Property EditMode As Integer
+        Public Property ID_ArtenDetailGruppe As Integer
+
         Public Sub New(Application As clsApplication)
             MyBase.New("Referenzlistenpflege")
             Me.Application = Application
             ReferenzEditor = New clsReferenzEditor(Application)
+            MustCheckDataBaseStructure = CLng(Application.Database.GetDataTable("SELECT COUNT(*) FROM information_schema.tables WHERE table_name = 'tblreferenzhistorie'").Rows(0)(0)) = 0
+            _Ansicht.Items.AddRange([Enum].GetValues(GetType(eDisplayType)).Cast(Of Object)().ToArray())
+            AddHandler _Ansicht.Format, Sub(sender, e) e.Value = clsEnums.GetEnumDescription(CType(e.ListItem, eDisplayType))
+            AddHandler _Ansicht.SelectionChangeCommitted, Sub() DisplayType = CType(_Ansicht.SelectedItem, eDisplayType)
+            AddHandler _Listen.SelectionChangeCommitted, Sub() SetList(CType(_Listen.SelectedItem, Tables.clsTable).Table)
+            _Listen.DisplayMember = "Caption"
+            _Tools.Controls.AddRange({_Ansicht, _Listen})
+            AddToolButton(_Tools, "Speichern", Sub() Store())
+            Controls.Add(_Grid)
+            Controls.Add(_Tools)
+            _Grid.BringToFront()
         End Sub
-        Public Property EditMode As Integer
-        Public Property ID_ArtenDetailGruppe As Integer
-        ''' <summary>Shows a reference list: its table, biotope and user reference list (0 = unchanged).</summary>
+
+        Public Property DisplayType As eDisplayType
+            Get
+                Return _DisplayType
+            End Get
+            Set(value As eDisplayType)
+                _DisplayType = value
+                _Ansicht.SelectedItem = value
+                _Listen.Enabled = value = eDisplayType.Manipulate_Values
+                RefreshGrid(True, False)
+                RaiseEvent RefreshButtonsMinimum()
+            End Set
+        End Property
+
+        ''' <summary>Shows a reference list: its table (0 = unchanged), user reference list and biotope list.</summary>
         Public Sub SetList(Optional Table As Object = Nothing, Optional ID_UF As Integer = 0, Optional ID_Biotop As Integer = 0)
             If ID_UF <> 0 Then Me.ID_UF = ID_UF
             If ID_Biotop <> 0 Then Me.ID_Biotop = ID_Biotop
+            If Table IsNot Nothing AndAlso CInt(Table) <> 0 Then Me.Table = ReferenzEditor.DataBase_Tables.Table(CType(CInt(Table), Tables.clsTables.eTables))
+            _Listen.SelectedItem = Me.Table
+            DisplayType = eDisplayType.Manipulate_Values
         End Sub
+
+        ''' <summary>The species of the category in the species reference list.</summary>
         Public Sub SearchArt(Kategorie As clsEnums.eKategorie)
             Me.Kategorie = Kategorie
+            DisplayType = If(Kategorie = clsEnums.eKategorie.Pflanzen, eDisplayType.Flora, eDisplayType.Referenz)
         End Sub
+
+        ''' <summary>Adds the history of the reference lists where a database of an earlier build lacks it.</summary>
         Public Sub CheckDataBaseStructure()
+            Application.Database.Execute("CREATE TABLE IF NOT EXISTS tblReferenzHistorie (ID_Historie serial PRIMARY KEY, Datum timestamp NOT NULL DEFAULT now(), " &
+                                         "Tabelle varchar(100) NOT NULL, Aktion varchar(20) NOT NULL, Wert text, Benutzer varchar(255))")
+            MustCheckDataBaseStructure = False
         End Sub
+
+        ''' <summary>The lists the user may edit.</summary>
         Public Sub Init()
+            _Listen.Items.Clear()
+            _Listen.Items.AddRange(ReferenzEditor.User_EditReferenceTables.Select(Function(t) CObj(ReferenzEditor.DataBase_Tables.Table(t))).ToArray())
+            If Table Is Nothing AndAlso _Listen.Items.Count > 0 Then Table = CType(_Listen.Items(0), Tables.clsTable)
+            _Listen.SelectedItem = Table
         End Sub
+
+        ''' <summary>The central reference lists, against which the lists would be synchronised, cannot be reached from here.</summary>
         Public Sub DoCheckForSync()
         End Sub
+
         Public Sub RefreshGrid(Reload As Boolean, KeepPosition As Boolean)
+            _Grid.DataSource = Nothing
+            _Werte = Nothing
+            _Grid.ReadOnly = DisplayType <> eDisplayType.Manipulate_Values
+            _Grid.AllowUserToAddRows = Not _Grid.ReadOnly
+            Select Case DisplayType
+                Case eDisplayType.HistorieReferenzliste
+                    If Not MustCheckDataBaseStructure Then _Grid.DataSource = Application.Database.GetDataTable("SELECT Datum AS ""Datum"", Tabelle AS ""Referenzliste"", " &
+                        "Aktion AS ""Aktion"", Wert AS ""Wert"", Benutzer AS ""Benutzer"" FROM tblReferenzHistorie ORDER BY Datum DESC, ID_Historie DESC")
+                Case eDisplayType.Referenz, eDisplayType.Flora
+                    _Grid.DataSource = Application.Database.GetDataTable("SELECT SystemCode AS ""Code"", Art_Wissenschaftlich AS ""Art"", Art_Deutsch AS ""Deutscher Name"" " &
+                        "FROM tblArten WHERE ID_Kategorie = @p0 ORDER BY Art_Wissenschaftlich", CInt(If(DisplayType = eDisplayType.Flora, clsEnums.eKategorie.Pflanzen, Kategorie)))
+                Case eDisplayType.Manipulate_Values
+                    If Table Is Nothing Then Exit Sub
+                    Dim Factory As DbProviderFactory = DbProviderFactories.GetFactory(Application.Database.OLEDBConnection)
+                    _Adapter = Factory.CreateDataAdapter()
+                    _Adapter.SelectCommand = Application.Database.CreateCommand("SELECT * FROM " & Table.TableName)
+                    Dim Builder As DbCommandBuilder = Factory.CreateCommandBuilder()
+                    Builder.DataAdapter = _Adapter
+                    _Werte = New DataTable
+                    _Adapter.Fill(_Werte)
+                    _Grid.DataSource = _Werte
+            End Select
         End Sub
+
+        ''' <summary>Stores the changed values of the list shown and writes each change to the history; False where the database refused them.</summary>
+        Public Function Store() As Boolean
+            If _Werte Is Nothing Then Return False
+            _Grid.EndEdit()
+            Dim Changes As List(Of String()) = _Werte.Rows.Cast(Of DataRow)().Where(Function(r) r.RowState <> DataRowState.Unchanged).
+                Select(Function(r) {If(r.RowState = DataRowState.Added, "Neu", If(r.RowState = DataRowState.Deleted, "Gelöscht", "Geändert")),
+                                    String.Join("; ", r.Table.Columns.Cast(Of DataColumn)().Select(Function(c) r(c, If(r.RowState = DataRowState.Deleted, DataRowVersion.Original, DataRowVersion.Current)).ToString()))}).ToList()
+            Try
+                _Adapter.Update(_Werte)
+            Catch ex As DbException
+                Application.ShowMsgBox_Error("Die Referenzliste kann nicht gespeichert werden: " & ex.Message)
+                Return False
+            End Try
+            If MustCheckDataBaseStructure Then CheckDataBaseStructure()
+            For Each Change As String() In Changes
+                Application.Database.Execute("INSERT INTO tblReferenzHistorie (Tabelle, Aktion, Wert, Benutzer) VALUES (@p0, @p1, @p2, @p3)", Table.Caption, Change(0), Change(1), Application.User.Login)
+            Next
+            RefreshGrid(True, True)
+            Return True
+        End Function
     End Class
 
 
