@@ -308,4 +308,20 @@ Partial Public Class frmMain
         Next
     End Sub
 
+    ''' <summary>
+    ''' Biberrevierkarte: the territory (the place and the places within it) with the observations made there, on the
+    ''' export map, which writes it to an image file.
+    ''' </summary>
+    Private Sub ShowBiberrevierkarte(GUID_Ort As String)
+        Dim Beobachtungen As List(Of clsBeobachtungData) = _App.Database.GetDataTable("SELECT GUID_Daten, ID_Daten FROM tblDaten WHERE Flag_Deleted = false AND GUID_Ort IN " &
+            "(SELECT GUID_Ort FROM tblGeometrie WHERE GUID_Ort = @p0 OR GUID_Parent = @p0)", GUID_Ort).Rows.Cast(Of DataRow)().
+            Select(Function(r) New clsBeobachtungData With {.GUID_Daten = r(0).ToString(), .ID_Daten = CInt(r(1))}).ToList()
+        If Not Select_Modul(ShortcutBar.eModule.Kartenexport) OrElse _ExportMap Is Nothing Then Exit Sub
+        _ExportMap.ClearData()
+        _ExportMap.Caption_Text = "Biberrevierkarte: " & _App.Database.GetDataTable("SELECT Ortsbezeichnung FROM tblGeometrie WHERE GUID_Ort = @p0", GUID_Ort).Rows(0)(0).ToString()
+        _ExportMap.Add_Orte(GUID_Ort, "Biberrevier")
+        _ExportMap.Add_Beobachtungen(Beobachtungen, 0)
+        _ExportMap.CreateMap(True)
+    End Sub
+
 End Class

@@ -699,6 +699,8 @@ Partial Public Class frmMain
                         Button.Down = Not Button.Down
                         _OrteUndGebiete.SetZusatzAnsicht(Button.Caption, Button.Down)
                     End If
+                Case eMenuConstants.Orte_Biberrevierkarte
+                    If _OrteUndGebiete IsNot Nothing AndAlso _OrteUndGebiete.GUID_SelectedOrt <> "" Then ShowBiberrevierkarte(_OrteUndGebiete.GUID_SelectedOrt)
                 Case eMenuConstants.Orte_OrdnerZuerst
                     If _OrteUndGebiete IsNot Nothing Then _OrteUndGebiete.FolderFirst = _Ribbon.GetButton(Tag).Down
                 Case eMenuConstants.Orte_AlsListe, eMenuConstants.Orte_AlsBaum

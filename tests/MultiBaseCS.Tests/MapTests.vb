@@ -143,4 +143,19 @@ Public Class MapTests
             End Using
         End Using
     End Sub
+
+    <Test>
+    Public Sub Biberrevierkarte_PutsTheTerritoryAndItsObservationsOnTheExportMap()
+        Using con As New Npgsql.NpgsqlConnection(_Con)
+            con.Open()
+            Using cmd As New Npgsql.NpgsqlCommand("UPDATE tblDaten SET GUID_Ort = 'p'", con)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Click(Menu.Menu_OrteUndGebiete)
+        Click(Menu.Orte_Biberrevierkarte)
+        Dim map = View(Of ctlExportMap)()
+        Assert.That(map.Title, [Is].EqualTo("Biberrevierkarte: Auwald"))
+        Assert.That(map.Items.Select(Function(i) i.Key), [Is].EquivalentTo({"p", "a"}), "the territory and the observation with coordinates")
+    End Sub
 End Class

@@ -80,4 +80,20 @@ Public Class ModuleEventTests
         Dim Map = OpenModule(Menu.Menu_WebTileKarte)
         Assert.That(Map, [Is].TypeOf(Of GMapMap)())
     End Sub
+
+    <Test>
+    Public Sub ImportFileSearch_OpensTheFileManagerWithTheImportsFiles()
+        Using conn As New Npgsql.NpgsqlConnection(TestDatabase.Server & ";Database=mbcs_event_test;Pooling=false")
+            conn.Open()
+            Using cmd As New Npgsql.NpgsqlCommand("INSERT INTO tblFiles (GUID_File, FileName, Inhalt, GUID_Import) VALUES ('f1', 'Liste.csv', '\x41', '0c9a1e2b-0000-4000-8000-000000000001'), ('f2', 'Foto.jpg', '\x42', NULL)", conn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Dim importe = OpenModule(Menu.Menu_Importe)
+        Raise(importe, "SearchFiles", New List(Of String) From {"0c9a1e2b-0000-4000-8000-000000000001"})
+        Dim files = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of FileManager)().Single()
+        Assert.That(files.Parent.Visible, [Is].True)
+        Assert.That(files.NumFilteredRows, [Is].EqualTo(1))
+        Assert.That(files.WhereClauseCaption, [Is].EqualTo("Filter nach Import"))
+    End Sub
 End Class

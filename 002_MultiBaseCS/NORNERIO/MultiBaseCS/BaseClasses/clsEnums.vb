@@ -203,6 +203,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Orte_Spaltenkonfiguration = 4016
             Orte_Spaltenbreiten = 4017
             Orte_OrdnerZuerst = 4019
+            Orte_Biberrevierkarte = 4018
             Regionen_Details = 4201
             Regionen_Neu = 4202
             Regionen_Bearbeiten = 4203

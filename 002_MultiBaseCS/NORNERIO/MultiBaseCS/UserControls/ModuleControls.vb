@@ -278,7 +278,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             End Get
         End Property
         Public Sub ClearData()
-            For Each Key As String In _Layers.Keys.ToList()
+            For Each Key As String In _Layers.Keys.Concat(_Orte.Keys).ToList()
                 Clear_Layer(Key)
             Next
         End Sub
@@ -439,6 +439,13 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _LayersChanged = True
         End Sub
 
+        ''' <summary>The place and the places within it, as the layer Caption.</summary>
+        Public Overridable Sub Add_Orte(ItemsKey As String, Caption As String)
+            _Orte(Caption) = Application.Database.GetDataTable("SELECT GUID_Ort FROM tblGeometrie WHERE GUID_Ort = @p0 OR GUID_Parent = @p0", ItemsKey).
+                Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToList()
+            _LayersChanged = True
+        End Sub
+
         Protected Overridable Sub OnPointClicked(GUID_Daten As String)
         End Sub
         Protected Overridable Sub OnOrtClicked(GUID_Ort As String)
@@ -560,10 +567,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub ZoomToGeometries()
             View.ZoomToItems()
         End Sub
-        ''' <summary>The place and the places within it, as the layer Caption.</summary>
-        Public Sub Add_Orte(ItemsKey As String, Caption As String)
-            _Orte(Caption) = Application.Database.GetDataTable("SELECT GUID_Ort FROM tblGeometrie WHERE GUID_Ort = @p0 OR GUID_Parent = @p0", ItemsKey).
-                Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToList()
+        Public Overrides Sub Add_Orte(ItemsKey As String, Caption As String)
+            MyBase.Add_Orte(ItemsKey, Caption)
             RaiseEvent RefreshButtons()
         End Sub
         Public Sub Add_GeographicItems(IDs As Object)
