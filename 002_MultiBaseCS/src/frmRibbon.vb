@@ -630,6 +630,17 @@ Partial Public Class frmMain
                     _Stammdaten?.DeleteSelected()
                 Case eMenuConstants.Stammdaten_Anzeigen, eMenuConstants.Stammdaten_Ausblenden
                     _Stammdaten?.SetVisibleSelected(Tag = eMenuConstants.Stammdaten_Anzeigen)
+                Case eMenuConstants.Ringe_Anlegen
+                    Call New clsRingbestand(_App).ShowCreateDialog(Me)
+                Case eMenuConstants.Ringausgabe_Oeffnen
+                    Call New clsRingbestand(_App).ShowIssueDialog(Me)
+                Case eMenuConstants.Ringliste_Anzeigen
+                    Call New clsRingbestand(_App).PrintRingList(Me)
+                Case eMenuConstants.Ringbestand_Oeffnen
+                    Call New clsRingbestand(_App).ShowStock(Me)
+                Case eMenuConstants.Ringbestand_Zentrale
+                    ' The stock of the ringing centre is kept on its website.
+                    Browser_Navigate(NavBarControlEx.GetBrowserLink(eMenuConstants.OpenBeringungszentraleHiddensee))
                 Case eMenuConstants.Stammdaten_Literaturzitate
                     _Stammdaten?.ShowLiteraturzitate()
                 Case eMenuConstants.Stammdaten_Artensteckbrief
@@ -1601,9 +1612,25 @@ Partial Public Class frmMain
 
                 Case eModule.BatBase
                     ShowWaitBar("BatBase wird geladen... Bitte warten...")
+                    If _BatBase Is Nothing Then
+                        arrphValidatorInfo(0).Controls.Clear()
+                        _BatBase = New ctlBatBase With {.Application = _App, .Dock = DockStyle.Fill}
+                        arrphValidatorInfo(0).Controls.Add(_BatBase)
+                    Else
+                        _BatBase.Application = _App
+                    End If
+                    _BatBase.RefreshForm(True)
 
                 Case eModule.BirdBase
                     ShowWaitBar("BirdBase wird geladen... Bitte warten...")
+                    If _BirdBase Is Nothing Then
+                        arrphValidatorInfo(0).Controls.Clear()
+                        _BirdBase = New ctlBirdBase With {.Application = _App, .Dock = DockStyle.Fill}
+                        arrphValidatorInfo(0).Controls.Add(_BirdBase)
+                    Else
+                        _BirdBase.Application = _App
+                    End If
+                    _BirdBase.RefreshForm(True)
 
                 Case eModule.OrteGebiete
                     ShowWaitBar("Orte und Gebiete werden geladen... Bitte warten...")

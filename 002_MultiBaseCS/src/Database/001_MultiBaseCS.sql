@@ -124,6 +124,7 @@ CREATE TABLE IF NOT EXISTS tblDaten (
     GUID_Group varchar(38),               -- the group the observation belongs to
     ID_AddIn integer NOT NULL DEFAULT 0,  -- clsEnums.eAddInType of an add-in record
     Ringnummer varchar(50),
+    Fundart smallint,                     -- of a ringing record (BatBase, BirdBase): 1 ringing, 2 recovery, 3 position of the movement data
     GUID_Import varchar(38),
     GUID_Herkunft varchar(38),            -- the origin (master data) of the observation
     Flag_Deleted boolean NOT NULL DEFAULT false,
@@ -183,4 +184,22 @@ CREATE TABLE IF NOT EXISTS tblReferenzHistorie (
     Aktion varchar(20) NOT NULL,
     Wert text,
     Benutzer varchar(255)
+);
+
+-- The ring stock: the rings made (Ringe anlegen) and to whom they were issued (Ringausgabe).
+CREATE TABLE IF NOT EXISTS tblRinge (
+    Ringnummer varchar(50) PRIMARY KEY,
+    Serie varchar(50),
+    GUID_Beobachter varchar(38) REFERENCES tblBeobachter (GUID_Beobachter),
+    Datum_Ausgabe date
+);
+
+-- Letters (e.g. on a recovery to the finder or the ringer).
+CREATE TABLE IF NOT EXISTS tblBriefe (
+    GUID_Brief varchar(38) PRIMARY KEY,
+    Datum date NOT NULL DEFAULT current_date,
+    Empfaenger text,
+    Betreff varchar(255),
+    Brieftext text,
+    GUID_Daten varchar(38) REFERENCES tblDaten (GUID_Daten)
 );

@@ -180,6 +180,11 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Stammdaten_Literaturzitate = 3113
             Stammdaten_Weitergabe_Export = 3125
             Stammdaten_Weitergabe_Import = 3126
+            Ringe_Anlegen = 3119
+            Ringausgabe_Oeffnen = 3120
+            Ringliste_Anzeigen = 3121
+            Ringbestand_Oeffnen = 3122
+            Ringbestand_Zentrale = 3123
             Artensuche_Saeugetiere = 3211
             Artensuche_Pilze = 3217
             cmdVVK_ShowReportFilterRow = 3114
@@ -425,6 +430,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Import_REST_Ornitho = 5
             Import_REST_Cloud = 6
             FFHBw = 7
+            Bewegungsdaten = 8
         End Enum
 
         Public Enum eExportTypes

@@ -655,47 +655,69 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Sub
     End Class
 
-    Public Class ctlBatBase
-        Inherits ctlModul
-        Public Property IsWriteProtected As Boolean
-        Public Sub New()
-            MyBase.New("BatBase")
-        End Sub
-        Public Property Ringnummer As String = ""
-        Public Sub RefreshForm(Reload As Boolean)
-        End Sub
-        Public Sub Beringung_Add()
-        End Sub
-        Public Sub Wiederfund_Add(Ringnummer As String, X As Double, Y As Double)
-        End Sub
-        Public Sub Navigate(Navigation As clsEnums.eNavigation)
-        End Sub
-    End Class
-
-    Public Class ctlBirdBase
-        Inherits ctlModul
-        Public Property NumRows As Integer
-        Public Property NumSelected As Integer
-        Public Sub New()
-            MyBase.New("BirdBase")
-        End Sub
-        Public Sub LoadBeobachtung(GUID_Daten As String, ID_Daten As Integer)
-        End Sub
-        Public Sub Beringung_Create(IsNewForm As Boolean)
-        End Sub
-        Public Sub Wiederfund_Create(IsNewForm As Boolean, X As Double, Y As Double)
-        End Sub
-        ''' <summary>Finds an entry by its text; the entries come with the BirdBase issue, so none is found yet.</summary>
-        Public Function SearchItem(Text As String) As Boolean
-            Return False
-        End Function
-    End Class
-
+    ''' <summary>The letters (tblBriefe): written, edited, deleted and printed (print preview).</summary>
     Public Class Briefe_List
         Inherits ctlListModul
         Public Property RegistryType As String = ""
         Public Sub New()
             MyBase.New("Briefe")
+            HideColumns(Grid, "guid_brief")
+            Dim Tools As New FlowLayoutPanel With {.Dock = DockStyle.Top, .Height = 34}
+            AddToolButton(Tools, "Neuer Brief", Sub() EditBrief(""))
+            AddToolButton(Tools, "Bearbeiten", Sub() EditBrief(If(SelectedValues("guid_brief").FirstOrDefault(), "")))
+            AddToolButton(Tools, "Löschen", Sub()
+                                                Application.Database.Execute("DELETE FROM tblBriefe WHERE GUID_Brief = ANY(@p0)", New Object() {SelectedValues("guid_brief").ToArray()})
+                                                RefreshData(False)
+                                            End Sub)
+            AddToolButton(Tools, "Drucken", Sub() PrintPreview())
+            Controls.Add(Tools)
+            AddHandler Grid.CellDoubleClick, Sub(sender, e) If e.RowIndex >= 0 Then EditBrief(SelectedValues("guid_brief").First())
+        End Sub
+        Protected Overrides ReadOnly Property SelectSQL As String
+            Get
+                Return "SELECT * FROM (SELECT Datum AS ""Datum"", Empfaenger AS ""Empfänger"", Betreff AS ""Betreff"", GUID_Brief FROM tblBriefe ORDER BY Datum DESC) AS Briefe"
+            End Get
+        End Property
+
+        ''' <summary>A new letter ("") or the one of that key, in a dialog: date, recipient, subject, text.</summary>
+        Public Sub EditBrief(GUID_Brief As String)
+            Dim Row As DataRow = If(GUID_Brief = "", Nothing, Application.Database.GetDataTable("SELECT Datum, Empfaenger, Betreff, Brieftext FROM tblBriefe WHERE GUID_Brief = @p0", GUID_Brief).Rows(0))
+            Using frm As New Form With {.Text = If(Row Is Nothing, "Neuer Brief", "Brief bearbeiten"), .Width = 520, .Height = 460, .StartPosition = FormStartPosition.CenterParent}
+                Dim Datum As New DateTimePicker With {.Dock = DockStyle.Top, .Format = DateTimePickerFormat.Short, .Name = "dtpDatum", .Value = If(Row Is Nothing, Today, CDate(Row(0)))}
+                Dim Empfaenger As New TextBox With {.Dock = DockStyle.Top, .Multiline = True, .Height = 70, .Name = "txtEmpfaenger", .Text = If(Row Is Nothing, "", Standard.Components.NZ(Row(1), "").ToString())}
+                Dim Betreff As New TextBox With {.Dock = DockStyle.Top, .Name = "txtBetreff", .Text = If(Row Is Nothing, "", Standard.Components.NZ(Row(2), "").ToString())}
+                Dim Brieftext As New TextBox With {.Dock = DockStyle.Fill, .Multiline = True, .ScrollBars = ScrollBars.Vertical, .Name = "txtBrieftext", .Text = If(Row Is Nothing, "", Standard.Components.NZ(Row(3), "").ToString())}
+                Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
+                frm.Controls.AddRange({Brieftext, Betreff, Empfaenger, Datum, ok})
+                If frm.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+                If GUID_Brief = "" Then
+                    Application.Database.Execute("INSERT INTO tblBriefe (GUID_Brief, Datum, Empfaenger, Betreff, Brieftext) VALUES (@p0, @p1, @p2, @p3, @p4)",
+                                                 Guid.NewGuid().ToString(), Datum.Value.Date, Empfaenger.Text, Betreff.Text, Brieftext.Text)
+                Else
+                    Application.Database.Execute("UPDATE tblBriefe SET Datum = @p1, Empfaenger = @p2, Betreff = @p3, Brieftext = @p4 WHERE GUID_Brief = @p0",
+                                                 GUID_Brief, Datum.Value.Date, Empfaenger.Text, Betreff.Text, Brieftext.Text)
+                End If
+            End Using
+            RefreshData(False)
+        End Sub
+
+        ''' <summary>The selected letters in the system's print preview, one a page.</summary>
+        Public Sub PrintPreview()
+            Dim Letters As DataTable = Application.Database.GetDataTable("SELECT Datum, Empfaenger, Betreff, Brieftext FROM tblBriefe WHERE GUID_Brief = ANY(@p0) ORDER BY Datum",
+                                                                         New Object() {SelectedValues("guid_brief").ToArray()})
+            If Letters.Rows.Count = 0 Then Exit Sub
+            Dim NextLetter As Integer
+            Using Document As New Drawing.Printing.PrintDocument, Preview As New PrintPreviewDialog With {.Document = Document, .Width = 800, .Height = 600}
+                AddHandler Document.PrintPage, Sub(sender, e)
+                                                   Dim Letter As DataRow = Letters.Rows(NextLetter)
+                                                   e.Graphics.DrawString(Letter(1).ToString() & vbNewLine & vbNewLine & CDate(Letter(0)).ToShortDateString() & vbNewLine & vbNewLine &
+                                                                         Letter(2).ToString() & vbNewLine & vbNewLine & Letter(3).ToString(), Font, Brushes.Black, e.MarginBounds)
+                                                   NextLetter += 1
+                                                   e.HasMorePages = NextLetter < Letters.Rows.Count
+                                               End Sub
+                AddHandler Document.BeginPrint, Sub() NextLetter = 0
+                Preview.ShowDialog(Me)
+            End Using
         End Sub
     End Class
 
@@ -732,17 +754,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Return Result
             End Get
         End Property
-    End Class
-
-    Public Class ctlImportBirdBase
-        Inherits ctlModul
-        Public Property NumRows As Integer
-        Public Property NumSelectedRows As Integer
-        Public Sub New()
-            MyBase.New("Import Bewegungsdaten")
-        End Sub
-        ''' <summary>True while an import runs.</summary>
-        Public Property IsDoWork As Boolean
     End Class
 
     Public Class ctlMonitoring
