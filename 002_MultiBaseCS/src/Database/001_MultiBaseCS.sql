@@ -203,3 +203,23 @@ CREATE TABLE IF NOT EXISTS tblBriefe (
     Brieftext text,
     GUID_Daten varchar(38) REFERENCES tblDaten (GUID_Daten)
 );
+
+-- FFH habitat types (Lebensraumtypen) and the assessments of the FFH sites (places of type 14) in the monitoring.
+CREATE TABLE IF NOT EXISTS tblFFHLRT (
+    ID_LRT serial PRIMARY KEY,
+    CodeFFH varchar(10) NOT NULL,
+    Bezeichnung varchar(255)
+);
+CREATE TABLE IF NOT EXISTS tblFFHBewertungen (
+    GUID_Bewertung varchar(38) PRIMARY KEY,
+    GUID_Ort varchar(38) NOT NULL REFERENCES tblGeometrie (GUID_Ort),
+    ID_LRT integer REFERENCES tblFFHLRT (ID_LRT),
+    ID_Art integer REFERENCES tblArten (ID_Art),
+    ID_KBSLRT integer,
+    Jahr integer NOT NULL,
+    Bewertung smallint,                   -- 1 A, 2 B, 3 C
+    Bewertung_Gutachterlich smallint,
+    Gutachterlich_Begruendung text,
+    Wert text,
+    GUID_Import varchar(38)
+);

@@ -68,12 +68,14 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         End Sub
     End Class
 
-    ''' <summary>An FFH habitat assessment of a place (tables and storing come with the FFH monitoring).</summary>
+    ''' <summary>An FFH assessment of a place (tblFFHBewertungen): of a habitat type or of a species, in a year.</summary>
     Public Class clsFFHLRTBewertung
         Public Property Application As clsApplication
         Public Property GUID_Bewertung As String
         Public Property ID_KBSLRT As Integer
         Public Property ID_LRT As Integer
+        ''' <summary>The species assessed, where the assessment is of a species (0: of the habitat type ID_LRT).</summary>
+        Public Property ID_Art As Integer
         Public Property GUID_Import As String = ""
         Public Property GUID_Ort As String = ""
         Public Property Jahr As Integer
@@ -102,10 +104,28 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             If Not Arten.Contains(ID_LRTArt) Then Arten.Add(ID_LRTArt)
         End Sub
 
+        ''' <summary>Stores the assessment, new or changed.</summary>
         Public Sub Store()
+            Application.Database.Execute("INSERT INTO tblFFHBewertungen (GUID_Bewertung, GUID_Ort, ID_LRT, ID_Art, ID_KBSLRT, Jahr, Bewertung, Bewertung_Gutachterlich, " &
+                "Gutachterlich_Begruendung, Wert, GUID_Import) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10) ON CONFLICT (GUID_Bewertung) DO UPDATE SET " &
+                "GUID_Ort = @p1, ID_LRT = @p2, ID_Art = @p3, ID_KBSLRT = @p4, Jahr = @p5, Bewertung = @p6, Bewertung_Gutachterlich = @p7, Gutachterlich_Begruendung = @p8, Wert = @p9",
+                GUID_Bewertung, GUID_Ort, If(ID_LRT = 0, Nothing, CObj(ID_LRT)), If(ID_Art = 0, Nothing, CObj(ID_Art)), If(ID_KBSLRT = 0, Nothing, CObj(ID_KBSLRT)), Jahr,
+                If(Bewertung = 0, Nothing, CObj(Bewertung)), If(Bewertung_Gutachterlich = 0, Nothing, CObj(Bewertung_Gutachterlich)), Gutachterlich_Begruendung, Wert_String,
+                If(GUID_Import = "", Nothing, GUID_Import))
         End Sub
 
+        ''' <summary>Reads the stored assessment again.</summary>
         Public Sub RealodData()
+            For Each Row As DataRow In Application.Database.GetDataTable("SELECT * FROM tblFFHBewertungen WHERE GUID_Bewertung = @p0", GUID_Bewertung).Rows
+                GUID_Ort = Row("GUID_Ort").ToString()
+                ID_LRT = CInt(Standard.Components.NZ(Row("ID_LRT"), 0))
+                ID_Art = CInt(Standard.Components.NZ(Row("ID_Art"), 0))
+                Jahr = CInt(Row("Jahr"))
+                Bewertung = CInt(Standard.Components.NZ(Row("Bewertung"), 0))
+                Bewertung_Gutachterlich = CInt(Standard.Components.NZ(Row("Bewertung_Gutachterlich"), 0))
+                Gutachterlich_Begruendung = Standard.Components.NZ(Row("Gutachterlich_Begruendung"), "").ToString()
+                Wert_String = Standard.Components.NZ(Row("Wert"), "").ToString()
+            Next
         End Sub
     End Class
 

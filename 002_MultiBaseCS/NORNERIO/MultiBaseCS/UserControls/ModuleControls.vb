@@ -79,41 +79,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         End Function
     End Class
 
-    Public Class ctlZusatzmodule
-        Inherits ctlModul
-        Public Event AddInTypeChanged()
-        Public Property IsWriteProtected As Boolean
-        Public Sub New()
-            MyBase.New("Erweiterungen")
-        End Sub
-        Public Property AddInType As clsEnums.eAddInType
-        Public Property GUID_Aufnahme As String = ""
-        Public Property GUID_Ort As String = ""
-        Public Sub RefreshEnabled()
-        End Sub
-        Public Sub Navigate(Navigation As clsEnums.eNavigation)
-        End Sub
-        Public Sub RefreshList(Reload As Boolean)
-        End Sub
-        Public Sub RefreshDesign()
-        End Sub
-    End Class
-
-    Public Class ctlFFHMonitoring
-        Inherits ctlModul
-        Public Event MonitoringTypeChanged()
-        Public Event BewertungenLoaded()
-        Public Event SetBundesland(Bundesland As NORNERIO.Standard.BaseClasses.Enums.eBundeslaender)
-        Public Property IsWriteProtected As Boolean
-        Public Sub New()
-            MyBase.New("FFH-Monitoring")
-        End Sub
-        Public Sub RefreshCombos()
-        End Sub
-        Public Sub RefreshControl(Reload As Boolean)
-        End Sub
-    End Class
-
     ''' <summary>
     ''' The reference lists the user may edit (clsReferenzEditor.User_EditReferenceTables): the values of the list chosen,
     ''' in an editable grid stored with "Speichern" (Manipulate_Values); the species of a category (Referenz; Flora: the
@@ -754,35 +719,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Return Result
             End Get
         End Property
-    End Class
-
-    Public Class ctlMonitoring
-        Inherits ctlModul
-        Public Property IsWriteProtected As Boolean
-        Public Property ID_AddIn As clsEnums.eAddInType
-        Public Sub New()
-            MyBase.New("Monitoring Wolf")
-        End Sub
-        Public Sub LoadData(GUID_Daten As String)
-        End Sub
-        Public Sub Navigate(Navigation As clsEnums.eNavigation, AddIn As clsEnums.eAddInType)
-        End Sub
-        Public Sub RefreshData(Reload As Boolean)
-        End Sub
-    End Class
-
-    Public Class ctlFischkataster
-        Inherits ctlModul
-        Public Property IsWriteProtected As Boolean
-        Public Sub New()
-            MyBase.New("Fischkataster")
-        End Sub
-        Public Sub LoadBeobachtung(GUID_Daten As String)
-        End Sub
-        Public Sub Navigate(Navigation As clsEnums.eNavigation)
-        End Sub
-        Public Sub RefreshData(Reload As Boolean)
-        End Sub
     End Class
 
     ''' <summary>The corrections of the observations (tblKorrekturElemente): values changed and notes, e.g. by an import; of one observation where GUID_Daten is set.</summary>
