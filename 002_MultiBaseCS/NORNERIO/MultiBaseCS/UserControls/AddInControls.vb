@@ -295,6 +295,15 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             AddToolButton(Tools, "Speichern", Sub() Store())
             HideColumns(_Gebiete, "guid_ort")
             AddHandler _Gebiete.SelectionChanged, Sub() LoadBewertungen()
+            ' The choice columns show the text of their value (habitat type, species, A/B/C).
+            AddHandler _Bewertungen.CellFormatting, Sub(sender, e)
+                                                        Dim Column As DataGridViewComboBoxColumn = TryCast(_Bewertungen.Columns(e.ColumnIndex), DataGridViewComboBoxColumn)
+                                                        If Column Is Nothing OrElse e.Value Is Nothing OrElse e.Value Is DBNull.Value Then Exit Sub
+                                                        Dim Match As DataRow = DirectCast(Column.DataSource, DataTable).Rows.Cast(Of DataRow)().FirstOrDefault(Function(r) r(Column.ValueMember).Equals(e.Value))
+                                                        If Match Is Nothing Then Exit Sub
+                                                        e.Value = Match(Column.DisplayMember).ToString()
+                                                        e.FormattingApplied = True
+                                                    End Sub
             Controls.Add(_Bewertungen)
             Controls.Add(_Gebiete)
             Controls.Add(Tools)
