@@ -468,7 +468,7 @@ Partial Public Class frmMain
 
     Catch ex As Exception
 
-      _App.AddErrorLog(ex.Message, cErrorSource, cErrorModul, "ExportData", 0, 0, "", False)
+      _App.AddErrorLog(ex.Message, cErrorSource, cErrorModul, "ExportData", "", "", 0, False)
 
       ShowErrorMessage(ex, "")
 

@@ -324,4 +324,11 @@ Partial Public Class frmMain
         _ExportMap.CreateMap(True)
     End Sub
 
+    ''' <summary>The import templates of the Importe module go to a file the user chooses.</summary>
+    Private Sub _Importe_SaveTemplate(Resource As clsEnums.eMenuConstants) Handles _Importe.SaveTemplate
+
+        SaveResource(Resource)
+
+    End Sub
+
 End Class

@@ -281,4 +281,63 @@ Public Class ObservationTests
         Assert.That(Sql("SELECT f.FileName FROM tblFiles f JOIN tblFilesMapping m ON m.GUID_File = f.GUID_File WHERE m.GUID_Parent = 'd'"), [Is].EqualTo("Foto.txt"))
         Assert.That(Sql("SELECT Wert FROM tblDatenDetails WHERE GUID_Daten = 'd' AND Feld = 'Fundumstände'"), [Is].EqualTo("Totfund"), "kept when the observation is stored")
     End Sub
+
+    <Test>
+    Public Sub BackgroundExport_IsQueued_AndTheQueueWritesTheWorkbook()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Anzahl, X, Y) VALUES ('d1', 4, 1, 3, 12.33, 51.34)")
+        Sql("INSERT INTO tblBenutzer (Login, Benutzergruppe) VALUES (current_user, 1)")
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Liste)
+        Dim FileName As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xlsx")
+        Using New DialogAnswers(Sub(f)
+                                    DirectCast(DialogAnswers.AllControls(f).First(Function(c) c.Name = "chkHintergrund"), CheckBox).Checked = True
+                                    DialogAnswers.Click("OK")(f)
+                                End Sub, DialogAnswers.SaveAs(FileName), DialogAnswers.Click("OK"))
+            Assert.That(_Form.ExportData(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eExportTypes.Excel), [Is].False, "queued, not written")
+        End Using
+        Assert.That(Sql("SELECT Status FROM tblWorkerItems"), [Is].EqualTo("Offen"))
+        Assert.That(NORNERIO.MultiBaseCS.BaseClasses.clsWorkerItem.RunPending(_Form.Application), [Is].EqualTo(1))
+        Assert.That(Sql("SELECT Status FROM tblWorkerItems"), [Is].EqualTo("Erledigt"))
+        Dim Written = MiniExcelLibs.MiniExcel.Query(Sql("SELECT FileName FROM tblWorkerItems").ToString().Replace("\", "/"), True).Cast(Of IDictionary(Of String, Object))().Single()
+        Assert.That(Written("Art"), [Is].EqualTo("Myotis myotis"))
+    End Sub
+
+    <Test>
+    Public Sub TemplateFilledIn_IsImportedAndFoundInTheList_ABadRowIsReported()
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Importe)
+        Dim Template As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xlsx")
+        Using New DialogAnswers(DialogAnswers.SaveAs(Template))
+            Control(Of Button)("cmdImportvorlageBeobachtungen").PerformClick()
+        End Using
+        Dim Columns As List(Of String) = MiniExcelLibs.MiniExcel.Query(Template).Cast(Of IDictionary(Of String, Object))().First().Values.Select(Function(v) v.ToString()).ToList()
+        Assert.That(Columns, Does.Contain("Art").And.Contain("Datum").And.Contain("X"))
+        Dim Filled As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xlsx")
+        Dim Rows As New DataTable
+        For Each Column As String In Columns
+            Rows.Columns.Add(Column)
+        Next
+        Dim Values As New Dictionary(Of String, String) From {{"Art", "Myotis myotis"}, {"Datum", "03.05.2024"}, {"Beobachter", "Anna Muster"}, {"Anzahl", "12"}}
+        Rows.Rows.Add(Columns.Select(Function(c) CObj(If(Values.ContainsKey(c), Values(c), ""))).ToArray())
+        Rows.Rows.Add(Columns.Select(Function(c) CObj(If(c = "Art", "Myotis unbekannt", ""))).ToArray())
+        MiniExcelLibs.MiniExcel.SaveAs(Filled, Rows)
+        Using answers As New DialogAnswers(DialogAnswers.SaveAs(Filled), DialogAnswers.Click("OK"), DialogAnswers.Click("OK"))
+            Control(Of Button)("cmdDateiimportieren").PerformClick()
+            Assert.That(answers.Texts, Has.Count.EqualTo(3), "the file, the row not taken, the result")
+        End Using
+        Dim ImportGrid = Control(Of DataGridView)("gridListe")
+        ImportGrid.Rows(0).Selected = True
+        ImportGrid.ContextMenuStrip.Items(0).PerformClick()
+        Application.DoEvents()
+        Dim Liste = Control(Of DataGridView)("gridBeobachtungen")
+        Assert.That(Liste.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("Anzahl").Value.ToString() & " " & r.Cells("Beobachter").Value.ToString()), [Is].EqualTo({"12 Anna Muster"}))
+    End Sub
+
+    <Test>
+    Public Sub PortalImport_FailsAndSaysThePortalCannotBeReached()
+        _Form = OpenMainWindow()
+        Dim Import As New NORNERIO.MultiBaseCS.Interfaces.clsImport(_Form.Application) With {.Type = NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eImportTypes.Import_REST_Ornitho}
+        Assert.That(Import.StartImport(), [Is].EqualTo(NORNERIO.MultiBaseCS.Interfaces.clsEnums.eImportResult.Failed))
+        Assert.That(Import.ImportErrors.Single(), Does.Contain("nicht erreichbar"))
+    End Sub
 End Class

@@ -223,3 +223,18 @@ CREATE TABLE IF NOT EXISTS tblFFHBewertungen (
     Wert text,
     GUID_Import varchar(38)
 );
+
+-- The background jobs (worker items) of large exports: type (clsEnums.eWorkerItemType), file, settings (JSON) and observations;
+-- the program runs the open ones and marks them done or failed.
+CREATE TABLE IF NOT EXISTS tblWorkerItems (
+    ID_WorkerItem serial PRIMARY KEY,
+    ID_WorkerTyp integer NOT NULL,
+    FileName text NOT NULL,
+    Properties text,
+    GUIDs_Daten text[],
+    IDs_Daten integer[],
+    Status varchar(20) NOT NULL DEFAULT 'Offen',
+    Meldung text,
+    DateCreated timestamp NOT NULL DEFAULT now(),
+    DateDone timestamp
+);

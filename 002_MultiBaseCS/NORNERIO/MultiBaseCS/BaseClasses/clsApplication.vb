@@ -102,8 +102,29 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             RaiseEvent ShowLicenseMessage(Message)
         End Sub
 
-        ''' <summary>This program has no timers of its own; the windows start theirs.</summary>
+        ''' <summary>The background timer: it runs the open jobs of the worker queue while the main window is open.</summary>
+        Private WithEvents _Timer_Background As Timer
+
+        ''' <summary>Starts the background timer, which looks for open jobs every 10 seconds.</summary>
         Public Sub InitTimers()
+            If _Timer_Background Is Nothing Then _Timer_Background = New Timer With {.Interval = 10000}
+            _Timer_Background.Start()
+        End Sub
+
+        Private Sub _Timer_Background_Tick(sender As Object, e As EventArgs) Handles _Timer_Background.Tick
+            If System.MainWindow Is Nothing OrElse System.MainWindow.IsDisposed Then
+                _Timer_Background.Stop()
+                Exit Sub
+            End If
+            If Database.OLEDBConnection Is Nothing OrElse Database.OLEDBConnection.State <> ConnectionState.Open OrElse IsBusy Then Exit Sub
+            _Timer_Background.Stop()
+            Try
+                clsWorkerItem.RunPending(Me)
+            Catch ex As Exception
+                AddErrorLog(ex.Message, "clsApplication", "RunPending", "", "", "", 0, True)
+            Finally
+                If Not System.MainWindow.IsDisposed Then _Timer_Background.Start()
+            End Try
         End Sub
 
         Public ReadOnly Property IsBusy As Boolean

@@ -166,9 +166,33 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             IDs(Table) = List
         End Sub
 
-        ''' <summary>The background worker comes with the export issues; until then no job can be stored.</summary>
+        ''' <summary>Puts the job into the queue (tblWorkerItems); the program runs it in the background (RunPending).</summary>
         Public Function Store() As Boolean
-            Throw New NotSupportedException("Hintergrundaufträge stehen in dieser Version nicht zur Verfügung.")
+            Return Application.Database.Execute("INSERT INTO tblWorkerItems (ID_WorkerTyp, FileName, Properties, GUIDs_Daten, IDs_Daten) VALUES (@p0, @p1, @p2, @p3, @p4)",
+                ID_WorkerTyp, FileName, Newtonsoft.Json.JsonConvert.SerializeObject(Properties), GUIDs.Values.SelectMany(Function(l) l).ToArray(), IDs.Values.SelectMany(Function(l) l).ToArray()) = 1
+        End Function
+
+        ''' <summary>
+        ''' Runs the open jobs of the queue: each writes its observations to its file in the format of its type (shape
+        ''' files cannot be written here) and is marked done or failed with the message. Returns how many ran.
+        ''' </summary>
+        Public Shared Function RunPending(Application As clsApplication) As Integer
+            Dim Jobs As DataTable = Application.Database.GetDataTable("SELECT ID_WorkerItem, ID_WorkerTyp, FileName, GUIDs_Daten, IDs_Daten FROM tblWorkerItems WHERE Status = 'Offen' ORDER BY ID_WorkerItem")
+            For Each Job As DataRow In Jobs.Rows
+                Dim Export As New Interfaces.clsExport With {.Application = Application, .FileName = Job("FileName").ToString()}
+                Select Case CType(CInt(Job("ID_WorkerTyp")), clsEnums.eWorkerItemType)
+                    Case clsEnums.eWorkerItemType.Export_Excel, clsEnums.eWorkerItemType.Export_Excel_Beobachtungen : Export.Type = clsEnums.eExportTypes.Excel
+                    Case clsEnums.eWorkerItemType.Export_shape, clsEnums.eWorkerItemType.Export_Shape_Beobachtungen : Export.Type = clsEnums.eExportTypes.Shape_Covenio
+                    Case Else : Export.Type = clsEnums.eExportTypes.XML
+                End Select
+                If Job("GUIDs_Daten") IsNot DBNull.Value Then Export.Observations.GUIDs.AddRange(CType(Job("GUIDs_Daten"), String()))
+                If Job("IDs_Daten") IsNot DBNull.Value Then Export.Observations_IDs.AddRange(CType(Job("IDs_Daten"), Integer()))
+                Dim Message As String = ""
+                Dim Done As Boolean = (Export.Observations.GUIDs.Count > 0 OrElse Export.Observations_IDs.Count > 0) AndAlso Export.StartExport(Message, False)
+                Application.Database.Execute("UPDATE tblWorkerItems SET Status = @p1, Meldung = @p2, DateDone = now() WHERE ID_WorkerItem = @p0",
+                                             Job("ID_WorkerItem"), If(Done, "Erledigt", "Fehler"), If(Done, Export.NumWorkDone & " Beobachtungen exportiert", Message))
+            Next
+            Return Jobs.Rows.Count
         End Function
     End Class
 End Namespace

@@ -694,14 +694,33 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Event SearchBeobachtungenWithKorrekturInformationen(GUIDs_Import As List(Of String))
         Public Event SearchFiles(GUIDs_Import As List(Of String))
         Public Event SearchFilesExtended(GUIDs_Import As List(Of String))
+        ''' <summary>The user asks for an import template (BB9510 BatBase, MB_Localizer observations, MB_LocImpOrt places) to be saved.</summary>
+        Public Event SaveTemplate(Resource As clsEnums.eMenuConstants)
         Public Sub New()
             MyBase.New("Importe")
+            Dim Tools As New FlowLayoutPanel With {.Dock = DockStyle.Top, .Height = 34}
+            AddToolButton(Tools, "Datei importieren", Sub() ImportFile())
+            AddToolButton(Tools, "Importvorlage Beobachtungen", Sub() RaiseEvent SaveTemplate(clsEnums.eMenuConstants.MB_Localizer))
+            AddToolButton(Tools, "Importvorlage Orte", Sub() RaiseEvent SaveTemplate(clsEnums.eMenuConstants.MB_LocImpOrt))
+            AddToolButton(Tools, "Importvorlage BatBase", Sub() RaiseEvent SaveTemplate(clsEnums.eMenuConstants.BB9510))
+            Controls.Add(Tools)
             Grid.ContextMenuStrip.Items.Add("Beobachtungen des Imports anzeigen", Nothing, Sub() RaiseEvent SearchBeobachtungen(SelectedValues("GUID_Import")))
             Grid.ContextMenuStrip.Items.Add("Beobachtungen der Ringnummern des Imports anzeigen", Nothing, Sub() RaiseEvent SearchBeobachtungenRingnummern(SelectedValues("GUID_Import")))
             Grid.ContextMenuStrip.Items.Add("Dateien des Imports anzeigen", Nothing, Sub() RaiseEvent SearchFiles(SelectedValues("GUID_Import")))
         End Sub
         Public Property List_Filter_Jahr As Integer
         Public Property List_Filter_ID_Importtyp As Integer
+
+        ''' <summary>Imports a file of the import templates or of the program's exports and lists the import; the rows not taken are reported.</summary>
+        Public Sub ImportFile()
+            Using Dialog As New OpenFileDialog With {.Filter = "Importdateien (*.xlsx;*.csv;*.xml)|*.xlsx;*.csv;*.xml"}
+                If Dialog.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+                Dim Import As New Interfaces.clsImport(Application) With {.Type = clsEnums.eImportTypes.Import_MBCS_MultiBaseCS, .FileName = Dialog.FileName,
+                                                                          .ShowImportErrors = True, .ShowImportResultMsgBox = True}
+                Import.StartImport()
+            End Using
+            RefreshData(False)
+        End Sub
 
         ''' <summary>The imports recorded in tblImporte, newest first; the names are quoted, as PostgreSQL gives them in lower case otherwise.</summary>
         Protected Overrides ReadOnly Property SelectSQL As String
