@@ -704,6 +704,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             AddToolButton(Tools, "Importvorlage Orte", Sub() RaiseEvent SaveTemplate(clsEnums.eMenuConstants.MB_LocImpOrt))
             AddToolButton(Tools, "Importvorlage BatBase", Sub() RaiseEvent SaveTemplate(clsEnums.eMenuConstants.BB9510))
             Controls.Add(Tools)
+            HideColumns(Grid, "GUID_Import")
             Grid.ContextMenuStrip.Items.Add("Beobachtungen des Imports anzeigen", Nothing, Sub() RaiseEvent SearchBeobachtungen(SelectedValues("GUID_Import")))
             Grid.ContextMenuStrip.Items.Add("Beobachtungen der Ringnummern des Imports anzeigen", Nothing, Sub() RaiseEvent SearchBeobachtungenRingnummern(SelectedValues("GUID_Import")))
             Grid.ContextMenuStrip.Items.Add("Dateien des Imports anzeigen", Nothing, Sub() RaiseEvent SearchFiles(SelectedValues("GUID_Import")))
