@@ -67,6 +67,7 @@ Public Class ObservationTests
         Assert.That(grid.Rows.Count, [Is].EqualTo(1))
         Assert.That(grid.Rows(0).Cells("Art").Value, [Is].EqualTo("Myotis myotis"))
         Assert.That(grid.Rows(0).Cells("Bemerkung").Value, [Is].EqualTo("am Teich"))
+        Assert.That(Sql("SELECT COUNT(*) FROM tblDaten WHERE X IS NULL AND Y IS NULL"), [Is].EqualTo(1), "an observation without a find spot has no coordinates")
     End Sub
 
     <Test>

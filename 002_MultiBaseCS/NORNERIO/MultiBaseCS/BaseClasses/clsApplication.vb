@@ -120,10 +120,10 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             _Timer_Background.Stop()
             Try
                 clsWorkerItem.RunPending(Me)
-            Catch ex As Exception
-                AddErrorLog(ex.Message, "clsApplication", "RunPending", "", "", "", 0, True)
-            Finally
                 If Not System.MainWindow.IsDisposed Then _Timer_Background.Start()
+            Catch ex As Exception
+                ' The queue is not run again until the next start (e.g. a database of an earlier build without tblWorkerItems).
+                AddErrorLog(ex.Message, "clsApplication", "RunPending", "", "", "", 0, True)
             End Try
         End Sub
 

@@ -398,7 +398,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             End If
             Dim Values As Object() = {GUID_Daten, CInt(_Kategorie.SelectedItem), _Art.SelectedValue, _Datum.Value.Date, _Beobachter.SelectedValue, _Ort.SelectedValue,
                                       CInt(_Anzahl.Value), _Bemerkung.Text, If(GUID_Group = "", Nothing, GUID_Group),
-                                      If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CDbl(_X.Value)), If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CDbl(_Y.Value))}
+                                      If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CObj(CDbl(_X.Value))), If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CObj(CDbl(_Y.Value)))}
             If Beobachtung_IsNew Then
                 Application.Database.Execute("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Datum, GUID_Beobachter, GUID_Ort, Anzahl, Bemerkung, GUID_Group, X, Y) " &
                                              "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10)", Values)

@@ -188,7 +188,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Return False
             End If
             Dim Values As Object() = {If(_GUID_Daten = "", Guid.NewGuid().ToString(), _GUID_Daten), CInt(Kategorie), _Art.SelectedValue, _Datum.Value.Date, _Ort.SelectedValue,
-                                      If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CDbl(_X.Value)), If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CDbl(_Y.Value)), _Bemerkung.Text, Ring, _Fundart, CInt(AddIn)}
+                                      If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CObj(CDbl(_X.Value))), If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CObj(CDbl(_Y.Value))), _Bemerkung.Text, Ring, _Fundart, CInt(AddIn)}
             If _GUID_Daten = "" Then
                 Application.Database.Execute("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Datum, GUID_Ort, X, Y, Bemerkung, Ringnummer, Fundart, ID_AddIn) " &
                                              "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10)", Values)
