@@ -707,7 +707,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             HideColumns(Grid, "GUID_Import")
             Grid.ContextMenuStrip.Items.Add("Beobachtungen des Imports anzeigen", Nothing, Sub() RaiseEvent SearchBeobachtungen(SelectedValues("GUID_Import")))
             Grid.ContextMenuStrip.Items.Add("Beobachtungen der Ringnummern des Imports anzeigen", Nothing, Sub() RaiseEvent SearchBeobachtungenRingnummern(SelectedValues("GUID_Import")))
+            Grid.ContextMenuStrip.Items.Add("Beobachtungen des Imports mit Korrekturen anzeigen", Nothing, Sub() RaiseEvent SearchBeobachtungenWithKorrekturElemente(SelectedValues("GUID_Import")))
+            Grid.ContextMenuStrip.Items.Add("Beobachtungen des Imports mit Korrekturinformationen anzeigen", Nothing, Sub() RaiseEvent SearchBeobachtungenWithKorrekturInformationen(SelectedValues("GUID_Import")))
             Grid.ContextMenuStrip.Items.Add("Dateien des Imports anzeigen", Nothing, Sub() RaiseEvent SearchFiles(SelectedValues("GUID_Import")))
+            Grid.ContextMenuStrip.Items.Add("Dateien des Imports, seiner Beobachtungen und Orte anzeigen", Nothing, Sub() RaiseEvent SearchFilesExtended(SelectedValues("GUID_Import")))
         End Sub
         Public Property List_Filter_Jahr As Integer
         Public Property List_Filter_ID_Importtyp As Integer
