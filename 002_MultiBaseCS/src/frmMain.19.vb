@@ -222,6 +222,7 @@ Partial Public Class frmMain
 
                 Case clsEnums.eMenuConstants.Datenbank_Verkleinern
                     _App.Database.Execute("VACUUM FULL")
+                    _App.OnDataMaintenanceDone()
                     _App.ShowMsgBox_Info("Die Datenbank wurde verkleinert.")
 
                 Case clsEnums.eMenuConstants.Datenbank_Neu

@@ -102,6 +102,19 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             RaiseEvent ShowLicenseMessage(Message)
         End Sub
 
+        ''' <summary>Tells the windows that an import starts (they leave the input modules), that it is done, and that the data maintenance is done.</summary>
+        Public Sub OnImportStarted()
+            RaiseEvent ImportStarted()
+        End Sub
+
+        Public Sub OnImportDone()
+            RaiseEvent ImportDone()
+        End Sub
+
+        Public Sub OnDataMaintenanceDone()
+            RaiseEvent DataMaintenanceDone()
+        End Sub
+
         ''' <summary>The background timer: it runs the open jobs of the worker queue while the main window is open.</summary>
         Private WithEvents _Timer_Background As Timer
 

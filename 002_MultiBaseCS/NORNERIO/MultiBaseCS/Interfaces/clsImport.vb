@@ -71,6 +71,7 @@ Namespace NORNERIO.MultiBaseCS.Interfaces
                 Return Failed("Die Datei " & FileName & " kann nicht gelesen werden: " & ex.Message)
             End Try
             RaiseEvent ShowWaitBar("Daten werden importiert... Bitte warten...")
+            Application.OnImportStarted()
             Try
                 ID_Importtyp = Type
                 DateImport = Now
@@ -89,6 +90,7 @@ Namespace NORNERIO.MultiBaseCS.Interfaces
                 Next
             Finally
                 RaiseEvent CloseWaitBar()
+                Application.OnImportDone()
             End Try
             If ShowImportErrors AndAlso ImportErrors.Count > 0 Then Application.ShowMsgBox_Error("Nicht importiert:" & vbNewLine & String.Join(vbNewLine, ImportErrors))
             If ShowImportResultMsgBox Then Application.ShowMsgBox_Info(NumWorkDone & " Datensätze wurden importiert.")

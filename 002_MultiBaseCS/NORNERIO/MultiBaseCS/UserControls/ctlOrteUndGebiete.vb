@@ -39,6 +39,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                                                    List_NumSelected = _Grid.SelectedRows.Count
                                                    If GUID_SelectedOrt <> "" Then RaiseEvent OrtSelected(GUID_SelectedOrt)
                                                    RefreshZusatz()
+                                                   RaiseEvent RefreshButtons()
                                                End Sub
             AddHandler _Grid.CellDoubleClick, Sub(sender, e) If e.RowIndex >= 0 Then EditOrt()
             HideColumns(_Grid, "GUID_Ort", "GUID_Parent")
