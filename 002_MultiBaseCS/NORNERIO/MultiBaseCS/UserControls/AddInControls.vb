@@ -82,9 +82,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         ''' <summary>The form can be edited unless write protection is on.</summary>
         Public Sub RefreshEnabled()
-            For Each c As Control In _Form.Controls
-                If Not TypeOf c Is Label Then c.Enabled = Not _IsWriteProtected
-            Next
+            EnableFields(_Form, Not _IsWriteProtected)
         End Sub
 
         Public Sub RefreshDesign()

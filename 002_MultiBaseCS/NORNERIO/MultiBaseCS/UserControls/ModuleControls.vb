@@ -31,6 +31,13 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                                                  End Sub
         End Sub
 
+        ''' <summary>Enables or disables the fields of a form (all its controls but the labels), e.g. for write protection.</summary>
+        Protected Shared Sub EnableFields(Form As Control, Enabled As Boolean)
+            For Each c As Control In Form.Controls
+                If Not TypeOf c Is Label Then c.Enabled = Enabled
+            Next
+        End Sub
+
         ''' <summary>Adds a button of the module's tool bar, named "cmd" and its text without spaces.</summary>
         Protected Shared Sub AddToolButton(Tools As Control, Text As String, Click As Action)
             Dim Button As New Button With {.Text = Text, .AutoSize = True, .Name = "cmd" & Text.Replace(" ", "")}
@@ -237,11 +244,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Controls.Add(Tools)
         End Sub
         Public Property Caption_Text As String = ""
-        Public ReadOnly Property Beobachtungen As List(Of clsBeobachtungData)
-            Get
-                Return If(_Layers.Values.FirstOrDefault(), New List(Of clsBeobachtungData))
-            End Get
-        End Property
         Public Sub ClearData()
             For Each Key As String In _Layers.Keys.Concat(_Orte.Keys).ToList()
                 Clear_Layer(Key)

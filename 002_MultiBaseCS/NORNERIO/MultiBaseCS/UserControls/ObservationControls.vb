@@ -288,9 +288,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             End Get
             Set(value As Boolean)
                 _IsWriteProtected = value
-                For Each c As Control In _Form.Controls
-                    If Not TypeOf c Is Label Then c.Enabled = Not value
-                Next
+                EnableFields(_Form, Not value)
                 RaiseEvent LockStatusChanged()
             End Set
         End Property
@@ -345,10 +343,11 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             For Each Field As TextBox In _Fields.Values
                 Field.Text = ""
             Next
-            _Extras = Application.Database.GetDataTable("SELECT Feld AS ""Feld"", Wert AS ""Wert"" FROM tblDatenDetails WHERE GUID_Daten = @p0 AND NOT Feld = ANY(@p1) ORDER BY Feld",
-                                                        _IDs(Position), cFields)
-            For Each Detail As DataRow In Application.Database.GetDataTable("SELECT Feld, Wert FROM tblDatenDetails WHERE GUID_Daten = @p0 AND Feld = ANY(@p1)", _IDs(Position), cFields).Rows
-                _Fields(Detail(0).ToString()).Text = Standard.Components.NZ(Detail(1), "").ToString()
+            ' The further fields go into the form; those it has no field for into the Zusatzfelder view.
+            Dim Details As DataTable = Application.Database.GetDataTable("SELECT Feld AS ""Feld"", Wert AS ""Wert"" FROM tblDatenDetails WHERE GUID_Daten = @p0 ORDER BY Feld", _IDs(Position))
+            _Extras = Details.Clone()
+            For Each Detail As DataRow In Details.Rows
+                If _Fields.ContainsKey(Detail(0).ToString()) Then _Fields(Detail(0).ToString()).Text = Standard.Components.NZ(Detail(1), "").ToString() Else _Extras.ImportRow(Detail)
             Next
             DescriptionText = "Beobachtung " & (Position + 1) & " von " & _IDs.Count & " (ID " & ID_Daten & ")" & If(CBool(Row("Flag_Lesezeichen")), " - Lesezeichen", "")
             RefreshZusatz()

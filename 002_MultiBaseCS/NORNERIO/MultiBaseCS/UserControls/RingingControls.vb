@@ -70,9 +70,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             End Get
             Set(value As Boolean)
                 _IsWriteProtected = value
-                For Each c As Control In _Form.Controls
-                    If Not TypeOf c Is Label Then c.Enabled = Not value
-                Next
+                EnableFields(_Form, Not value)
             End Set
         End Property
 
