@@ -63,6 +63,37 @@ Public Class AddInTests
         Assert.That(Sql("SELECT string_agg(ID_AddIn::text || ':' || Wert, ',' ORDER BY ID_Daten) FROM tblDaten JOIN tblDatenDetails USING (GUID_Daten)"), [Is].EqualTo("1:C1,1:C2,2:31"))
     End Sub
 
+    ''' <summary>Types the values into the cells of the grid's last row, the last one left in edit mode.</summary>
+    Private Shared Sub TypeIntoLastRow(Grid As DataGridView, ParamArray ColumnsAndValues As String())
+        For i As Integer = 0 To ColumnsAndValues.Length - 1 Step 2
+            Grid.CurrentCell = Grid.Rows(Grid.Rows.Count - 1).Cells(ColumnsAndValues(i))
+            Grid.BeginEdit(True)
+            Grid.EditingControl.Text = ColumnsAndValues(i + 1)
+            If i < ColumnsAndValues.Length - 2 Then Grid.EndEdit()
+        Next
+    End Sub
+
+    <Test>
+    Public Sub FieldsAndAssessmentsTypedIntoTheGrids_AreStored_AndANewRecordChoosesNoPlace()
+        Sql("INSERT INTO tblGeometrie (GUID_Ort, Ortsbezeichnung) VALUES ('a', 'Auwald')")
+        Dim Wolf = Open(Of ctlMonitoring)(Menu.Menu_KartenMonitoringWolf)
+        Wolf.RefreshData(True)
+        Control(Of ComboBox)(Wolf, "cboOrt").SelectedIndex = 0
+        Control(Of ComboBox)(Wolf, "cboArt").SelectedIndex = 0
+        TypeIntoLastRow(Control(Of DataGridView)(Wolf, "gridFelder"), "Feld", "Nachweiskategorie", "Wert", "C1")
+        Control(Of Button)(Wolf, "cmdSpeichern").PerformClick()
+        Assert.That(Sql("SELECT Feld || '=' || Wert FROM tblDatenDetails"), [Is].EqualTo("Nachweiskategorie=C1"))
+        Control(Of Button)(Wolf, "cmdNeu").PerformClick()
+        Assert.That(Control(Of ComboBox)(Wolf, "cboOrt").SelectedValue, [Is].Null)
+
+        Dim FFH = Open(Of ctlFFHMonitoring)(Menu.Menu_FFHMonitoring)
+        Dim Bewertungen = Control(Of DataGridView)(FFH, "gridBewertungen")
+        DirectCast(Bewertungen.DataSource, DataTable).Rows(0)("ID") = 1
+        TypeIntoLastRow(Bewertungen, "Jahr", "2024")
+        Control(Of Button)(FFH, "cmdSpeichern").PerformClick()
+        Assert.That(Sql("SELECT Jahr FROM tblFFHBewertungen"), [Is].EqualTo(2024))
+    End Sub
+
     <Test>
     Public Sub WriteProtection_StoresNothing()
         Dim Erweiterungen = Open(Of ctlZusatzmodule)(Menu.Menu_Erweiterungen)

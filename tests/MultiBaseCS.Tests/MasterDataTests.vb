@@ -117,6 +117,24 @@ Public Class MasterDataTests
     End Sub
 
     <Test>
+    Public Sub NewEntryTypedAndStoredInItsRow_AndARefusedDeleteLeavesTheListAsStored()
+        ShowList(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eMasterData.Beobachter)
+        ClickButton("cmdNeuerEintrag")
+        Grid().EditingControl.Text = "Anna Muster"
+        ClickButton("cmdSpeichern")
+        Assert.That(Shown(), [Is].EqualTo({"Anna Muster"}))
+
+        Sql("INSERT INTO tblDaten (GUID_Daten, GUID_Beobachter) SELECT 'd1', GUID_Beobachter FROM tblBeobachter")
+        Grid().Rows(0).Selected = True
+        Using answers As New DialogAnswers(DialogAnswers.Click("OK"), DialogAnswers.Click("OK"))
+            ClickButton("cmdLöschen")
+            ClickButton("cmdSpeichern")
+            Assert.That(answers.Texts, Has.Count.EqualTo(1), "only the refused delete says so")
+        End Using
+        Assert.That(Shown(), [Is].EqualTo({"Anna Muster"}))
+    End Sub
+
+    <Test>
     Public Sub SqlFunction_ListsTheObservationsMeetingIt_AndTheSpeciesTreeGroupsByGenus()
         Sql("INSERT INTO tblArten (ID_Kategorie, Art_Wissenschaftlich) VALUES (4, 'Myotis myotis'), (4, 'Myotis daubentonii'); " &
             "INSERT INTO tblDaten (GUID_Daten, ID_Art, Anzahl) VALUES ('d1', 1, 1), ('d2', 2, 9); " &

@@ -89,6 +89,23 @@ Public Class ObservationTests
     End Sub
 
     <Test>
+    Public Sub NewObservationOfTheCategoryShown_StoresNoSpeciesNorDateItWasNotGiven()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Bemerkung) VALUES ('d1', 4, 1, 'ohne Datum')")
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Eingabe)
+        Click(Menu.Navigation_Letzte)
+        Click(Menu.Eingabe_Speichern)
+        Assert.That(Sql("SELECT COALESCE(Datum::text, '-') || '/' || COALESCE(Anzahl::text, '-') FROM tblDaten"), [Is].EqualTo("-/-"))
+        Using answers As New DialogAnswers(DialogAnswers.Click("OK"))
+            DirectCast(DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "cmdKategorie4"), Button).PerformClick()
+            Application.DoEvents()
+            Click(Menu.Eingabe_Speichern)
+            Assert.That(answers.Texts, Has.Count.EqualTo(1), "the species is required")
+        End Using
+        Assert.That(CLng(Sql("SELECT COUNT(*) FROM tblDaten")), [Is].EqualTo(1))
+    End Sub
+
+    <Test>
     Public Sub Delete_MovesTheObservationToTheRecycleBin()
         _Form = OpenMainWindow()
         Click(Menu.Menu_Eingabe)

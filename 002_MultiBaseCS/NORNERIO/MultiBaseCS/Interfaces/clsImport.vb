@@ -145,13 +145,13 @@ Namespace NORNERIO.MultiBaseCS.Interfaces
         Private Function ImportBeobachtung(Row As Dictionary(Of String, String), Ringing As Boolean) As String
             Dim Art As DataTable = Application.Database.GetDataTable("SELECT ID_Art, ID_Kategorie FROM tblArten WHERE lower(Art_Wissenschaftlich) = lower(@p0)", Value(Row, "art"))
             If Art.Rows.Count = 0 Then Return "Die Art '" & Value(Row, "art") & "' ist nicht bekannt."
-            Dim Datum As Date = Today
+            Dim Datum As Date
             If Value(Row, "datum") <> "" AndAlso Not Date.TryParse(Value(Row, "datum"), Globalization.CultureInfo.GetCultureInfo("de-DE"), Globalization.DateTimeStyles.None, Datum) Then Return "Das Datum '" & Value(Row, "datum") & "' ist ungültig."
             Dim Anzahl, X, Y As Double
             If Not ToNumber(Value(Row, "anzahl"), Anzahl) OrElse Not ToNumber(Value(Row, "x"), X) OrElse Not ToNumber(Value(Row, "y"), Y) Then Return "Anzahl oder Koordinaten sind keine Zahlen."
             If Ringing AndAlso Value(Row, "ringnummer") = "" Then Return "Die Ringnummer fehlt."
             Application.Database.Execute("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Datum, GUID_Beobachter, GUID_Ort, Anzahl, Bemerkung, X, Y, GUID_Import, Ringnummer, Fundart, ID_AddIn) " &
-                "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11, @p12, @p13)", Guid.NewGuid().ToString(), Art.Rows(0)("ID_Kategorie"), Art.Rows(0)("ID_Art"), Datum,
+                "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11, @p12, @p13)", Guid.NewGuid().ToString(), Art.Rows(0)("ID_Kategorie"), Art.Rows(0)("ID_Art"), If(Value(Row, "datum") = "", Nothing, CObj(Datum)),
                 KeyOf("tblBeobachter", "GUID_Beobachter", "Name", Value(Row, "beobachter")), KeyOf("tblGeometrie", "GUID_Ort", "Ortsbezeichnung", Value(Row, "ort")),
                 If(Value(Row, "anzahl") = "", Nothing, CObj(CInt(Anzahl))), Value(Row, "bemerkung"), If(X = 0 AndAlso Y = 0, Nothing, CObj(X)), If(X = 0 AndAlso Y = 0, Nothing, CObj(Y)), GUID_Import,
                 If(Ringing, Value(Row, "ringnummer"), Nothing), If(Ringing, CObj(If(Value(Row, "fundart").ToLower().StartsWith("wiederfund"), 2, 1)), Nothing),

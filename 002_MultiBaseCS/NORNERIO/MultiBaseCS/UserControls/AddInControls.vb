@@ -8,7 +8,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
     ''' </summary>
     Public MustInherit Class ctlAddInModul
         Inherits ctlModul
-        Private ReadOnly _Typen As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 260, .Name = "cboAddInTyp"}
+        Private ReadOnly _Typen As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 260, .Name = "cboAddInTyp", .FormattingEnabled = True}
         Private ReadOnly _Grid As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .Name = "gridAddIn",
                                                          .SelectionMode = DataGridViewSelectionMode.FullRowSelect}
         Private ReadOnly _Form As New TableLayoutPanel With {.Dock = DockStyle.Right, .Width = 440, .ColumnCount = 2, .Padding = New Padding(8)}
@@ -47,7 +47,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _Grid.BringToFront()
             HideColumns(_Grid, "guid_daten")
             AddHandler _Grid.SelectionChanged, Sub() If _Grid.CurrentRow IsNot Nothing Then LoadData(_Grid.CurrentRow.Cells("guid_daten").Value.ToString())
+            KeepEmptyRow(_Felder, "Feld")
             _AddInType = AddInTypes.First()
+            _Typen.SelectedItem = _AddInType
         End Sub
 
         ''' <summary>The add-in types this module keeps; the first is shown at start.</summary>
@@ -128,10 +130,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             End If
             _GUID_Daten = GUID_Daten
             _Kopf.Text = clsEnums.GetEnumDescription(_AddInType) & " (ID " & Row("ID_Daten").ToString() & ")"
-            If Row("ID_Art") Is DBNull.Value Then _Art.SelectedIndex = -1 Else _Art.SelectedValue = Row("ID_Art")
-            _Datum.Value = CDate(Standard.Components.NZ(Row("Datum"), Today))
-            If Row("GUID_Ort") Is DBNull.Value Then _Ort.SelectedIndex = -1 Else _Ort.SelectedValue = Row("GUID_Ort")
-            _Anzahl.Value = CDec(Standard.Components.NZ(Row("Anzahl"), 0))
+            SetValue(_Art, Row("ID_Art"))
+            SetValue(_Datum, Row("Datum"))
+            SetValue(_Ort, Row("GUID_Ort"))
+            SetValue(_Anzahl, Row("Anzahl"))
             _Bemerkung.Text = Standard.Components.NZ(Row("Bemerkung"), "").ToString()
             _Werte = Application.Database.GetDataTable("SELECT Feld AS ""Feld"", Wert AS ""Wert"" FROM tblDatenDetails WHERE GUID_Daten = @p0 ORDER BY Feld", GUID_Daten)
             _Felder.DataSource = _Werte
@@ -145,10 +147,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub NewRecord()
             _GUID_Daten = ""
             _Kopf.Text = "Neu: " & clsEnums.GetEnumDescription(_AddInType)
-            _Art.SelectedIndex = -1
-            _Datum.Value = Today
-            If GUID_Ort = "" Then _Ort.SelectedIndex = -1 Else _Ort.SelectedValue = GUID_Ort
-            _Anzahl.Value = 1
+            SetValue(_Art, DBNull.Value)
+            SetValue(_Datum, Today)
+            SetValue(_Ort, If(GUID_Ort = "", DBNull.Value, CObj(GUID_Ort)))
+            SetValue(_Anzahl, 1)
             _Bemerkung.Text = ""
             _Werte = New DataTable
             _Werte.Columns.Add("Feld")
@@ -166,8 +168,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Application.ShowMsgBox_Error("Bitte wählen Sie eine Art aus.")
                 Return False
             End If
-            _Felder.EndEdit()
-            Dim Values As Object() = {If(_GUID_Daten = "", Guid.NewGuid().ToString(), _GUID_Daten), _Art.SelectedValue, _Datum.Value.Date, _Ort.SelectedValue, CInt(_Anzahl.Value),
+            EndGridEdit(_Felder)
+            Dim Values As Object() = {If(_GUID_Daten = "", Guid.NewGuid().ToString(), _GUID_Daten), _Art.SelectedValue, GetValue(_Datum), _Ort.SelectedValue, GetValue(_Anzahl),
                                       _Bemerkung.Text, CInt(_AddInType), If(GUID_Aufnahme = "", Nothing, GUID_Aufnahme)}
             If _GUID_Daten = "" Then
                 Application.Database.Execute("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Datum, GUID_Ort, Anzahl, Bemerkung, ID_AddIn, GUID_Group) " &
@@ -269,7 +271,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Event SetBundesland(Bundesland As NORNERIO.Standard.BaseClasses.Enums.eBundeslaender)
         ''' <summary>The place type of the FFH sites.</summary>
         Public Const cOrtstypFFHGebiet As Integer = 14
-        Private ReadOnly _Bundesland As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 200, .Name = "cboBundesland"}
+        Private ReadOnly _Bundesland As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 200, .Name = "cboBundesland", .FormattingEnabled = True}
         Private ReadOnly _Typ As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 180, .Name = "cboMonitoringtyp"}
         Private ReadOnly _Gebiete As New DataGridView With {.Dock = DockStyle.Left, .Width = 300, .ReadOnly = True, .AllowUserToAddRows = False, .Name = "gridFFHGebiete",
                                                             .SelectionMode = DataGridViewSelectionMode.FullRowSelect}
@@ -302,6 +304,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                                                         e.Value = Match(Column.DisplayMember).ToString()
                                                         e.FormattingApplied = True
                                                     End Sub
+            KeepEmptyRow(_Bewertungen, "ID")
             Controls.Add(_Bewertungen)
             Controls.Add(_Gebiete)
             Controls.Add(Tools)
@@ -360,14 +363,14 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 "Bewertung_Gutachterlich::integer AS ""Gutachterlich"", Gutachterlich_Begruendung AS ""Begruendung"", Wert AS ""Wert"" FROM tblFFHBewertungen " &
                 "WHERE GUID_Ort = @p0 AND " & If(IsArten, "ID_Art", "ID_LRT") & " IS NOT NULL ORDER BY Jahr DESC", GUID_Ort)
             _Bewertungen.DataSource = _Werte
-            _Bewertungen.AllowUserToAddRows = GUID_Ort <> "" AndAlso Not IsWriteProtected
+            _Bewertungen.ReadOnly = GUID_Ort = "" OrElse IsWriteProtected
             RaiseEvent BewertungenLoaded()
         End Sub
 
         ''' <summary>Stores the new and changed assessments of the site and removes the deleted ones; nothing under write protection.</summary>
         Public Function Store() As Boolean
             If IsWriteProtected OrElse GUID_Ort = "" Then Return False
-            _Bewertungen.EndEdit()
+            EndGridEdit(_Bewertungen)
             For Each Row As DataRow In _Werte.Rows.Cast(Of DataRow)().ToList()
                 Select Case Row.RowState
                     Case DataRowState.Deleted

@@ -38,6 +38,54 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Next
         End Sub
 
+        ''' <summary>Ends the edit of the grid's cell and row, so that the values typed are in its table (the grid's own new row stays out).</summary>
+        Protected Shared Sub EndGridEdit(Grid As DataGridView)
+            Grid.EndEdit()
+            If Grid.DataSource IsNot Nothing AndAlso Grid.CurrentRow IsNot Nothing AndAlso Not Grid.CurrentRow.IsNewRow Then Grid.BindingContext(Grid.DataSource).EndCurrentEdit()
+        End Sub
+
+        ''' <summary>
+        ''' Keeps an empty row at the end of the grid's table, into which a new entry is typed (the grid's own new row fails
+        ''' under Mono); a row counts as empty while its column Key is.
+        ''' </summary>
+        Protected Shared Sub KeepEmptyRow(Grid As DataGridView, Key As String)
+            Grid.AllowUserToAddRows = False
+            Dim Offer As Action = Sub()
+                                      Dim Table As DataTable = TryCast(Grid.DataSource, DataTable)
+                                      If Table IsNot Nothing AndAlso Table.Rows.Cast(Of DataRow)().All(Function(r) r.RowState = DataRowState.Deleted OrElse Standard.Components.NZ(r(Key), "").ToString().Trim() <> "") Then Table.Rows.Add()
+                                  End Sub
+            AddHandler Grid.DataSourceChanged, Sub() Offer()
+            AddHandler Grid.CellEndEdit, Sub() Grid.BeginInvoke(Offer)
+        End Sub
+
+        ''' <summary>Shows a value of the database in a field; an empty one (DBNull) leaves the field empty.</summary>
+        Protected Shared Sub SetValue(Field As Control, Value As Object)
+            If TypeOf Field Is DateTimePicker Then
+                Dim Datum As DateTimePicker = DirectCast(Field, DateTimePicker)
+                Datum.ShowCheckBox = True
+                Datum.Checked = Value IsNot DBNull.Value
+                If Datum.Checked Then Datum.Value = CDate(Value)
+            ElseIf TypeOf Field Is NumericUpDown Then
+                If Value IsNot DBNull.Value Then DirectCast(Field, NumericUpDown).Value = CDec(Value)
+                Field.Text = If(Value Is DBNull.Value, "", CDec(Value).ToString())
+            Else
+                Dim Combo As ComboBox = DirectCast(Field, ComboBox)
+                If Value Is DBNull.Value Then
+                    ' A bound list that showed an entry goes back to its first entry at the first -1 (Mono); the second empties it.
+                    Combo.SelectedIndex = -1
+                    Combo.SelectedIndex = -1
+                Else
+                    Combo.SelectedValue = Value
+                End If
+            End If
+        End Sub
+
+        ''' <summary>The value of a date or number field for the database; Nothing where it is empty.</summary>
+        Protected Shared Function GetValue(Field As Control) As Object
+            If TypeOf Field Is DateTimePicker Then Return If(DirectCast(Field, DateTimePicker).Checked, CObj(DirectCast(Field, DateTimePicker).Value.Date), Nothing)
+            Return If(Field.Text.Trim() = "", Nothing, CObj(CInt(DirectCast(Field, NumericUpDown).Value)))
+        End Function
+
         ''' <summary>Adds a button of the module's tool bar, named "cmd" and its text without spaces.</summary>
         Protected Shared Sub AddToolButton(Tools As Control, Text As String, Click As Action)
             Dim Button As New Button With {.Text = Text, .AutoSize = True, .Name = "cmd" & Text.Replace(" ", "")}
@@ -101,7 +149,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             <ComponentModel.Description("Flora")> Flora = 3
         End Enum
         Private ReadOnly _Tools As New FlowLayoutPanel With {.Dock = DockStyle.Top, .Height = 34}
-        Private ReadOnly _Ansicht As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 200, .Name = "cboAnsicht"}
+        Private ReadOnly _Ansicht As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 200, .Name = "cboAnsicht", .FormattingEnabled = True}
         Private ReadOnly _Listen As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 240, .Name = "cboReferenzliste"}
         Private ReadOnly _Grid As New DataGridView With {.Dock = DockStyle.Fill, .Name = "gridReferenz"}
         Private _Adapter As DbDataAdapter

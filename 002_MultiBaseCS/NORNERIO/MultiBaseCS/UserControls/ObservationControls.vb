@@ -334,11 +334,11 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             GUID_Group = Standard.Components.NZ(Row("GUID_Group"), "").ToString()
             _Kategorie.SelectedItem = CType(CInt(Standard.Components.NZ(Row("ID_Kategorie"), 1)), clsEnums.eKategorie)
             SelectValue(_Art, Row("ID_Art"))
-            _Datum.Value = CDate(Standard.Components.NZ(Row("Datum"), Today))
+            SetValue(_Datum, Row("Datum"))
             SelectValue(_Beobachter, Row("GUID_Beobachter"))
             SelectValue(_Ort, Row("GUID_Ort"))
             Set_Fundpunkt(CDbl(Standard.Components.NZ(Row("X"), 0)), CDbl(Standard.Components.NZ(Row("Y"), 0)), clsEnums.eToleranz.NoTolerance, 0)
-            _Anzahl.Value = CDec(Standard.Components.NZ(Row("Anzahl"), 0))
+            SetValue(_Anzahl, Row("Anzahl"))
             _Bemerkung.Text = Standard.Components.NZ(Row("Bemerkung"), "").ToString()
             For Each Field As TextBox In _Fields.Values
                 Field.Text = ""
@@ -357,7 +357,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Private Shared Sub SelectValue(Combo As ComboBox, Value As Object)
             Dim Rows As DataView = TryCast(Combo.DataSource, DataView)
             If Rows IsNot Nothing Then Rows.RowFilter = "Ausgeblendet = false" & If(Value Is DBNull.Value, "", " OR Wert = " & If(TypeOf Value Is String, "'" & Value.ToString().Replace("'", "''") & "'", Value.ToString()))
-            If Value Is DBNull.Value Then Combo.SelectedIndex = -1 Else Combo.SelectedValue = Value
+            SetValue(Combo, Value)
         End Sub
 
         ''' <summary>Starts a new observation of the category (1 to 7) in the group of the one shown when ID_Gruppe is set.</summary>
@@ -368,14 +368,14 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _ID_Daten = 0
             If ID_Gruppe = 0 Then GUID_Group = ""
             _Kategorie.SelectedItem = CType(If(ID_Kategorie > 0, ID_Kategorie, 1), clsEnums.eKategorie)
-            If Not _KeepFields.Contains("Art") Then _Art.SelectedIndex = -1
-            If Not _KeepFields.Contains("Datum") Then _Datum.Value = Today
-            If Not _KeepFields.Contains("Beobachter") Then _Beobachter.SelectedIndex = -1
+            If Not _KeepFields.Contains("Art") Then SetValue(_Art, DBNull.Value)
+            If Not _KeepFields.Contains("Datum") Then SetValue(_Datum, Today)
+            If Not _KeepFields.Contains("Beobachter") Then SetValue(_Beobachter, DBNull.Value)
             If Not _KeepFields.Contains("Ort") Then
-                _Ort.SelectedIndex = -1
+                SetValue(_Ort, DBNull.Value)
                 Set_Fundpunkt(0, 0, clsEnums.eToleranz.NoTolerance, 0)
             End If
-            If Not _KeepFields.Contains("Anzahl") Then _Anzahl.Value = 1
+            If Not _KeepFields.Contains("Anzahl") Then SetValue(_Anzahl, 1)
             If Not _KeepFields.Contains("Bemerkung") Then _Bemerkung.Text = ""
             For Each Field In _Fields
                 If Not _KeepFields.Contains(Field.Key) Then Field.Value.Text = ""
@@ -395,8 +395,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Application.ShowMsgBox_Error("Bitte wählen Sie eine Art aus; ohne Art kann die Beobachtung nicht gespeichert werden.")
                 Return False
             End If
-            Dim Values As Object() = {GUID_Daten, CInt(_Kategorie.SelectedItem), _Art.SelectedValue, _Datum.Value.Date, _Beobachter.SelectedValue, _Ort.SelectedValue,
-                                      CInt(_Anzahl.Value), _Bemerkung.Text, If(GUID_Group = "", Nothing, GUID_Group),
+            EndGridEdit(_Zusatzfelder)
+            Dim Values As Object() = {GUID_Daten, CInt(_Kategorie.SelectedItem), _Art.SelectedValue, GetValue(_Datum), _Beobachter.SelectedValue, _Ort.SelectedValue,
+                                      GetValue(_Anzahl), _Bemerkung.Text, If(GUID_Group = "", Nothing, GUID_Group),
                                       If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CObj(CDbl(_X.Value))), If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CObj(CDbl(_Y.Value)))}
             If Beobachtung_IsNew Then
                 Application.Database.Execute("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Datum, GUID_Beobachter, GUID_Ort, Anzahl, Bemerkung, GUID_Group, X, Y) " &

@@ -102,9 +102,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _Kopf.Text = {"Beringung", "Wiederfund", "Ortung"}(_Fundart - 1) & " (ID " & Row("ID_Daten").ToString() & ")"
             _Ring.Text = Standard.Components.NZ(Row("Ringnummer"), "").ToString()
             _Ring.ReadOnly = _Fundart <> 1
-            If Row("ID_Art") Is DBNull.Value Then _Art.SelectedIndex = -1 Else _Art.SelectedValue = Row("ID_Art")
-            _Datum.Value = CDate(Standard.Components.NZ(Row("Datum"), Today))
-            If Row("GUID_Ort") Is DBNull.Value Then _Ort.SelectedIndex = -1 Else _Ort.SelectedValue = Row("GUID_Ort")
+            SetValue(_Art, Row("ID_Art"))
+            SetValue(_Datum, Row("Datum"))
+            SetValue(_Ort, Row("GUID_Ort"))
             _X.Value = CDec(Standard.Components.NZ(Row("X"), 0))
             _Y.Value = CDec(Standard.Components.NZ(Row("Y"), 0))
             _Bemerkung.Text = Standard.Components.NZ(Row("Bemerkung"), "").ToString()
@@ -134,9 +134,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _Ring.Text = Ring
             _Ring.ReadOnly = Fundart <> 1
             If Not KeepValues Then
-                _Art.SelectedIndex = -1
-                _Datum.Value = Today
-                _Ort.SelectedIndex = -1
+                SetValue(_Art, DBNull.Value)
+                SetValue(_Datum, Today)
+                SetValue(_Ort, DBNull.Value)
                 _Bemerkung.Text = ""
             End If
             _X.Value = CDec(X)
@@ -167,7 +167,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub Wiederfund_Create(IsNewForm As Boolean, X As Double, Y As Double)
             Dim Ring As String = If(_Ringnummer <> "", _Ringnummer, _Ring.Text)
             If Wiederfund_Add(Ring, X, Y) AndAlso IsNewForm Then
-                _Datum.Value = Today
+                SetValue(_Datum, Today)
                 _Bemerkung.Text = ""
             End If
         End Sub
@@ -185,7 +185,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Application.ShowMsgBox_Error("Der Ring '" & Ring & "' ist bereits beringt worden.")
                 Return False
             End If
-            Dim Values As Object() = {If(_GUID_Daten = "", Guid.NewGuid().ToString(), _GUID_Daten), CInt(Kategorie), _Art.SelectedValue, _Datum.Value.Date, _Ort.SelectedValue,
+            Dim Values As Object() = {If(_GUID_Daten = "", Guid.NewGuid().ToString(), _GUID_Daten), CInt(Kategorie), _Art.SelectedValue, GetValue(_Datum), _Ort.SelectedValue,
                                       If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CObj(CDbl(_X.Value))), If(_X.Value = 0 AndAlso _Y.Value = 0, Nothing, CObj(CDbl(_Y.Value))), _Bemerkung.Text, Ring, _Fundart, CInt(AddIn)}
             If _GUID_Daten = "" Then
                 Application.Database.Execute("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Datum, GUID_Ort, X, Y, Bemerkung, Ringnummer, Fundart, ID_AddIn) " &

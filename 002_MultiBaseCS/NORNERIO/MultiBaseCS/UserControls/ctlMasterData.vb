@@ -4,7 +4,7 @@ Imports NORNERIO.MultiBaseCS.BaseClasses
 Namespace NORNERIO.MultiBaseCS.UserControls
     ''' <summary>
     ''' A master data list (nets, species, biotopes, SQL functions, observers, users) in an editable grid, or the species
-    ''' as a tree (Artenbaum): new rows are added at its end, "Speichern" stores the changes, "Löschen" removes the
+    ''' as a tree (Artenbaum): "Neuer Eintrag" adds a row at its end, "Speichern" stores the changes, "Löschen" removes the
     ''' selected entries, "Beobachtungen suchen" lists the observations of the selected entry (of a SQL function: those
     ''' that meet its condition).
     ''' </summary>
@@ -15,7 +15,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Event SearchFiles(GUIDs As List(Of String))
         Public Event SearchBeobachtungen(WhereClause As String)
 
-        Private ReadOnly _Grid As New DataGridView With {.Dock = DockStyle.Fill, .Name = "gridStammdaten", .SelectionMode = DataGridViewSelectionMode.FullRowSelect}
+        Private ReadOnly _Grid As New DataGridView With {.Dock = DockStyle.Fill, .Name = "gridStammdaten", .AllowUserToAddRows = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect}
         Private ReadOnly _Tree As New TreeView With {.Dock = DockStyle.Fill, .Name = "treeArten", .Visible = False}
         Private ReadOnly _Tools As New FlowLayoutPanel With {.Dock = DockStyle.Top, .Height = 34}
         Private _Adapter As DbDataAdapter
@@ -28,6 +28,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         Public Sub New()
             MyBase.New("Stammdaten")
+            AddToolButton(_Tools, "Neuer Eintrag", AddressOf NewItem)
             AddToolButton(_Tools, "Speichern", Sub() Store())
             AddToolButton(_Tools, "Löschen", AddressOf DeleteSelected)
             AddToolButton(_Tools, "Beobachtungen suchen", AddressOf SearchSelected)
@@ -90,8 +91,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             For Each Column As DataColumn In _Table.Columns
                 Column.ColumnName = System.Text.RegularExpressions.Regex.Match(Source(2), "\b" & Column.ColumnName & "\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase).Value
             Next
-            ' A new observer gets its key when the row is made.
+            ' A new observer gets its key when the row is made, and its flags are off.
             If Source(1).StartsWith("GUID_") Then AddHandler _Table.TableNewRow, Sub(sender, e) e.Row(Source(1)) = Guid.NewGuid().ToString()
+            If _Table.Columns.Contains("Flag_Ausgeblendet") Then _Table.Columns("Flag_Ausgeblendet").DefaultValue = False
             _Grid.DataSource = _Table
             NumFilteredRows = _Table.Rows.Count
         End Sub
@@ -112,12 +114,13 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             NumFilteredRows = Species.Rows.Count
         End Sub
 
-        ''' <summary>Neuer Eintrag: the cursor goes into the new row at the end of the list.</summary>
+        ''' <summary>Neuer Eintrag: a new row of the table at the end of the list, its first value in edit mode.</summary>
         Public Sub NewItem()
-            If _Table Is Nothing OrElse Not _Grid.AllowUserToAddRows Then Exit Sub
+            If _Table Is Nothing Then Exit Sub
             Dim Column As DataGridViewColumn = _Grid.Columns.Cast(Of DataGridViewColumn)().FirstOrDefault(Function(c) c.Visible AndAlso Not c.ReadOnly AndAlso c.Name <> Source(1))
             If Column Is Nothing Then Exit Sub
-            _Grid.CurrentCell = _Grid.Rows(_Grid.NewRowIndex).Cells(Column.Index)
+            _Table.Rows.Add(_Table.NewRow())
+            _Grid.CurrentCell = _Grid.Rows(_Grid.Rows.Count - 1).Cells(Column.Index)
             _Grid.BeginEdit(True)
         End Sub
 
@@ -139,8 +142,15 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public ReadOnly Property Selected_ID_Art As Integer
             Get
                 If _Tree.Visible Then Return CInt(If(_Tree.SelectedNode?.Tag, 0))
-                If Data.MasterData <> clsEnums.eMasterData.Artnamen OrElse _Grid.CurrentRow Is Nothing OrElse _Grid.CurrentRow.IsNewRow Then Return 0
-                Return CInt(_Grid.CurrentRow.Cells("ID_Art").Value)
+                If Data.MasterData <> clsEnums.eMasterData.Artnamen OrElse SelectedRow Is Nothing Then Return 0
+                Return CInt(Standard.Components.NZ(SelectedRow.Cells("ID_Art").Value, 0))
+            End Get
+        End Property
+
+        ''' <summary>The first selected row (chosen by its header or a cell), else the row of the current cell.</summary>
+        Private ReadOnly Property SelectedRow As DataGridViewRow
+            Get
+                Return If(_Grid.SelectedRows.Count > 0, _Grid.SelectedRows(0), _Grid.CurrentRow)
             End Get
         End Property
 
@@ -211,7 +221,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         ''' <summary>Stores the new, changed and deleted entries; False where the database refused them.</summary>
         Public Function Store() As Boolean
             If _Table Is Nothing Then Return False
-            _Grid.EndEdit()
+            EndGridEdit(_Grid)
             Try
                 _Adapter.Update(_Table)
             Catch ex As DbException
@@ -222,15 +232,27 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Return True
         End Function
 
-        ''' <summary>Removes the selected entries; an entry still used by observations is kept.</summary>
+        ''' <summary>Removes the selected entries; an entry still used by observations is kept, and the list shows the table as stored.</summary>
         Public Sub DeleteSelected()
+            If _Tree.Visible AndAlso Selected_ID_Art > 0 Then
+                Try
+                    Application.Database.Execute("DELETE FROM tblArten WHERE ID_Art = @p0", Selected_ID_Art)
+                Catch ex As DbException
+                    Application.ShowMsgBox_Error("Die Art kann nicht gelöscht werden: " & ex.Message)
+                End Try
+                FillArtenbaum()
+                Exit Sub
+            End If
             If _Table Is Nothing Then Exit Sub
             Dim Deleted As New List(Of Object)
             For Each Row As DataGridViewRow In _Grid.SelectedRows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).ToList()
                 Deleted.Add(Row.Cells(Source(1)).Value)
                 DirectCast(Row.DataBoundItem, DataRowView).Row.Delete()
             Next
-            If Not Store() Then Exit Sub
+            If Not Store() Then
+                RefreshGrid(True, True)
+                Exit Sub
+            End If
             For Each Key As Object In Deleted
                 RaiseEvent ItemDeleted(If(TypeOf Key Is String, CStr(Key), ""), If(TypeOf Key Is String, 0, CInt(Key)))
             Next
@@ -242,11 +264,11 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 RaiseEvent SearchBeobachtungen("tblDaten.ID_Art = " & Selected_ID_Art)
                 Exit Sub
             End If
-            If _Tree.Visible OrElse _Grid.CurrentRow Is Nothing OrElse _Grid.CurrentRow.IsNewRow Then Exit Sub
-            Dim Key As Object = _Grid.CurrentRow.Cells(Source(1)).Value
+            If _Tree.Visible OrElse SelectedRow Is Nothing Then Exit Sub
+            Dim Key As Object = SelectedRow.Cells(Source(1)).Value
             Select Case Data.MasterData
                 Case clsEnums.eMasterData.Beobachter : RaiseEvent SearchBeobachtungen("tblDaten.GUID_Beobachter = '" & CStr(Key).Replace("'", "''") & "'")
-                Case clsEnums.eMasterData.SQLFunctions : RaiseEvent SearchBeobachtungen(_Grid.CurrentRow.Cells("SQLText").Value.ToString())
+                Case clsEnums.eMasterData.SQLFunctions : RaiseEvent SearchBeobachtungen(SelectedRow.Cells("SQLText").Value.ToString())
             End Select
         End Sub
     End Class
