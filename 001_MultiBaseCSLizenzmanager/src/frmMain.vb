@@ -845,10 +845,8 @@ Public Class frmMain
         iFRM = New NORNERIO.Standard.Components.Forms.DevEx.frmProxy
         iFRM.Proxy = Me._LizDataBase.Proxy
 
-        Call iFRM.ShowDialog()
-
-        ' Applied after every close of the dialog, whatever button ended it.
-        Me._LizDataBase.SetProxyProperties(iFRM.Proxy())
+        ' Applied only when the dialog is ended with OK.
+        If iFRM.ShowDialog() = DialogResult.OK Then Me._LizDataBase.SetProxyProperties(iFRM.Proxy())
 
         iFRM.Dispose()
 

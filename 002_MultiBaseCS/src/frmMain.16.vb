@@ -266,7 +266,7 @@ Partial Public Class frmMain
         End If
 
         If KeyData = (Keys.L Or Keys.Control) Then 'L
-            Dim objItem As ToolStripItem = _ContextMenuModulauswahl.Items(CType(clsEnums.eMenuConstants.Log, Integer).ToString)
+            Dim objItem As ToolStripItem = _ContextMenuModulauswahl?.Items(CType(clsEnums.eMenuConstants.Log, Integer).ToString)
             If objItem IsNot Nothing Then
                 Menu_Clicked(objItem, Nothing)
             End If

@@ -46,14 +46,21 @@ Partial Public Class frmMain
     ''' </summary>
     Friend Function ChangeDataBasePath(ConnectionString As String, Optional NoMessage As Boolean = False) As Boolean
 
+        Dim Previous As Common.DbConnection = _App.Database.OLEDBConnection
         Try
             Dim Connection As Common.DbConnection = _App.NetObjects.Access.ConnectDataBase_ConnectionString(ConnectionString, False)
             If Not TypeOf Connection Is Npgsql.NpgsqlConnection Then Throw New NotSupportedException("Es können nur PostgreSQL-Datenbanken verwendet werden.")
-            CloseConnections()
             _App.Connect(Connection.ConnectionString)
+            Previous?.Close()
             RefreshStatusBar("")
             Return True
         Catch ex As Exception
+            ' A switch that fails leaves the previous database connected.
+            If Previous IsNot Nothing AndAlso _App.Database.OLEDBConnection IsNot Previous Then
+                CloseConnections()
+                _App.Connect(Previous.ConnectionString)
+                Previous.Close()
+            End If
             If Not NoMessage Then _App.ShowMsgBox_Error("Die Datenbank konnte nicht gewechselt werden." & vbNewLine & ex.Message)
             Return False
         End Try
@@ -155,10 +162,16 @@ Partial Public Class frmMain
 
     End Sub
 
-    ''' <summary>The window's keys go to KeyDownExt, which dispatches them by module.</summary>
+    ''' <summary>
+    ''' The window's keys go to KeyDownExt, which dispatches them by module. A key that KeyDownExt acts on in the module shown
+    ''' (Ctrl+M, Ctrl+G, Alt+S; Ctrl+B and Ctrl+W in BatBase and BirdBase) is handled; the others reach the ribbon's shortcuts.
+    ''' </summary>
     Private Sub frmMain_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
 
+        Dim Ringing As Boolean = _ShortcutBar.SelectedPage = ShortcutBar.eModule.BatBase OrElse _ShortcutBar.SelectedPage = ShortcutBar.eModule.VoeBa
         KeyDownExt(e.KeyCode, e.Control, e.KeyData)
+        e.Handled = {Keys.M Or Keys.Control, Keys.G Or Keys.Control, Keys.S Or Keys.Alt}.Contains(e.KeyData) OrElse
+            (Ringing AndAlso {Keys.B Or Keys.Control, Keys.W Or Keys.Control}.Contains(e.KeyData))
 
     End Sub
 

@@ -138,11 +138,11 @@ Partial Public Class frmMain
         _App.System.MainWindow = Me
         _App.System.HelpPathWeb = cHelpPathWeb
         _App.InitTimers()
-        _App.ReadLicense()
 
         _App.Version.Version_Major = My.Application.Info.Version.Major
         _App.Version.Version_Minor = My.Application.Info.Version.Minor
         _App.Version.Version_Build = My.Application.Info.Version.Build
+        _App.ReadLicense()
 
         Me.Ribbon = RibbonControl
 
@@ -730,9 +730,9 @@ Partial Public Class frmMain
                     ' Each entry names the field it shows or hides.
                     _Eingabe?.SetFieldVisible(_Ribbon.GetButton(Tag).Caption, _Ribbon.GetButton(Tag).Down)
                 Case eMenuConstants.Erhalten_Erstes To eMenuConstants.Erhalten_Alle
-                    ' Each entry names the field a new observation takes over; the last one stands for all of them.
+                    ' Each check entry names the field a new observation takes over; the last one, an action, keeps all of them.
                     If _Eingabe IsNot Nothing Then
-                        Dim Keep As Boolean = _Ribbon.GetButton(Tag).Down
+                        Dim Keep As Boolean = Tag = eMenuConstants.Erhalten_Alle OrElse _Ribbon.GetButton(Tag).Down
                         Select Case Tag
                             Case eMenuConstants.Erhalten_Alle
                                 For Each Field As String In {"Datum", "Beobachter", "Ort", "Art", "Anzahl", "Bemerkung"}.Concat(

@@ -95,6 +95,8 @@ Namespace DevExpress.XtraBars
         Public Property AccessibleName As String
         Public Property AccessibleDescription As String
         Public Property SuperTip As DevExpress.Utils.SuperToolTip
+        ''' <summary>The key that presses the item in the window of its ribbon.</summary>
+        Public Property ItemShortcut As BarShortcut
         Public ReadOnly Property ImageOptions As New BarItemImageOptions
         Public ReadOnly Property Links As New List(Of BarItemLink)
 
@@ -153,6 +155,12 @@ Namespace DevExpress.XtraBars
         End Sub
         Friend Sub PerformDoubleClick()
             RaiseEvent ItemDoubleClick(Me, New ItemClickEventArgs(Me, If(Links.Count > 0, Links(0), Nothing)))
+        End Sub
+    End Class
+    Public Class BarShortcut
+        Public ReadOnly Property Key As Keys
+        Public Sub New(Key As Keys)
+            Me.Key = Key
         End Sub
     End Class
     Public Class BarStaticItem

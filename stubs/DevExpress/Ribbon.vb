@@ -273,6 +273,21 @@ Namespace DevExpress.XtraBars.Ribbon
             MyBase.OnHandleCreated(e)
             ShowCaption()
             Rebuild()
+            If _Window Is Nothing AndAlso FindForm() IsNot Nothing Then
+                _Window = FindForm()
+                _Window.KeyPreview = True
+                AddHandler _Window.KeyDown, AddressOf Window_KeyDown
+            End If
+        End Sub
+        Private _Window As Form
+
+        ''' <summary>A key that the window's own handlers left unhandled presses the visible, enabled item whose shortcut it is.</summary>
+        Private Sub Window_KeyDown(sender As Object, e As KeyEventArgs)
+            If e.Handled Then Exit Sub
+            Dim item As BarItem = Items.Cast(Of BarItem)().FirstOrDefault(Function(i) i.ItemShortcut IsNot Nothing AndAlso i.ItemShortcut.Key = e.KeyData AndAlso i.IsVisible AndAlso i.Enabled)
+            If item Is Nothing Then Exit Sub
+            e.Handled = True
+            item.PerformClick()
         End Sub
 
         Private Sub ShowCaption()
@@ -302,6 +317,7 @@ Namespace DevExpress.XtraBars.Ribbon
                         Dim c As Control = LinkControls.Create(link, Manager)
                         c.Margin = Padding.Empty
                         Dim size As Size = c.GetPreferredSize(Size.Empty)
+                        If TypeOf link.Item Is BarEditItem Then size.Width = c.Width
                         If y + size.Height > 112 Then
                             x += colWidth + 4
                             y = 18

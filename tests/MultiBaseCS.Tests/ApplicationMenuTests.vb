@@ -45,6 +45,40 @@ Public Class ApplicationMenuTests
     End Sub
 
     <Test>
+    Public Sub SwitchToADatabaseWithoutTheUsersRow_CountsAsAnwender_AndAFailedSwitchKeepsTheConnection()
+        Dim Admin As String = TestDatabase.CreateMultiBaseCS("mbcs_appmenu_test")
+        Using c As New Npgsql.NpgsqlConnection(Admin)
+            c.Open()
+            Call New Npgsql.NpgsqlCommand("INSERT INTO tblBenutzer (Login, Benutzergruppe) VALUES (current_user, 1)", c).ExecuteNonQuery()
+        End Using
+        TestDatabase.WriteINI("[Datenbank]", "Default_ConnectionString=" & Admin)
+        Dim Other As New Npgsql.NpgsqlConnectionStringBuilder(TestDatabase.CreateMultiBaseCS("mbcs_appmenu_other"))
+        _Form = OpenMainWindow()
+        Assert.That(_Form.Application.User.UserGroup, [Is].EqualTo(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eUserGroup.Administrator))
+        Using New DialogAnswers(DialogAnswers.Fill("txtDataBase", Other.Database, "txtUser", Other.Username, "txtPassword", Other.Password))
+            Click(Menu.Datenbank_Wechseln)
+        End Using
+        Assert.That(_Form.Application.User.UserGroup, [Is].EqualTo(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eUserGroup.Anwender))
+
+        Using answers As New DialogAnswers(DialogAnswers.Fill("txtDataBase", "mbcs_appmenu_missing", "txtUser", Other.Username, "txtPassword", Other.Password), DialogAnswers.Click("OK"))
+            Click(Menu.Datenbank_Wechseln)
+            Assert.That(answers.Texts, Has.Count.EqualTo(2))
+        End Using
+        Assert.That(_Form.Application.Database.GetDataTable("SELECT current_database()").Rows(0)(0), [Is].EqualTo(Other.Database))
+    End Sub
+
+    <Test>
+    Public Sub Backup_WritesTheDatabaseToItsFile()
+        TestDatabase.WriteINI("[Datenbank]", "Default_ConnectionString=" & TestDatabase.CreateMultiBaseCS("mbcs_appmenu_test"))
+        _Form = OpenMainWindow()
+        Dim File As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".sql")
+        Using New DialogAnswers(DialogAnswers.SaveAs(File), DialogAnswers.Click("OK"))
+            Click(Menu.Datenbank_Sichern)
+        End Using
+        Assert.That(IO.File.ReadAllText(File), Does.Contain("CREATE TABLE public.tbldaten"))
+    End Sub
+
+    <Test>
     Public Sub UserAdministration_IsRefusedToAnAnwender()
         TestDatabase.WriteINI("[Datenbank]", "Default_ConnectionString=" & TestDatabase.CreateMultiBaseCS("mbcs_appmenu_test"))
         _Form = OpenMainWindow()

@@ -110,10 +110,15 @@ Public Class LizenzmanagerTests
                                               DialogAnswers.AllControls(f).OfType(Of CheckBox)().Single().Checked = True
                                               DialogAnswers.Fill("txtAddress", "http://proxy.local:3128/")(f)
                                           End Sub
-        Using frm As New MultiBaseCS_Lizenzmanager.frmMain, dlg As New DialogAnswers(setProxy)
+        Dim cancelOther As Action(Of Form) = Sub(f)
+                                                 DialogAnswers.AllControls(f).First(Function(c) c.Name = "txtAddress").Text = "http://other.local:8080/"
+                                                 DialogAnswers.Click("Abbrechen")(f)
+                                             End Sub
+        Using frm As New MultiBaseCS_Lizenzmanager.frmMain, dlg As New DialogAnswers(setProxy, cancelOther)
+            Button(frm, Menu.Proxysettings).PerformClick()
             Button(frm, Menu.Proxysettings).PerformClick()
         End Using
-        Assert.That(New clsDataBaseLicense("MultiBaseCS", 400).Proxy.Address.ToString(), [Is].EqualTo("http://proxy.local:3128/"))
+        Assert.That(New clsDataBaseLicense("MultiBaseCS", 400).Proxy.Address.ToString(), [Is].EqualTo("http://proxy.local:3128/"), "Abbrechen keeps the proxy")
         Call New clsDataBaseLicense("MultiBaseCS", 400).SetProxyProperties(Nothing)
     End Sub
 

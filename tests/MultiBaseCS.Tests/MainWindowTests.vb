@@ -69,6 +69,17 @@ Public Class MainWindowTests
     End Sub
 
     <Test>
+    Public Sub KeysReachTheWindowAfterANavBarSwitch_AndARibbonShortcutPressesItsEntry()
+        Dim Group As Button = DialogAnswers.AllControls(_Form).OfType(Of Button)().First(Function(c) c.Name = "NavBarGroup_" & CInt(ShortcutBar.eModule.Eingabe))
+        Group.Focus()
+        SelectInNavBar(ShortcutBar.eModule.Eingabe)
+        Assert.That(DialogAnswers.AllControls(_Form).Any(Function(c) c.Focused), "the focus stays in the window")
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(_Form, {New KeyEventArgs(Keys.L Or Keys.Control)})
+        Application.DoEvents()
+        Assert.That(ShownModule(), [Is].EqualTo("Liste"))
+    End Sub
+
+    <Test>
     Public Sub BundeslandMenu_SetsTheStateTheStatusBarShows()
         SelectInNavBar(ShortcutBar.eModule.Eingabe)
         Using New DialogAnswers(DialogAnswers.Click("OK"))

@@ -58,20 +58,20 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             End Get
         End Property
 
-        ''' <summary>Uses a connection string; with Store the string is kept in the registry for the next start.</summary>
+        ''' <summary>Uses a connection string; with Store a string that connects is kept in the registry for the next start.</summary>
         Public Sub SetConnectionFromConnectionString(ConnectionString As String, Store As Boolean)
             _Connection?.Dispose()
             _Connection = Nothing
             _ConnectionChecked = False
             _ConnectionString = If(ConnectionString, "").Trim()
 
-            If Store Then _Registry.SaveSetting(clsRegistry.eRegistryType.HKEY_CURRENT_USER, cRegistryKey, "ConnectionString", _ConnectionString)
             If _ConnectionString = "" Then Exit Sub
 
             Try
                 Dim Con As New NpgsqlConnection(_ConnectionString)
                 Con.Open()
                 _Connection = Con
+                If Store Then _Registry.SaveSetting(clsRegistry.eRegistryType.HKEY_CURRENT_USER, cRegistryKey, "ConnectionString", _ConnectionString)
             Catch ex As Exception
                 RaiseEvent ShowLicenseMessage("Verbindung zur Lizenzdatenbank fehlgeschlagen: " & ex.Message)
             End Try

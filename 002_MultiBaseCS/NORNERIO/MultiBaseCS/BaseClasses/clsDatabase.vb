@@ -24,8 +24,9 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         End Property
 
         Public Sub Connect(ConnectionString As String)
-            Dim builder As New NpgsqlConnectionStringBuilder(ConnectionString)
-            Dim conn As New NpgsqlConnection(ConnectionString)
+            ' The connection keeps its password, which a backup, a new database and a failed switch use.
+            Dim builder As New NpgsqlConnectionStringBuilder(ConnectionString) With {.PersistSecurityInfo = True}
+            Dim conn As New NpgsqlConnection(builder.ConnectionString)
             conn.Open()
             OLEDBConnection = conn
             DBMS = eDBMS.PostgreSQL
@@ -111,13 +112,15 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
 
         Friend Sub Load(Database As clsDatabase)
             Using cmd As DbCommand = Database.OLEDBConnection.CreateCommand()
-                cmd.CommandText = "SELECT current_user, b.Benutzername, b.Benutzergruppe, b.UserSQL FROM (SELECT 1) AS x " &
-                                  "LEFT JOIN tblBenutzer AS b ON lower(b.Login) = lower(current_user)"
+                ' A database without the schema (before "Datenbank initialisieren") has no tblBenutzer: the login counts as Anwender.
+                cmd.CommandText = If(Database.GetDataTable("SELECT to_regclass('tblbenutzer') IS NULL").Rows(0)(0), "SELECT current_user, NULL, NULL::integer, NULL",
+                                  "SELECT current_user, b.Benutzername, b.Benutzergruppe, b.UserSQL FROM (SELECT 1) AS x " &
+                                  "LEFT JOIN tblBenutzer AS b ON lower(b.Login) = lower(current_user)")
                 Using r As DbDataReader = cmd.ExecuteReader()
                     r.Read()
                     Login = r.GetString(0)
                     UserName = If(r.IsDBNull(1), Login, r.GetString(1))
-                    If Not r.IsDBNull(2) Then UserGroup = CType(r.GetInt32(2), clsEnums.eUserGroup)
+                    UserGroup = If(r.IsDBNull(2), clsEnums.eUserGroup.Anwender, CType(r.GetInt32(2), clsEnums.eUserGroup))
                     UserSQL = If(r.IsDBNull(3), "", r.GetString(3))
                 End Using
             End Using

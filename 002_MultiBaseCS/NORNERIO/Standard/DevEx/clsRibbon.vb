@@ -42,18 +42,19 @@ Namespace NORNERIO.Standard.DevEx
         End Function
 
         Private Function AddButton(Group As RibbonPageGroup, Caption As String, ID As Integer, Description As String, SuperTipTitle As String,
-                                   Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler) As BarButtonItem
-            Dim item As BarButtonItem = NewButton(Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler)
+                                   Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler, Shortcut As Keys) As BarButtonItem
+            Dim item As BarButtonItem = NewButton(Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler, Shortcut)
             Group.ItemLinks.Add(item)
             Return item
         End Function
 
         Private Function NewButton(Caption As String, ID As Integer, Description As String, SuperTipTitle As String,
-                                   Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler) As BarButtonItem
+                                   Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler, Shortcut As Keys) As BarButtonItem
             Dim item As New BarButtonItem With {.Caption = Caption, .Id = ID, .Name = "Button_" & ID, .Tag = ID, .Hint = Description,
                                                 .AccessibleName = If(SuperTipTitle <> "", SuperTipTitle, Caption),
                                                 .AccessibleDescription = Description, .Visibility = Visibility, .Enabled = Enabled}
             If Handler IsNot Nothing Then AddHandler item.ItemClick, Handler
+            If Shortcut <> Keys.None Then item.ItemShortcut = New BarShortcut(Shortcut)
             _RibbonControl.Items.Add(item)
             Return item
         End Function
@@ -76,7 +77,7 @@ Namespace NORNERIO.Standard.DevEx
         Public Function AddApplicationButton(Menu As ApplicationMenu, Caption As String, ID As Integer, HelpContext As Integer, Icon16 As eIcons16,
                                              Icon32 As eIcons32, Description As String, SuperTipTitle As String, Shortcut As Keys, KeyTip As String,
                                              Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler) As BarButtonItem
-            Dim item As BarButtonItem = NewButton(Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler)
+            Dim item As BarButtonItem = NewButton(Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler, Shortcut)
             Menu.ItemLinks.Add(item)
             Return item
         End Function
@@ -96,7 +97,7 @@ Namespace NORNERIO.Standard.DevEx
         Public Function AddSmallDropDownButton(Group As RibbonPageGroup, Caption As String, ID As Integer, HelpContext As Integer, Icon16 As eIcons16,
                                                Icon32 As eIcons32, Description As String, SuperTipTitle As String, Shortcut As Keys, KeyTip As String,
                                                Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler) As BarButtonItem
-            Return AddButton(Group, Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler)
+            Return AddButton(Group, Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler, Shortcut)
         End Function
 
         ''' <summary>An entry of a drop button's menu (of a drop-down button's menu too).</summary>
@@ -104,7 +105,7 @@ Namespace NORNERIO.Standard.DevEx
                                         Description As String, Shortcut As Keys, KeyTip As String, Visibility As BarItemVisibility,
                                         Enabled As Boolean, Checked As Boolean, BeginGroup As Boolean, Style As BarButtonStyle,
                                         Handler As ItemClickEventHandler) As BarButtonItem
-            Dim item As BarButtonItem = NewButton(Caption, ID, Description, "", Visibility, Enabled, Handler)
+            Dim item As BarButtonItem = NewButton(Caption, ID, Description, "", Visibility, Enabled, Handler, Shortcut)
             item.ButtonStyle = Style
             item.Down = Checked
             If TypeOf Parent Is BarSubItem Then
@@ -130,13 +131,13 @@ Namespace NORNERIO.Standard.DevEx
         Public Function AddBigButton(Group As RibbonPageGroup, Caption As String, ID As Integer, HelpContext As Integer, Icon16 As eIcons16,
                                      Icon32 As eIcons32, Description As String, SuperTipTitle As String, Shortcut As Keys, KeyTip As String,
                                      Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler) As BarButtonItem
-            Return AddButton(Group, Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler)
+            Return AddButton(Group, Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler, Shortcut)
         End Function
 
         Public Function AddSmallButton(Group As RibbonPageGroup, Caption As String, ID As Integer, HelpContext As Integer, Icon16 As eIcons16,
                                        Icon32 As eIcons32, Description As String, SuperTipTitle As String, Shortcut As Keys, KeyTip As String,
                                        Visibility As BarItemVisibility, Enabled As Boolean, Handler As ItemClickEventHandler) As BarButtonItem
-            Return AddButton(Group, Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler)
+            Return AddButton(Group, Caption, ID, Description, SuperTipTitle, Visibility, Enabled, Handler, Shortcut)
         End Function
 
         ''' <summary>Adds the drop button "Design" with one entry per skin.</summary>
