@@ -257,9 +257,10 @@ Partial Public Class frmMain
 
             ObservationItems = _Liste.FilterItems
 
-            ' An empty source ends the export silently; the Finally block closes the wait bar.
-            If ObservationItems Is Nothing Then
+            ' An empty source ends the export with a note; the Finally block closes the wait bar.
+            If ObservationItems Is Nothing OrElse ObservationItems.Count = 0 Then
 
+              MessageBox.Show(cMsgNoDataForExport, "MultiBaseCS", MessageBoxButtons.OK, MessageBoxIcon.Information)
               Return False
 
             End If
@@ -268,8 +269,9 @@ Partial Public Class frmMain
 
             ObservationItems = _Liste.SelectedListItems
 
-            If ObservationItems Is Nothing Then
+            If ObservationItems Is Nothing OrElse ObservationItems.Count = 0 Then
 
+              MessageBox.Show(cMsgNoDataForExport, "MultiBaseCS", MessageBoxButtons.OK, MessageBoxIcon.Information)
               Return False
 
             End If

@@ -418,7 +418,7 @@ Partial Public Class frmMain
                     .ShowDialog(Me)
                 End With
 
-            Case UserControls.ShortcutBar.eModule.Karte
+            Case UserControls.ShortcutBar.eModule.Karte, UserControls.ShortcutBar.eModule.WebTileKarte
                 If bMapDataExists = False Then Exit Sub
 
                 With _MapGlobal

@@ -128,7 +128,7 @@ Partial Public Class frmMain
 
                                 If BeoCount > 0 Then
 
-                                    Art = New clsArt(_App, BeoCount)
+                                    Art = New clsArt(_App, ID_ArtOf(Beobachtungen))
 
                                     ' A display mode not listed here leaves LayerCaption
                                     ' empty, and the export map then gets an empty caption.
@@ -175,7 +175,7 @@ Partial Public Class frmMain
                                 ' Beobachtungspunkte vorhanden und Layer in Verbreitungskarte vorhanden?
                                 If BeoCount > 0 And .LayerCount >= 1 Then
 
-                                    Art = New clsArt(_App, BeoCount)
+                                    Art = New clsArt(_App, ID_ArtOf(Beobachtungen))
 
                                     Select Case Optionen.Options.ArtDisplayModus
 
@@ -272,7 +272,7 @@ Partial Public Class frmMain
                                 ' Beobachtungspunkte vorhanden und Layer in Verbreitungskarte vorhanden?
                                 If BeoCount > 0 And False Then
 
-                                    Art = New clsArt(_App, BeoCount)
+                                    Art = New clsArt(_App, ID_ArtOf(Beobachtungen))
                                     Select Case Optionen.Options.ArtDisplayModus
                                         Case clsEnums.eArtDisplayModus.DeutscherName : LayerCaption = Art.Art_Deutsch
                                         Case clsEnums.eArtDisplayModus.wissenschaftlicherName_Subgenus : LayerCaption = Art.Art_Subgenus

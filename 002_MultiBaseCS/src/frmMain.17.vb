@@ -291,15 +291,16 @@ Partial Class frmMain
 
     End Sub
 
+    ' The layer list shown is that of the map of the page selected.
     Private Sub _ShortcutBar_Layer_Zoom(LayerKey As String) Handles _ShortcutBar.Layer_Zoom
 
-        _WebTileKarte?.ZoomToLayer(LayerKey)
+        If _ShortcutBar.SelectedPage = ShortcutBar.eModule.Karte Then _Karte?.ZoomToLayer(LayerKey) Else _WebTileKarte?.ZoomToLayer(LayerKey)
 
     End Sub
 
     Private Sub _ShortcutBar_Layer_ShowTable(LayerKey As String) Handles _ShortcutBar.Layer_ShowTable
 
-        _WebTileKarte?.ShowTable(LayerKey)
+        If _ShortcutBar.SelectedPage = ShortcutBar.eModule.Karte Then _Karte?.ShowTable(LayerKey) Else _WebTileKarte?.ShowTable(LayerKey)
 
     End Sub
 

@@ -29,6 +29,21 @@ Partial Public Class frmMain
 
     End Sub
 
+    ''' <summary>The species of the observations drawn on a map (its caption); 0 where they are of several species.</summary>
+    Private Function ID_ArtOf(Beobachtungen As List(Of clsBeobachtungData)) As Integer
+
+        Dim Arten As DataTable = _App.Database.GetDataTable("SELECT DISTINCT ID_Art FROM tblDaten WHERE GUID_Daten = ANY(@p0)", New Object() {Beobachtungen.Select(Function(b) b.GUID_Daten).ToArray()})
+        Return If(Arten.Rows.Count = 1, CInt(NORNERIO.Standard.Components.NZ(Arten.Rows(0)(0), 0)), 0)
+
+    End Function
+
+    ''' <summary>The status bar follows the count of a module's list when the list is loaded anew.</summary>
+    Private Sub Modul_ListRefreshed() Handles _Regionen.ListRefreshed, _Importe.ListRefreshed, _BirdBase.ListRefreshed, _Stammdaten.ListRefreshed, _FileManager.ListRefreshed
+
+        RefreshStatusBar("")
+
+    End Sub
+
     ''' <summary>This window shows no list of recently used databases.</summary>
     Private Sub RefreshLastDataBases()
 

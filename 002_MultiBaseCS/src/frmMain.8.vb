@@ -71,6 +71,7 @@ Partial Public Class frmMain
 		End Select
 
 		RefreshButtons()
+		RefreshStatusBar("")
 
 	End Sub
 

@@ -7,16 +7,18 @@ Imports Menu = NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eMenuConstants
 Public Class MapTests
     Private _Con As String
     Private _Form As MultiBaseCS.frmMain
+    ' The observation with coordinates.
+    Private Const A As String = "6f1c2d3e-4b5a-4c6d-8e7f-1a2b3c4d5e6f"
 
     <SetUp>
     Public Sub SetUp()
         _Con = TestDatabase.CreateMultiBaseCS("mbcs_map_test")
         Using con As New Npgsql.NpgsqlConnection(_Con)
             con.Open()
-            Using cmd As New Npgsql.NpgsqlCommand("INSERT INTO tblArten (ID_Art, ID_Kategorie, Art_Wissenschaftlich) VALUES (1, 4, 'Myotis myotis'); " &
+            Using cmd As New Npgsql.NpgsqlCommand("INSERT INTO tblArten (ID_Art, ID_Kategorie, Art_Wissenschaftlich) VALUES (7, 4, 'Myotis myotis'); " &
                 "INSERT INTO tblGeometrie (GUID_Ort, Ortsbezeichnung, Geometrie) VALUES ('p', 'Auwald', 'POLYGON((12.3 51.33, 12.36 51.33, 12.36 51.36, 12.3 51.33))'); " &
-                "INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, X, Y) VALUES ('a', 4, 1, 12.33, 51.34); " &
-                "INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art) VALUES ('b', 4, 1)", con)
+                "INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, X, Y) VALUES ('" & A & "', 4, 7, 12.33, 51.34); " &
+                "INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art) VALUES ('b', 4, 7)", con)
                 cmd.ExecuteNonQuery()
             End Using
         End Using
@@ -56,7 +58,8 @@ Public Class MapTests
         Click(Menu.Menu_Liste)
         DrawObservations("BeobachtungenZeichnen")
         Dim map = View(Of OverViewMap)()
-        Assert.That(map.Items.Select(Function(i) i.Key), [Is].EqualTo({"a"}))
+        Assert.That(map.Items.Select(Function(i) i.Key), [Is].EqualTo({A}))
+        Assert.That(map.Title, [Is].EqualTo("Myotis myotis"), "the caption names the species drawn")
         Assert.That(map.StatusText, Does.Contain("1 Beobachtungen ohne Koordinaten"))
 
         Dim x As Double = 12.33, y As Double = 51.34
@@ -76,7 +79,7 @@ Public Class MapTests
         Mouse(map, "OnMouseDown", spot)
         Mouse(map, "OnMouseUp", spot)
         Application.DoEvents()
-        Assert.That(DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of ctlEingabe)().Single().GUID_Daten, [Is].EqualTo("a"))
+        Assert.That(DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of ctlEingabe)().Single().GUID_Daten, [Is].EqualTo(A))
     End Sub
 
     <Test>
@@ -94,6 +97,14 @@ Public Class MapTests
         layers.SelectedItem = "Beobachtungen"
         layers.ContextMenuStrip.Items(0).PerformClick()
         Assert.That(map.Extent.Width, [Is].EqualTo(2000).Within(1), "a single point with a margin of 1 km")
+
+        Dim point As NetTopologySuite.Geometries.Coordinate = map.Items.First(Function(i) i.Key = A).Geometry.Coordinate
+        Using answers As New DialogAnswers()
+            Mouse(map, "OnMouseDown", map.MapToScreen(point.X, point.Y))
+            Mouse(map, "OnMouseUp", map.MapToScreen(point.X, point.Y))
+            Application.DoEvents()
+            Assert.That(answers.Texts, [Is].EqualTo({" [Form: Karte]"}), "a click on a point shows its find spot")
+        End Using
     End Sub
 
     <Test>
@@ -138,7 +149,7 @@ Public Class MapTests
         Click(Menu.Eingabe_Speichern)
         Using con As New Npgsql.NpgsqlConnection(_Con)
             con.Open()
-            Using cmd As New Npgsql.NpgsqlCommand("SELECT X || ' ' || Y FROM tblDaten WHERE GUID_Daten = 'a'", con)
+            Using cmd As New Npgsql.NpgsqlCommand("SELECT X || ' ' || Y FROM tblDaten WHERE GUID_Daten = '" & A & "'", con)
                 Assert.That(cmd.ExecuteScalar(), [Is].EqualTo("12.5 51.5"))
             End Using
         End Using
@@ -156,6 +167,6 @@ Public Class MapTests
         Click(Menu.Orte_Biberrevierkarte)
         Dim map = View(Of ctlExportMap)()
         Assert.That(map.Title, [Is].EqualTo("Biberrevierkarte: Auwald"))
-        Assert.That(map.Items.Select(Function(i) i.Key), [Is].EquivalentTo({"p", "a"}), "the territory and the observation with coordinates")
+        Assert.That(map.Items.Select(Function(i) i.Key), [Is].EquivalentTo({"p", A}), "the territory and the observation with coordinates")
     End Sub
 End Class

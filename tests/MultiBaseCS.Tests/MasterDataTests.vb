@@ -164,5 +164,9 @@ Public Class MasterDataTests
         Editor.DisplayType = NORNERIO.MultiBaseCS.UserControls.ctlReferenzEditor.eDisplayType.HistorieReferenzliste
         Assert.That(Values.Rows(0).Cells("Aktion").Value, [Is].EqualTo("Neu"))
         Assert.That(Values.Rows(0).Cells("Wert").Value, [Is].EqualTo("1; https://handbuch.example"))
+
+        Sql("INSERT INTO tblArten (ID_Kategorie, Art_Wissenschaftlich) VALUES (4, 'Myotis myotis'), (3, 'Parus major')")
+        Editor.DisplayType = NORNERIO.MultiBaseCS.UserControls.ctlReferenzEditor.eDisplayType.Referenz
+        Assert.That(Values.Rows.Count, [Is].EqualTo(2), "without a category the species list shows every species")
     End Sub
 End Class

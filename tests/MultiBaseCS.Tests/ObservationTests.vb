@@ -352,10 +352,52 @@ Public Class ObservationTests
     End Sub
 
     <Test>
-    Public Sub PortalImport_FailsAndSaysThePortalCannotBeReached()
+    Public Sub PortalAndAccessImports_FailAndSayWhy()
         _Form = OpenMainWindow()
         Dim Import As New NORNERIO.MultiBaseCS.Interfaces.clsImport(_Form.Application) With {.Type = NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eImportTypes.Import_REST_Ornitho}
         Assert.That(Import.StartImport(), [Is].EqualTo(NORNERIO.MultiBaseCS.Interfaces.clsEnums.eImportResult.Failed))
         Assert.That(Import.ImportErrors.Single(), Does.Contain("nicht erreichbar"))
+
+        Dim Access As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".mdb")
+        IO.File.WriteAllText(Access, "Art;Datum")
+        Import = New NORNERIO.MultiBaseCS.Interfaces.clsImport(_Form.Application) With {.Type = NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eImportTypes.Import_MBCS_MultiBaseCS, .FileName = Access}
+        Assert.That(Import.StartImport(), [Is].EqualTo(NORNERIO.MultiBaseCS.Interfaces.clsEnums.eImportResult.Failed))
+        Assert.That(Import.ImportErrors.Single(), Does.Contain("Access-Datenbanken"))
+        Assert.That(CLng(Sql("SELECT COUNT(*) FROM tblImporte")), [Is].EqualTo(0))
+    End Sub
+
+    ''' <summary>An answer that chooses the observations to export (optFilter, optAuswahl, optAlle) and confirms.</summary>
+    Private Shared Function Choose(Source As String) As Action(Of Form)
+        Return Sub(f)
+                   DirectCast(DialogAnswers.AllControls(f).First(Function(c) c.Name = Source), RadioButton).Checked = True
+                   DialogAnswers.Click("OK")(f)
+               End Sub
+    End Function
+
+    <Test>
+    Public Sub Export_AnEmptyChoiceWritesNothing_AllKeepsTheUsersRestriction_AndAForeignLayoutIsRefused()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Anzahl) VALUES ('d1', 4, 1, 1), ('d2', 4, 1, 7)")
+        Sql("INSERT INTO tblBenutzer (Login, Benutzergruppe, UserSQL) VALUES (current_user, 2, 'tblDaten.Anzahl > 1')")
+        _Form = OpenMainWindow()
+        Using New DialogAnswers(DialogAnswers.Click("OK"))
+            Click(Menu.Menu_Liste)
+        End Using
+        Control(Of DataGridView)("gridBeobachtungen").ClearSelection()
+        Dim FileName As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".csv")
+        Using answers As New DialogAnswers(Choose("optAuswahl"), DialogAnswers.SaveAs(FileName), DialogAnswers.Click("OK"))
+            Assert.That(_Form.ExportData(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eExportTypes.CSV_OBS), [Is].False)
+        End Using
+        Assert.That(IO.File.Exists(FileName), [Is].False, "no row chosen, nothing written")
+
+        Using New DialogAnswers(Choose("optAlle"), DialogAnswers.SaveAs(FileName), DialogAnswers.Click("OK"))
+            _Form.ExportData(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eExportTypes.CSV_OBS)
+        End Using
+        Assert.That(IO.File.ReadAllLines(FileName).Skip(1).Select(Function(l) l.Split(";"c)(1).Trim(""""c)), [Is].EqualTo({"d2"}))
+
+        IO.File.Delete(FileName)
+        Using New DialogAnswers(Choose("optAlle"), DialogAnswers.SaveAs(FileName), DialogAnswers.Click("OK"))
+            _Form.ExportData(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eExportTypes.LinearProj_Oekokartierung)
+        End Using
+        Assert.That(IO.File.Exists(FileName), [Is].False, "a layout these sources do not hold is not written")
     End Sub
 End Class

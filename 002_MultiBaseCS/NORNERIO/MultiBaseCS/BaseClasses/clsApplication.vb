@@ -194,7 +194,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
 
         ''' <summary>Notes that can be switched off with "Diese Meldung nicht mehr anzeigen".</summary>
         Public Enum eMsgBoxCheckBox
-            <ComponentModel.Description("Das Bundesland wurde geändert. Listen und Karten zeigen jetzt die Daten dieses Bundeslandes.")> Info = 1
+            <ComponentModel.Description("Das Bundesland wurde geändert. Es steht in der Statusleiste und gilt für das FFH-Monitoring.")> Info = 1
             <ComponentModel.Description("Die Übersichtskarte wird im eigenen Dateiformat exportiert.")> OverView_ExportNativeFileFormat = 2
         End Enum
 
@@ -394,12 +394,17 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Return HelpPathWeb & "?context=" & CInt(HelpContext) & If(Topic <> "", "&topic=" & Uri.EscapeDataString(Topic), "")
         End Function
 
-        ''' <summary>Opens the online help of a topic in the system's browser (xdg-open under Linux).</summary>
+        ''' <summary>Opens the online help of a topic in the system's browser.</summary>
         Public Sub ShowHelp(HelpContext As clsEnums.eHelpContext, Topic As String)
+            OpenWithSystem(GetHelpURL(HelpContext, Topic))
+        End Sub
+
+        ''' <summary>Opens an address or a file with the program the system gives it (xdg-open under Linux).</summary>
+        Public Sub OpenWithSystem(Target As String)
             If Environment.OSVersion.Platform = PlatformID.Unix Then
-                Process.Start("xdg-open", """" & GetHelpURL(HelpContext, Topic) & """")
+                Process.Start("xdg-open", """" & Target & """")
             Else
-                Process.Start(GetHelpURL(HelpContext, Topic))
+                Process.Start(Target)
             End If
         End Sub
     End Class

@@ -74,15 +74,21 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
                                           Bundesland As NORNERIO.Standard.BaseClasses.Enums.eBundeslaender, IsSilent As Boolean)
         End Sub
 
-        ''' <summary>The IDs of all observations that are not deleted.</summary>
+        ''' <summary>The IDs of all observations that are not deleted and that the user may see.</summary>
         Public Function AllIDsToListOfInteger(App As clsApplication, Progress As Object) As List(Of Integer)
-            Return App.Database.GetDataTable("SELECT ID_Daten FROM tblDaten WHERE Flag_Deleted = false ORDER BY ID_Daten").Rows.Cast(Of DataRow)().Select(Function(r) CInt(r(0))).ToList()
+            Return App.Database.GetDataTable(AllObservationsSQL(App, "ID_Daten")).Rows.Cast(Of DataRow)().Select(Function(r) CInt(r(0))).ToList()
         End Function
 
         Public Function AllGUIDsToGUIDCollection(App As clsApplication, Progress As Object) As clsGUIDCollection
             Dim Result As New clsGUIDCollection
-            Result.AddDataTable(App.Database.GetDataTable("SELECT GUID_Daten FROM tblDaten WHERE Flag_Deleted = false ORDER BY ID_Daten"), "GUID_Daten")
+            Result.AddDataTable(App.Database.GetDataTable(AllObservationsSQL(App, "GUID_Daten")), "GUID_Daten")
             Return Result
+        End Function
+
+        ''' <summary>The query of a column of all observations the user may see (the user's own condition holds).</summary>
+        Private Shared Function AllObservationsSQL(App As clsApplication, Column As String) As String
+            Dim UserWhere As String = App.User.UserWhereClause(False, False, False, False, App.System.Bundesland)
+            Return "SELECT " & Column & " FROM tblDaten WHERE Flag_Deleted = false" & If(UserWhere = "", "", " AND " & UserWhere) & " ORDER BY ID_Daten"
         End Function
 
         ''' <summary>Whether an observation exists, and whether it lies in the recycle bin.</summary>

@@ -57,10 +57,11 @@ Namespace NORNERIO.MultiBaseCS.Interfaces
         Public Function StartImport() As clsEnums.eImportResult
             ImportErrors.Clear()
             NumWorkDone = 0
+            If Type = BaseClasses.clsEnums.eImportTypes.FFHBw OrElse {".mdb", ".accdb"}.Contains(IO.Path.GetExtension(FileName).ToLower()) Then
+                Return Failed("Access-Datenbanken (" & FileName & ") können auf diesem System nicht gelesen werden.")
+            End If
             Select Case Type
                 Case BaseClasses.clsEnums.eImportTypes.Import_MBCS_MultiBaseCS, BaseClasses.clsEnums.eImportTypes.Import_MBCE
-                Case BaseClasses.clsEnums.eImportTypes.FFHBw
-                    Return Failed("Access-Datenbanken (" & FileName & ") können auf diesem System nicht gelesen werden.")
                 Case Else
                     Return Failed("Der Import " & Type.ToString() & " holt die Daten aus einem Online-Portal; das Portal ist von diesem System aus nicht erreichbar.")
             End Select
@@ -297,19 +298,16 @@ Namespace NORNERIO.MultiBaseCS.Interfaces
         End Property
 
         ''' <summary>
-        ''' Writes the observations (Observations, Observations_IDs, else all) with species, date, observer, place,
-        ''' count and remark to FileName. Formats of other programs (Access, shape files, portals) cannot be
-        ''' written here: ErrorMessage says so and nothing is written.
+        ''' Writes the observations (Observations, Observations_IDs, else all the user may see) with species, date, observer,
+        ''' place, count and remark to FileName. Formats of other programs (Access, shape files, portals, their own layouts)
+        ''' cannot be written here: ErrorMessage says so and nothing is written.
         ''' </summary>
         Public Function StartExport(ByRef ErrorMessage As String, IsSoftwareTest As Boolean) As Boolean
-            Select Case Type
-                Case BaseClasses.clsEnums.eExportTypes.OBST_MDB, BaseClasses.clsEnums.eExportTypes.SAC_MDB, BaseClasses.clsEnums.eExportTypes.Shape_Covenio,
-                     BaseClasses.clsEnums.eExportTypes.Shape_Covenio_Anhaenge, BaseClasses.clsEnums.eExportTypes.Shape_Projekte, BaseClasses.clsEnums.eExportTypes.GeoDBTable,
-                     BaseClasses.clsEnums.eExportTypes.Export_Rest_Batlas, BaseClasses.clsEnums.eExportTypes.REST_Werbeo, BaseClasses.clsEnums.eExportTypes.IbisMonitoring,
-                     BaseClasses.clsEnums.eExportTypes.IbisMonitoring_Patch, BaseClasses.clsEnums.eExportTypes.Kartenausschnitt
-                    ErrorMessage = "Das Format " & Type.ToString() & " (Access-Datenbank, Shape-Datei oder Online-Portal) kann auf diesem System nicht geschrieben werden."
-                    Return False
-            End Select
+            If Not {BaseClasses.clsEnums.eExportTypes.ohneVorgabe, BaseClasses.clsEnums.eExportTypes.MBCS, BaseClasses.clsEnums.eExportTypes.XML, BaseClasses.clsEnums.eExportTypes.Export_XML_MBCE,
+                    BaseClasses.clsEnums.eExportTypes.CSV_OBS, BaseClasses.clsEnums.eExportTypes.Excel, BaseClasses.clsEnums.eExportTypes.Excel_Tabelle}.Contains(Type) Then
+                ErrorMessage = "Das Format " & Type.ToString() & " (eines anderen Programms, einer Access-Datenbank, Shape-Datei oder eines Online-Portals) kann auf diesem System nicht geschrieben werden."
+                Return False
+            End If
             RaiseEvent ShowWaitBar("Beobachtungen werden exportiert... Bitte warten...")
             Try
                 Dim SQL As String = "SELECT d.ID_Daten, d.GUID_Daten, a.Art_Wissenschaftlich AS Art, a.Art_Deutsch, d.Datum, b.Name AS Beobachter, o.Ortsbezeichnung AS Ort, d.Anzahl, d.Bemerkung, d.X, d.Y " &
@@ -321,7 +319,8 @@ Namespace NORNERIO.MultiBaseCS.Interfaces
                 ElseIf Observations.GUIDs.Count > 0 Then
                     Table = Application.Database.GetDataTable(SQL & " AND d.GUID_Daten = ANY(@p0) ORDER BY d.ID_Daten", New Object() {Observations.GUIDs.ToArray()})
                 Else
-                    Table = Application.Database.GetDataTable(SQL & " ORDER BY d.ID_Daten")
+                    Dim UserWhere As String = Application.User.UserWhereClause(False, False, False, False, Application.System.Bundesland)
+                    Table = Application.Database.GetDataTable(SQL & If(UserWhere = "", "", " AND d.GUID_Daten IN (SELECT tblDaten.GUID_Daten FROM tblDaten WHERE " & UserWhere & ")") & " ORDER BY d.ID_Daten")
                 End If
                 Dim Columns As String() = {"ID_Daten", "GUID_Daten", "Art", "Art_Deutsch", "Datum", "Beobachter", "Ort", "Anzahl", "Bemerkung", "X", "Y"}
                 Dim ToText As Func(Of Object, String) = Function(v) If(v Is DBNull.Value, "", If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd"), If(TypeOf v Is Double, CDbl(v).ToString(Globalization.CultureInfo.InvariantCulture), v.ToString())))

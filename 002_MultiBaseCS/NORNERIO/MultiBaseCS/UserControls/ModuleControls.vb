@@ -9,6 +9,12 @@ Namespace NORNERIO.MultiBaseCS.UserControls
     Public MustInherit Class ctlModul
         Inherits UserControl
         Public Property Application As clsApplication
+        ''' <summary>Raised when the module's list was loaded anew, so that the window's status bar follows its count.</summary>
+        Public Event ListRefreshed()
+
+        Protected Sub OnListRefreshed()
+            RaiseEvent ListRefreshed()
+        End Sub
 
         Protected Sub New(ModulName As String)
             Name = [GetType]().Name
@@ -123,6 +129,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                                                                  If(MaxItems > 0, " LIMIT " & MaxItems, ""), Parameters)
             NumRows = Grid.Rows.Count
             OnRefreshed()
+            OnListRefreshed()
         End Sub
 
         Protected Overridable Sub OnRefreshed()
@@ -240,7 +247,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                         "Aktion AS ""Aktion"", Wert AS ""Wert"", Benutzer AS ""Benutzer"" FROM tblReferenzHistorie ORDER BY Datum DESC, ID_Historie DESC")
                 Case eDisplayType.Referenz, eDisplayType.Flora
                     _Grid.DataSource = Application.Database.GetDataTable("SELECT SystemCode AS ""Code"", Art_Wissenschaftlich AS ""Art"", Art_Deutsch AS ""Deutscher Name"" " &
-                        "FROM tblArten WHERE ID_Kategorie = @p0 ORDER BY Art_Wissenschaftlich", CInt(If(DisplayType = eDisplayType.Flora, clsEnums.eKategorie.Pflanzen, Kategorie)))
+                        "FROM tblArten WHERE @p0 <= 0 OR ID_Kategorie = @p0 ORDER BY Art_Wissenschaftlich", CInt(If(DisplayType = eDisplayType.Flora, clsEnums.eKategorie.Pflanzen, Kategorie)))
                 Case eDisplayType.Manipulate_Values
                     If Table Is Nothing Then Exit Sub
                     Dim Factory As DbProviderFactory = DbProviderFactories.GetFactory(Application.Database.OLEDBConnection)
@@ -423,7 +430,21 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Controls.Add(MapLayers)
             Controls.Add(View)
             View.BringToFront()
+            View.AreasClickable = True
             AddHandler View.ItemClicked, Sub(Item) If _Orte.Values.Any(Function(l) l.Contains(Item.Key)) Then OnOrtClicked(Item.Key) Else OnPointClicked(Item.Key)
+        End Sub
+        Public Sub ZoomToLayer(LayerKey As String)
+            View.ZoomToItems(View.Items.Where(Function(i) i.Caption = LayerKey OrElse (_Orte.ContainsKey(LayerKey) AndAlso _Orte(LayerKey).Contains(i.Key))))
+        End Sub
+        ''' <summary>The observations of the layer as a table.</summary>
+        Public Sub ShowTable(LayerKey As String)
+            If Not _Layers.ContainsKey(LayerKey) Then Exit Sub
+            Using frm As New Form With {.Text = LayerKey, .Width = 600, .Height = 400, .StartPosition = FormStartPosition.CenterParent}
+                frm.Controls.Add(New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .DataSource = Application.Database.GetDataTable(
+                    "SELECT d.ID_Daten AS ""ID"", a.Art_Wissenschaftlich AS ""Art"", d.Datum AS ""Datum"", d.X AS ""X"", d.Y AS ""Y"" FROM tblDaten d " &
+                    "LEFT JOIN tblArten a ON a.ID_Art = d.ID_Art WHERE d.GUID_Daten = ANY(@p0) ORDER BY d.ID_Daten", New Object() {_Layers(LayerKey).Select(Function(b) b.GUID_Daten).ToArray()})})
+                frm.ShowDialog(Me)
+            End Using
         End Sub
         Public ReadOnly Property LayerCount As Integer
             Get
@@ -589,19 +610,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Sub Add_GeographicItems(IDs As Object)
             _Orte("Geographische Objekte") = CType(IDs, IEnumerable(Of String)).ToList()
             RaiseEvent RefreshButtons()
-        End Sub
-        Public Sub ZoomToLayer(LayerKey As String)
-            View.ZoomToItems(View.Items.Where(Function(i) i.Caption = LayerKey OrElse (_Orte.ContainsKey(LayerKey) AndAlso _Orte(LayerKey).Contains(i.Key))))
-        End Sub
-        ''' <summary>The observations of the layer as a table.</summary>
-        Public Sub ShowTable(LayerKey As String)
-            If Not _Layers.ContainsKey(LayerKey) Then Exit Sub
-            Using frm As New Form With {.Text = LayerKey, .Width = 600, .Height = 400, .StartPosition = FormStartPosition.CenterParent}
-                frm.Controls.Add(New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .DataSource = Application.Database.GetDataTable(
-                    "SELECT d.ID_Daten AS ""ID"", a.Art_Wissenschaftlich AS ""Art"", d.Datum AS ""Datum"", d.X AS ""X"", d.Y AS ""Y"" FROM tblDaten d " &
-                    "LEFT JOIN tblArten a ON a.ID_Art = d.ID_Art WHERE d.GUID_Daten = ANY(@p0) ORDER BY d.ID_Daten", New Object() {_Layers(LayerKey).Select(Function(b) b.GUID_Daten).ToArray()})})
-                frm.ShowDialog(Me)
-            End Using
         End Sub
         Public Sub RefreshWMSServices()
         End Sub
@@ -993,7 +1001,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Dim Path As String = IO.Path.Combine(Folder, Row("FileName").ToString())
             IO.File.WriteAllBytes(Path, CType(Row("Inhalt"), Byte()))
             Try
-                Process.Start(New ProcessStartInfo(Path) With {.UseShellExecute = True})
+                Application.System.OpenWithSystem(Path)
             Catch ex As Exception
                 Application.ShowMsgBox_Error("Die Datei kann nicht geöffnet werden: " & ex.Message & vbNewLine & Path)
             End Try

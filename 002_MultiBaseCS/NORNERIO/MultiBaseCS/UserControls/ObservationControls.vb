@@ -597,11 +597,16 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Return If(_Ort.SelectedValue, "").ToString()
             End Get
         End Property
+        ''' <summary>Draws the views beside the form anew, the map in the coordinate system of the options.</summary>
         Public Sub RefreshMap()
+            RefreshZusatz()
         End Sub
         Public Sub RefreshDesign()
         End Sub
+        ''' <summary>Puts the find spot (WGS 84) into the form and the map beside it.</summary>
         Public Sub RefreshDataFundpunkt(X As Double, Y As Double)
+            Set_Fundpunkt(X, Y, clsEnums.eToleranz.NoTolerance, 0)
+            RefreshZusatz()
         End Sub
         Public Sub RefreshData(Reload As Boolean)
             ReloadData(Reload)

@@ -86,6 +86,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 "LEFT JOIN tblArten a ON a.ID_Art = d.ID_Art LEFT JOIN tblGeometrie o ON o.GUID_Ort = d.GUID_Ort " &
                 "WHERE d.ID_AddIn = @p0 AND d.Flag_Deleted = false AND (@p1 = '' OR d.Ringnummer = @p1) ORDER BY d.Ringnummer, d.Datum, d.ID_Daten", CInt(AddIn), _Ringnummer)
             NumRows = _Grid.Rows.Count
+            OnListRefreshed()
             If NumRows = 0 Then Beringung_Add()
         End Sub
 

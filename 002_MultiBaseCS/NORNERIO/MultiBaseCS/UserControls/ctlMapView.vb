@@ -32,6 +32,8 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Property StatusText As String = ""
         ''' <summary>Draws the grid of the topographic map sheets (TK25: 10' by 6').</summary>
         Public Property ShowGrid As Boolean
+        ''' <summary>Whether a click inside an outline, away from the points, is a click on its item.</summary>
+        Public Property AreasClickable As Boolean
 
         Public Sub New()
             DoubleBuffered = True
@@ -98,7 +100,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Return New Coordinate(Center.X + (Location.X - Width / 2) / Scale, Center.Y - (Location.Y - Height / 2) / Scale)
         End Function
 
-        ''' <summary>The point item drawn at the location (the nearest within its size), or Nothing.</summary>
+        ''' <summary>
+        ''' The point item drawn at the location (the nearest within its size); else, where AreasClickable, the smallest
+        ''' outline holding the location; else Nothing.
+        ''' </summary>
         Public Function ItemAt(Location As Drawing.Point) As clsMapItem
             Dim Best As clsMapItem = Nothing
             Dim BestDistance As Double = Double.MaxValue
@@ -110,7 +115,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                     BestDistance = Distance
                 End If
             Next
-            Return Best
+            If Best IsNot Nothing OrElse Not AreasClickable Then Return Best
+            Dim Spot As New NetTopologySuite.Geometries.Point(ScreenToMap(Location))
+            Return Items.Where(Function(i) TypeOf i.Geometry Is Polygon OrElse TypeOf i.Geometry Is MultiPolygon).
+                Where(Function(i) i.Geometry.Contains(Spot)).OrderBy(Function(i) i.Geometry.Area).FirstOrDefault()
         End Function
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)

@@ -74,10 +74,12 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _Grid.Visible = Not _Tree.Visible
             If _Tree.Visible Then
                 FillArtenbaum()
+                OnListRefreshed()
                 Exit Sub
             End If
             If Source Is Nothing Then
                 NumFilteredRows = 0
+                OnListRefreshed()
                 Exit Sub
             End If
             Dim Factory As DbProviderFactory = DbProviderFactories.GetFactory(Application.Database.OLEDBConnection)
@@ -96,6 +98,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             If _Table.Columns.Contains("Flag_Ausgeblendet") Then _Table.Columns("Flag_Ausgeblendet").DefaultValue = False
             _Grid.DataSource = _Table
             NumFilteredRows = _Table.Rows.Count
+            OnListRefreshed()
         End Sub
 
         ''' <summary>The species by category and genus.</summary>
