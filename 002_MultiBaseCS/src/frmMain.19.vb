@@ -259,7 +259,7 @@ Partial Public Class frmMain
                     _App.Database.Execute(CStr(_App.Database.GetDataTable("SELECT format('CREATE DATABASE %I', @p0)", Name).Rows(0)(0)))
                     Dim Target As New Npgsql.NpgsqlConnectionStringBuilder(_App.Database.OLEDBConnection.ConnectionString) With {.Database = Name}
                     If ChangeDataBasePath("Provider=Npgsql;" & Target.ConnectionString) Then
-                        InitialiseDataBase()
+                        _App.Database.CreateSchema()
                         _App.ShowMsgBox_Info("Die Datenbank " & Name & " wurde angelegt und ist geöffnet.")
                     End If
 
@@ -269,7 +269,7 @@ Partial Public Class frmMain
                 Case clsEnums.eMenuConstants.Datenbank_Initialisieren
                     If MessageBox.Show(Me, "Sollen der Datenbank " & _App.Database.DataBaseName & " die fehlenden Tabellen hinzugefügt werden?", _App.Version.AppTitle,
                                        MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Sub
-                    InitialiseDataBase()
+                    _App.Database.CreateSchema()
                     _App.ShowMsgBox_Info("Die Datenbank wurde initialisiert.")
 
                 Case clsEnums.eMenuConstants.Hilfe
@@ -287,14 +287,6 @@ Partial Public Class frmMain
 
     End Sub
 
-    ''' <summary>Adds the tables of the program's schema (the files of its Database folder) that the database lacks.</summary>
-    Private Sub InitialiseDataBase()
-
-        For Each File As String In IO.Directory.GetFiles(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(frmMain).Assembly.Location), "Database"), "*.sql").OrderBy(Function(f) f)
-            _App.Database.Execute(IO.File.ReadAllText(File))
-        Next
-
-    End Sub
 
     ''' <summary>
     ''' The point colour menu of the Karte's layer list: Handler_ContextMenu_Fundpunktfarbe_Opening ticks the colour of the

@@ -1997,7 +1997,7 @@ Partial Public Class frmMain
                 Case WaitingAnimatorType.Ring
                     transition2.RingWaitingIndicatorProperties.ContentAlignment = ContentAlignment.MiddleCenter
                     transitionManager.StartWaitingIndicator(PanelControlModule, New RingWaitingIndicatorProperties() With {.ContentAlignment = ContentAlignment.MiddleCenter, .Caption = sText, .Description = ""})
-                Case WaitingAnimatorType.Bar
+                Case WaitingAnimatorType.Ellipse
                     transition2.RingWaitingIndicatorProperties.ContentAlignment = ContentAlignment.MiddleCenter
                     transitionManager.StartWaitingIndicator(PanelControlModule, New WaitingIndicatorProperties() With {.Caption = sText, .Description = ""})
                 Case Else

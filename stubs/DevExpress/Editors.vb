@@ -611,7 +611,7 @@ Namespace DevExpress.Utils.Animation
         [Default] = 0
         Line = 1
         Ring = 2
-        Bar = 3
+        Ellipse = 3
     End Enum
 
     Public Class WaitingIndicatorProperties

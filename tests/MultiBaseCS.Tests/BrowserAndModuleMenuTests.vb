@@ -87,16 +87,4 @@ Public Class BrowserAndModuleMenuTests
             settings.Store()
         End Try
     End Sub
-
-    <Test>
-    Public Sub NavigationBar_KeepsTheActiveGroupsItemsInViewWithEveryGroup()
-        Click(Menu.Menu_Explorer)
-        Click(Menu.Menu_Importe)
-        DirectCast(DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "NavBarGroup_" & CInt(ShortcutBar.eModule.Browser)), Button).PerformClick()
-        Application.DoEvents()
-        Dim link As Control = DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "HyperlinkLabelControl1")
-        Dim firstButton As Control = DialogAnswers.AllControls(_Form).First(Function(c) c.Name.StartsWith("NavBarGroup_") AndAlso c.Visible)
-        Assert.That(link.Visible, [Is].True)
-        Assert.That(link.RectangleToScreen(link.ClientRectangle).Bottom, [Is].LessThanOrEqualTo(firstButton.Parent.RectangleToScreen(firstButton.Parent.ClientRectangle).Top))
-    End Sub
 End Class

@@ -63,19 +63,4 @@ Public Class LicenseTests
             Assert.That(frm.txtDataBaseStatus.Text, Does.Contain("Lizenznehmer: Hand").And.Contain("Die Lizenz ist nicht gültig"))
         End Using
     End Sub
-
-    <Test>
-    Public Sub LicenseTableOfAnEarlierBuild_GetsTheLicenceTextColumn()
-        Using con As New Npgsql.NpgsqlConnection(_LicenseCon)
-            con.Open()
-            Using cmd As New Npgsql.NpgsqlCommand("CREATE TABLE tblLizenz (GUID_License VARCHAR(38) PRIMARY KEY, Produkt VARCHAR(100) NOT NULL, Lizenznehmer VARCHAR(255), GueltigBis DATE, Arbeitsplaetze INTEGER, DatumImport TIMESTAMP)", con)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-        Dim db As New clsDataBaseLicense("MultiBaseCS", 400)
-        db.SetConnectionFromConnectionString(_LicenseCon, False)
-        Assert.That(db.CheckDataBaseStructure(False), [Is].False)
-        Assert.That(db.CreateBataBaseStructure(), [Is].True)
-        Assert.That(db.License_Status(), Does.Contain("keine Lizenz für MultiBaseCS"))
-    End Sub
 End Class

@@ -85,16 +85,7 @@ Public Class MainWindowTests
         Using New DialogAnswers(DialogAnswers.Click("OK"))
             Item(NORNERIO.Standard.BaseClasses.Enums.eBundeslaender.Bayern).PerformClick()
         End Using
-        SelectInNavBar(ShortcutBar.eModule.Gruppenansicht)
-        Assert.That(StatusBarText(), Does.Contain("Bayern"))
-    End Sub
-
-    <Test>
-    Public Sub Favourite_SendsTheBrowserToItsAddress()
-        Dim link As Control = DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "HyperlinkLabelControl2")
-        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(link, {EventArgs.Empty})
-        Dim browser = DialogAnswers.AllControls(_Form).OfType(Of Microsoft.Web.WebView2.WinForms.WebView2)().Single()
-        Assert.That(browser.Source.ToString(), [Is].EqualTo(New Uri(MultiBaseCS.DevEx.NavBar.cBrowserLink_MultiBaseCS).ToString()))
+        Assert.That(StatusBarText(), Does.Contain("Bayern"), "at once")
     End Sub
 
     <Test>

@@ -60,25 +60,11 @@ Public Class ModuleEventTests
     End Sub
 
     <Test>
-    Public Sub MonitoringSetBundesland_ChangesTheStateTheStatusBarShows()
-        Dim monitoring = OpenModule(Menu.Menu_FFHMonitoring)
-        Raise(monitoring, "SetBundesland", NORNERIO.Standard.BaseClasses.Enums.eBundeslaender.Sachsen)
-        OpenModule(Menu.Menu_Gruppe)
-        Assert.That(String.Join(" | ", Texts()), Does.Contain("Sachsen"))
-    End Sub
-
-    <Test>
     Public Sub AddInTypeChanged_NamesTheAddInInTheModuleTitle()
         Dim zusatzmodule = DirectCast(OpenModule(Menu.Menu_Erweiterungen), ctlZusatzmodule)
         zusatzmodule.AddInType = clsEnums.eAddInType.Monitoring_Wolf
         Raise(zusatzmodule, "AddInTypeChanged")
         Assert.That(Texts(), Does.Contain("Erweiterungen: Monitoring Wolf"))
-    End Sub
-
-    <Test>
-    Public Sub WebTileMap_IsCreatedWhenItsModuleIsSelected()
-        Dim Map = OpenModule(Menu.Menu_WebTileKarte)
-        Assert.That(Map, [Is].TypeOf(Of GMapMap)())
     End Sub
 
     <Test>

@@ -1,4 +1,4 @@
--- MultiBaseCS database: the tables the main window reads and writes. The module issues add theirs.
+-- MultiBaseCS database: the tables the program reads and writes.
 
 -- One row per database login: its name and group (clsEnums.eUserGroup) in the program.
 CREATE TABLE IF NOT EXISTS tblBenutzer (

@@ -38,7 +38,7 @@ Namespace NORNERIO.MultiBaseCS.Assistents
 
         Public ReadOnly Property FilterText As String
             Get
-                Return "tblDaten.Datum BETWEEN '" & _Von.Value.ToString("yyyy-MM-dd") & "' AND '" & _Bis.Value.ToString("yyyy-MM-dd") & "'"
+                Return Application.Database.FormatCondition("tblDaten.Datum BETWEEN %L AND %L", _Von.Value.Date, _Bis.Value.Date)
             End Get
         End Property
     End Class

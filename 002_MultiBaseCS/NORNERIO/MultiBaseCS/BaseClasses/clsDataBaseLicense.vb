@@ -152,10 +152,6 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
                                                        "Lizenznehmer VARCHAR(255), GueltigBis DATE, Arbeitsplaetze INTEGER, DatumImport TIMESTAMP, Lizenztext TEXT)")
                     Cmd.ExecuteNonQuery()
                 End Using
-                ' A licence table of an earlier build gets the column of the signed licence text.
-                Using Cmd As DbCommand = CreateCommand("ALTER TABLE " & cTable & " ADD COLUMN IF NOT EXISTS Lizenztext TEXT")
-                    Cmd.ExecuteNonQuery()
-                End Using
             Catch ex As Exception
                 RaiseEvent ShowLicenseMessage(ex.Message)
                 Return False

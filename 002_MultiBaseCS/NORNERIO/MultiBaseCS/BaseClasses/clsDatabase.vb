@@ -36,6 +36,13 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             CommandTimeOut = builder.CommandTimeout
         End Sub
 
+        ''' <summary>Adds the tables of the program's schema (the files of the Database folder beside the program) that the database lacks.</summary>
+        Public Sub CreateSchema()
+            For Each File As String In IO.Directory.GetFiles(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(clsDatabase).Assembly.Location), "Database"), "*.sql").OrderBy(Function(f) f)
+                Execute(IO.File.ReadAllText(File))
+            Next
+        End Sub
+
         ''' <summary>True when the database holds no table of its own.</summary>
         Public ReadOnly Property IsEmptyDataBase As Boolean
             Get
@@ -78,6 +85,14 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
         End Function
 
         ''' <summary>Runs a statement with parameter values (see CreateCommand); returns the number of rows changed.</summary>
+        ''' <summary>
+        ''' A condition for the lists' text filters: the database fills Format (PostgreSQL's format: %L a quoted value,
+        ''' %s a number) with the values, which it takes as parameters.
+        ''' </summary>
+        Public Function FormatCondition(Format As String, ParamArray Values() As Object) As String
+            Return CStr(GetDataTable("SELECT format(@p0" & String.Concat(Values.Select(Function(v, i) ", @p" & (i + 1))) & ")", {CObj(Format)}.Concat(Values).ToArray()).Rows(0)(0))
+        End Function
+
         Public Function Execute(SQL As String, ParamArray Values() As Object) As Integer
             Using cmd As DbCommand = CreateCommand(SQL, Values)
                 Return cmd.ExecuteNonQuery()

@@ -29,8 +29,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
     End Class
 
     ''' <summary>
-    ''' Functions on the observations and places of the database. The observation tables come with the
-    ''' observation and place issues; until then these functions say that they cannot run.
+    ''' Functions on the observations and places of the database.
     ''' </summary>
     Public Class clsFunctions
         ''' <summary>Where an observation opens: its add-in, its group or the input.</summary>
@@ -60,7 +59,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             box.DropDownWidth = width
         End Sub
 
-        ''' <summary>The FFH habitat assessment items (tables and content come with the FFH monitoring).</summary>
+        ''' <summary>The key of a group of FFH assessment items; the database holds no such items (0).</summary>
         Public Function GetIDKBSLRT(Gruppe As clsEnums.eKBSLRTGruppe) As Integer
             Return 0
         End Function
@@ -136,7 +135,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Return "ID"
         End Function
 
-        ''' <summary>The entries of a choice list; the place types come with the place issue, so the list is still empty.</summary>
+        ''' <summary>The entries of a choice list of these types, which the database does not hold: only the empty entry where it is asked for.</summary>
         Public Function StdDataTable(Typ As eComboDatasetTyp, WithEmptyEntry As Boolean, ID_Kategorie As Integer, AddInType As clsEnums.eAddInType,
                                      Optional Where As String = "", Optional OrderBy As String = "") As DataTable
             Dim Table As New DataTable

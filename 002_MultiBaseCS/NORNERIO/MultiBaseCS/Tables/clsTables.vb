@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports NORNERIO.MultiBaseCS.BaseClasses
 
 Namespace NORNERIO.MultiBaseCS.Tables
-    ''' <summary>The tables of the MultiBaseCS database (Database/*.sql); the module issues add theirs.</summary>
+    ''' <summary>The tables of the MultiBaseCS database (Database/*.sql).</summary>
     Public Class clsTables
         Public Enum eTables
             <Description("Benutzer")> tblBenutzer = 1

@@ -2,10 +2,7 @@ Imports System.Data.Common
 Imports NORNERIO.MultiBaseCS.BaseClasses
 
 Namespace NORNERIO.MultiBaseCS.UserControls
-    ''' <summary>
-    ''' A module of the main window. The modules' own content comes with their issues; until then each
-    ''' shows its name and keeps what the window sets on it.
-    ''' </summary>
+    ''' <summary>A module of the main window; it shows its name until it shows content of its own.</summary>
     Public MustInherit Class ctlModul
         Inherits UserControl
         Public Property Application As clsApplication
@@ -219,8 +216,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 
         ''' <summary>Adds the history of the reference lists where a database of an earlier build lacks it.</summary>
         Public Sub CheckDataBaseStructure()
-            Application.Database.Execute("CREATE TABLE IF NOT EXISTS tblReferenzHistorie (ID_Historie serial PRIMARY KEY, Datum timestamp NOT NULL DEFAULT now(), " &
-                                         "Tabelle varchar(100) NOT NULL, Aktion varchar(20) NOT NULL, Wert text, Benutzer varchar(255))")
+            Application.Database.CreateSchema()
             MustCheckDataBaseStructure = False
         End Sub
 
@@ -795,9 +791,15 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Protected Overrides ReadOnly Property Conditions As List(Of String)
             Get
                 Dim Result As New List(Of String)
-                If List_Filter_Jahr > 0 Then Result.Add("EXTRACT(YEAR FROM ""Importiert am"") = " & List_Filter_Jahr)
-                If List_Filter_ID_Importtyp > 0 Then Result.Add("""Importtyp"" = " & List_Filter_ID_Importtyp)
+                If List_Filter_Jahr > 0 Then Result.Add("EXTRACT(YEAR FROM ""Importiert am"") = @p0")
+                If List_Filter_ID_Importtyp > 0 Then Result.Add("""Importtyp"" = @p1")
                 Return Result
+            End Get
+        End Property
+
+        Protected Overrides ReadOnly Property Parameters As Object()
+            Get
+                Return {List_Filter_Jahr, List_Filter_ID_Importtyp}
             End Get
         End Property
     End Class
@@ -1232,7 +1234,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
 End Namespace
 
 Namespace NORNERIO.MultiBaseCS.Interfaces
-    ''' <summary>Hands out data to others (content comes with the export issues).</summary>
+    ''' <summary>Hands out data to others; the hand-out cannot run here (Start returns False).</summary>
     Public Class clsHerausgabe
         Public Property Application As BaseClasses.clsApplication
         Public Sub New(Application As BaseClasses.clsApplication)
@@ -1268,13 +1270,13 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
 End Namespace
 
 Namespace NORNERIO.MultiBaseCS.Forms
-    ''' <summary>Edits a data file (content comes with its module issue).</summary>
+    ''' <summary>The window that edits a data file; it holds no fields.</summary>
     Public Class frmEditDataFile
         Inherits Form
     End Class
 
 
-    ''' <summary>Creates species that the reference lists lack (content comes with its module issue).</summary>
+    ''' <summary>The window that creates species the reference lists lack; it holds no fields.</summary>
     Public Class frmCreateMissingSpecies
         Inherits Form
         Public Property Application As clsApplication

@@ -122,9 +122,9 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Case clsBeobachtungenList.eFilterModus.mFilterText
                     Condition = System.Text.RegularExpressions.Regex.Replace(FilterText.Trim(), "^WHERE\b", "", System.Text.RegularExpressions.RegexOptions.IgnoreCase).Trim()
                 Case clsBeobachtungenList.eFilterModus.ArtenSQL
-                    Condition = "tblArten.SystemCode = '" & FilterText.Replace("'", "''") & "'"
+                    Condition = Application.Database.FormatCondition("tblArten.SystemCode = %L", FilterText)
                 Case clsBeobachtungenList.eFilterModus.ArtSQLChilds
-                    Condition = "tblArten.SystemCode LIKE '" & FilterText.Replace("'", "''") & "%'"
+                    Condition = Application.Database.FormatCondition("tblArten.SystemCode LIKE %L", FilterText & "%")
                 Case clsBeobachtungenList.eFilterModus.BeobachtungenImport
                     Condition = "tblDaten.GUID_Import IN (" & FilterText & ")"
                 Case clsBeobachtungenList.eFilterModus.KorrekturElementeNachImport, clsBeobachtungenList.eFilterModus.KorrekturInformationenNachImport

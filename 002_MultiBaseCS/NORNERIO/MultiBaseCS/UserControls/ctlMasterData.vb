@@ -264,13 +264,13 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         ''' <summary>Lists the observations of the selected species or observer.</summary>
         Public Sub SearchSelected()
             If Selected_ID_Art > 0 Then
-                RaiseEvent SearchBeobachtungen("tblDaten.ID_Art = " & Selected_ID_Art)
+                RaiseEvent SearchBeobachtungen(Application.Database.FormatCondition("tblDaten.ID_Art = %s", Selected_ID_Art))
                 Exit Sub
             End If
             If _Tree.Visible OrElse SelectedRow Is Nothing Then Exit Sub
             Dim Key As Object = SelectedRow.Cells(Source(1)).Value
             Select Case Data.MasterData
-                Case clsEnums.eMasterData.Beobachter : RaiseEvent SearchBeobachtungen("tblDaten.GUID_Beobachter = '" & CStr(Key).Replace("'", "''") & "'")
+                Case clsEnums.eMasterData.Beobachter : RaiseEvent SearchBeobachtungen(Application.Database.FormatCondition("tblDaten.GUID_Beobachter = %L", CStr(Key)))
                 Case clsEnums.eMasterData.SQLFunctions : RaiseEvent SearchBeobachtungen(SelectedRow.Cells("SQLText").Value.ToString())
             End Select
         End Sub

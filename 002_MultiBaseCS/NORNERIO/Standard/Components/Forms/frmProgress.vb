@@ -1,5 +1,5 @@
 Namespace NORNERIO.Standard.Components.Forms
-    ''' <summary>A progress window: info text, progress bar, optional log list and a cancel button.</summary>
+    ''' <summary>A progress window: the progress control (info text and bars), an optional log list and a cancel button.</summary>
     Public Class frmProgress
         Inherits Form
 
@@ -8,14 +8,12 @@ Namespace NORNERIO.Standard.Components.Forms
             Failure = 1
         End Enum
 
-        Private ReadOnly _Info As New Label With {.Dock = DockStyle.Top, .Height = 40, .Name = "InfoText"}
-        Private ReadOnly _Bar As New ProgressBar With {.Dock = DockStyle.Top, .Name = "Progress"}
+        Private ReadOnly _Progress As New MultiBaseCS.UserControls.ctlProgress With {.Dock = DockStyle.Top, .Height = 90, .Name = "Progress"}
         Private ReadOnly _Log As New ListBox With {.Dock = DockStyle.Fill, .Name = "Log", .Visible = False}
         Private ReadOnly _Cancel As New Button With {.Dock = DockStyle.Bottom, .Text = "Abbrechen", .Name = "Cancel", .Visible = False}
 
         Public Event CancelClicked()
 
-        Public Property IsWithMaster As Boolean
         Public Property IsShowStatusImage As Boolean
 
         Public Property Title As String
@@ -28,55 +26,74 @@ Namespace NORNERIO.Standard.Components.Forms
         End Property
 
         Public Sub New(IsWithMaster As Boolean, Optional Title As String = "")
-            Me.IsWithMaster = IsWithMaster
+            _Progress.IsWithMaster = IsWithMaster
             Text = Title
             StartPosition = FormStartPosition.CenterParent
-            Controls.AddRange({_Log, _Bar, _Info, _Cancel})
+            Controls.AddRange({_Log, _Progress, _Cancel})
             AddHandler _Cancel.Click, Sub() RaiseEvent CancelClicked()
         End Sub
 
+        ' The info text and the bars are those of the progress control.
         Public Property Value As Integer
             Get
-                Return _Bar.Value
+                Return _Progress.Value
             End Get
             Set(value As Integer)
-                _Bar.Value = Math.Max(_Bar.Minimum, Math.Min(_Bar.Maximum, value))
+                _Progress.Value = value
             End Set
         End Property
 
         Public Property MinValue As Integer
             Get
-                Return _Bar.Minimum
+                Return _Progress.MinValue
             End Get
             Set(value As Integer)
-                _Bar.Minimum = value
+                _Progress.MinValue = value
             End Set
         End Property
 
         Public Property MaxValue As Integer
             Get
-                Return _Bar.Maximum
+                Return _Progress.MaxValue
             End Get
             Set(value As Integer)
-                _Bar.Maximum = value
+                _Progress.MaxValue = value
             End Set
         End Property
 
         Public Property Increment As Integer
             Get
-                Return _Bar.Step
+                Return _Progress.Increment
             End Get
             Set(value As Integer)
-                _Bar.Step = value
+                _Progress.Increment = value
+            End Set
+        End Property
+
+        Public Property IsShowMarquee As Boolean
+            Get
+                Return _Progress.IsShowMarquee
+            End Get
+            Set(value As Boolean)
+                _Progress.IsShowMarquee = value
             End Set
         End Property
 
         Public Property InfoText As String
             Get
-                Return _Info.Text
+                Return _Progress.InfoText
             End Get
             Set(value As String)
-                _Info.Text = value
+                _Progress.InfoText = value
+            End Set
+        End Property
+
+        Public Property IsWithMaster As Boolean
+            Get
+                Return _Progress.IsWithMaster
+            End Get
+            Set(value As Boolean)
+                _Progress.IsWithMaster = value
             End Set
         End Property
 
@@ -98,22 +115,13 @@ Namespace NORNERIO.Standard.Components.Forms
             End Set
         End Property
 
-        Public Property IsShowMarquee As Boolean
-            Get
-                Return _Bar.Style = ProgressBarStyle.Marquee
-            End Get
-            Set(value As Boolean)
-                _Bar.Style = If(value, ProgressBarStyle.Marquee, ProgressBarStyle.Blocks)
-            End Set
-        End Property
-
         Public Sub AddLogText(Text As String, Type As LogType)
             _Log.Items.Add(If(Type = LogType.Failure, "Fehler: ", "") & Text)
             _Log.TopIndex = _Log.Items.Count - 1
         End Sub
 
         Public Sub PerformStep()
-            _Bar.PerformStep()
+            _Progress.Value += _Progress.Increment
             Application.DoEvents()
         End Sub
 
