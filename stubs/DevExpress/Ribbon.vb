@@ -36,6 +36,17 @@ Namespace DevExpress.XtraBars.Ribbon
 
         Public Sub New()
             IconOptions = New IconOptions(Me)
+            AddHandler Application.Idle, AddressOf KeepFocus
+        End Sub
+
+        ''' <summary>Under Mono an active window whose focused control was hidden or removed gets no keys; it then takes the focus itself.</summary>
+        Private Sub KeepFocus(sender As Object, e As EventArgs)
+            If ActiveForm Is Me AndAlso Not ContainsFocus Then Focus()
+        End Sub
+
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            RemoveHandler Application.Idle, AddressOf KeepFocus
+            MyBase.Dispose(disposing)
         End Sub
     End Class
 
