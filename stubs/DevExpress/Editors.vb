@@ -567,8 +567,6 @@ Namespace DevExpress.XtraNavBar
         End Sub
 
         Private Sub RefreshHeaders()
-            ' The button that has the focus is made anew; the focus goes to the new one, so that keys still reach the window.
-            Dim HadFocus As Boolean = _Headers.ContainsFocus
             _Headers.SuspendLayout()
             _Headers.Controls.Clear()
             For Each g As NavBarGroup In Groups
@@ -580,7 +578,6 @@ Namespace DevExpress.XtraNavBar
                                           .Font = New Font(SystemFonts.DefaultFont, If(g Is _ActiveGroup, FontStyle.Bold, FontStyle.Regular))}
                 AddHandler b.Click, Sub() ActiveGroup = group
                 _Headers.Controls.Add(b)
-                If HadFocus AndAlso g Is _ActiveGroup Then b.Focus()
             Next
             _Headers.ResumeLayout()
             FitHeaders()

@@ -314,13 +314,11 @@ Namespace NORNERIO.MultiBaseCS.Interfaces
                     "FROM tblDaten d LEFT JOIN tblArten a ON a.ID_Art = d.ID_Art LEFT JOIN tblBeobachter b ON b.GUID_Beobachter = d.GUID_Beobachter " &
                     "LEFT JOIN tblGeometrie o ON o.GUID_Ort = d.GUID_Ort WHERE d.Flag_Deleted = false"
                 Dim Table As DataTable
-                If Observations_IDs.Count > 0 Then
-                    Table = Application.Database.GetDataTable(SQL & " AND d.ID_Daten = ANY(@p0) ORDER BY d.ID_Daten", New Object() {Observations_IDs.ToArray()})
-                ElseIf Observations.GUIDs.Count > 0 Then
+                If Observations_IDs.Count = 0 AndAlso Observations.GUIDs.Count > 0 Then
                     Table = Application.Database.GetDataTable(SQL & " AND d.GUID_Daten = ANY(@p0) ORDER BY d.ID_Daten", New Object() {Observations.GUIDs.ToArray()})
                 Else
-                    Dim UserWhere As String = Application.User.UserWhereClause(False, False, False, False, Application.System.Bundesland)
-                    Table = Application.Database.GetDataTable(SQL & If(UserWhere = "", "", " AND d.GUID_Daten IN (SELECT tblDaten.GUID_Daten FROM tblDaten WHERE " & UserWhere & ")") & " ORDER BY d.ID_Daten")
+                    Dim IDs As List(Of Integer) = If(Observations_IDs.Count > 0, Observations_IDs, Application.NetObjects.Functions.AllIDsToListOfInteger(Application, Nothing))
+                    Table = Application.Database.GetDataTable(SQL & " AND d.ID_Daten = ANY(@p0) ORDER BY d.ID_Daten", New Object() {IDs.ToArray()})
                 End If
                 Dim Columns As String() = {"ID_Daten", "GUID_Daten", "Art", "Art_Deutsch", "Datum", "Beobachter", "Ort", "Anzahl", "Bemerkung", "X", "Y"}
                 Dim ToText As Func(Of Object, String) = Function(v) If(v Is DBNull.Value, "", If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd"), If(TypeOf v Is Double, CDbl(v).ToString(Globalization.CultureInfo.InvariantCulture), v.ToString())))

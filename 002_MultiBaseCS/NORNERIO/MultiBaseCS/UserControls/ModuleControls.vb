@@ -61,32 +61,38 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             AddHandler Grid.CellEndEdit, Sub() Grid.BeginInvoke(Offer)
         End Sub
 
-        ''' <summary>Shows a value of the database in a field; an empty one (DBNull) leaves the field empty.</summary>
-        Protected Shared Sub SetValue(Field As Control, Value As Object)
-            If TypeOf Field Is DateTimePicker Then
-                Dim Datum As DateTimePicker = DirectCast(Field, DateTimePicker)
-                Datum.ShowCheckBox = True
-                Datum.Checked = Value IsNot DBNull.Value
-                If Datum.Checked Then Datum.Value = CDate(Value)
-            ElseIf TypeOf Field Is NumericUpDown Then
-                If Value IsNot DBNull.Value Then DirectCast(Field, NumericUpDown).Value = CDec(Value)
-                Field.Text = If(Value Is DBNull.Value, "", CDec(Value).ToString())
+        ''' <summary>Shows a date of the database; an empty one (DBNull) leaves the field unchecked, so that it stays empty.</summary>
+        Protected Shared Sub SetValue(Field As DateTimePicker, Value As Object)
+            Field.ShowCheckBox = True
+            Field.Checked = Value IsNot DBNull.Value
+            If Field.Checked Then Field.Value = CDate(Value)
+        End Sub
+
+        ''' <summary>Shows a number of the database; an empty one (DBNull) leaves the field blank.</summary>
+        Protected Shared Sub SetValue(Field As NumericUpDown, Value As Object)
+            If Value IsNot DBNull.Value Then Field.Value = CDec(Value)
+            Field.Text = If(Value Is DBNull.Value, "", CDec(Value).ToString())
+        End Sub
+
+        ''' <summary>Selects the value of the database in a choice; an empty one (DBNull) selects nothing.</summary>
+        Protected Shared Sub SetValue(Field As ComboBox, Value As Object)
+            If Value Is DBNull.Value Then
+                ' A bound list that showed an entry goes back to its first entry at the first -1 (Mono); the second empties it.
+                Field.SelectedIndex = -1
+                Field.SelectedIndex = -1
             Else
-                Dim Combo As ComboBox = DirectCast(Field, ComboBox)
-                If Value Is DBNull.Value Then
-                    ' A bound list that showed an entry goes back to its first entry at the first -1 (Mono); the second empties it.
-                    Combo.SelectedIndex = -1
-                    Combo.SelectedIndex = -1
-                Else
-                    Combo.SelectedValue = Value
-                End If
+                Field.SelectedValue = Value
             End If
         End Sub
 
-        ''' <summary>The value of a date or number field for the database; Nothing where it is empty.</summary>
-        Protected Shared Function GetValue(Field As Control) As Object
-            If TypeOf Field Is DateTimePicker Then Return If(DirectCast(Field, DateTimePicker).Checked, CObj(DirectCast(Field, DateTimePicker).Value.Date), Nothing)
-            Return If(Field.Text.Trim() = "", Nothing, CObj(CInt(DirectCast(Field, NumericUpDown).Value)))
+        ''' <summary>The date of the field for the database; Nothing where it is empty.</summary>
+        Protected Shared Function GetValue(Field As DateTimePicker) As Object
+            Return If(Field.Checked, CObj(Field.Value.Date), Nothing)
+        End Function
+
+        ''' <summary>The number of the field for the database; Nothing where it is empty.</summary>
+        Protected Shared Function GetValue(Field As NumericUpDown) As Object
+            Return If(Field.Text.Trim() = "", Nothing, CObj(CInt(Field.Value)))
         End Function
 
         ''' <summary>Adds a button of the module's tool bar, named "cmd" and its text without spaces.</summary>

@@ -95,7 +95,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Next
             ' A new observer gets its key when the row is made, and its flags are off.
             If Source(1).StartsWith("GUID_") Then AddHandler _Table.TableNewRow, Sub(sender, e) e.Row(Source(1)) = Guid.NewGuid().ToString()
-            If _Table.Columns.Contains("Flag_Ausgeblendet") Then _Table.Columns("Flag_Ausgeblendet").DefaultValue = False
             _Grid.DataSource = _Table
             NumFilteredRows = _Table.Rows.Count
             OnListRefreshed()
