@@ -260,6 +260,7 @@ Partial Public Class frmMain
                     Dim Target As New Npgsql.NpgsqlConnectionStringBuilder(_App.Database.OLEDBConnection.ConnectionString) With {.Database = Name}
                     If ChangeDataBasePath("Provider=Npgsql;" & Target.ConnectionString) Then
                         _App.Database.CreateSchema()
+                        If _Liste IsNot Nothing Then _Liste.MustReload = True
                         _App.ShowMsgBox_Info("Die Datenbank " & Name & " wurde angelegt und ist geöffnet.")
                     End If
 
@@ -286,7 +287,6 @@ Partial Public Class frmMain
         End Try
 
     End Sub
-
 
     ''' <summary>
     ''' The point colour menu of the Karte's layer list: Handler_ContextMenu_Fundpunktfarbe_Opening ticks the colour of the

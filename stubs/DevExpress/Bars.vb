@@ -288,10 +288,8 @@ Namespace DevExpress.XtraBars
     Public Class HighlightedLinkChangedEventArgs
         Inherits EventArgs
         Public ReadOnly Property Link As BarItemLink
-        Public ReadOnly Property PrevLink As BarItemLink
-        Public Sub New(link As BarItemLink, prevLink As BarItemLink)
+        Public Sub New(link As BarItemLink)
             Me.Link = link
-            Me.PrevLink = prevLink
         End Sub
     End Class
 
@@ -307,9 +305,8 @@ Namespace DevExpress.XtraBars
         ''' <summary>Called by the controls that show links when the pointer enters or leaves one.</summary>
         Public Sub SetHighlightedLink(link As BarItemLink)
             If link Is _Highlighted Then Exit Sub
-            Dim prev As BarItemLink = _Highlighted
             _Highlighted = link
-            RaiseEvent HighlightedLinkChanged(Me, New HighlightedLinkChangedEventArgs(link, prev))
+            RaiseEvent HighlightedLinkChanged(Me, New HighlightedLinkChangedEventArgs(link))
         End Sub
     End Class
 

@@ -89,20 +89,35 @@ Public Class ObservationTests
     End Sub
 
     <Test>
-    Public Sub NewObservationOfTheCategoryShown_StoresNoSpeciesNorDateItWasNotGiven()
+    Public Sub NewObservationOfTheCategoryShown_StoresNoSpeciesNorDateNorCountItWasNotGiven()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Anzahl, Datum) VALUES ('d0', 4, 1, 7, '2024-05-01')")
         Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Bemerkung) VALUES ('d1', 4, 1, 'ohne Datum')")
         _Form = OpenMainWindow()
         Click(Menu.Menu_Eingabe)
-        Click(Menu.Navigation_Letzte)
+        Click(Menu.Navigation_Erste)
+        Click(Menu.Navigation_Naechste)
+        Dim Anzahl As NumericUpDown = Control(Of NumericUpDown)("numAnzahl")
+        Anzahl.Focus()
+        Control(Of TextBox)("txtBemerkung").Focus()
+        Application.DoEvents()
+        Assert.That(Anzahl.Text, [Is].Empty, "the count of the observation before")
         Click(Menu.Eingabe_Speichern)
-        Assert.That(Sql("SELECT COALESCE(Datum::text, '-') || '/' || COALESCE(Anzahl::text, '-') FROM tblDaten"), [Is].EqualTo("-/-"))
+        Assert.That(Sql("SELECT COALESCE(Datum::text, '-') || '/' || COALESCE(Anzahl::text, '-') FROM tblDaten WHERE GUID_Daten = 'd1'"), [Is].EqualTo("-/-"))
+        ' A count the user deletes stays empty when the field is left.
+        Click(Menu.Navigation_Erste)
+        Anzahl.Focus()
+        Anzahl.Text = ""
+        Control(Of TextBox)("txtBemerkung").Focus()
+        Application.DoEvents()
+        Click(Menu.Eingabe_Speichern)
+        Assert.That(Sql("SELECT COALESCE(Anzahl::text, '-') FROM tblDaten WHERE GUID_Daten = 'd0'"), [Is].EqualTo("-"))
         Using answers As New DialogAnswers(DialogAnswers.Click("OK"))
             DirectCast(DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "cmdKategorie4"), Button).PerformClick()
             Application.DoEvents()
             Click(Menu.Eingabe_Speichern)
             Assert.That(answers.Texts, Has.Count.EqualTo(1), "the species is required")
         End Using
-        Assert.That(CLng(Sql("SELECT COUNT(*) FROM tblDaten")), [Is].EqualTo(1))
+        Assert.That(CLng(Sql("SELECT COUNT(*) FROM tblDaten")), [Is].EqualTo(2))
     End Sub
 
     <Test>

@@ -84,7 +84,6 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Return table
         End Function
 
-        ''' <summary>Runs a statement with parameter values (see CreateCommand); returns the number of rows changed.</summary>
         ''' <summary>
         ''' A condition for the lists' text filters: the database fills Format (PostgreSQL's format: %L a quoted value,
         ''' %s a number) with the values, which it takes as parameters.
@@ -93,6 +92,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Return CStr(GetDataTable("SELECT format(@p0" & String.Concat(Values.Select(Function(v, i) ", @p" & (i + 1))) & ")", {CObj(Format)}.Concat(Values).ToArray()).Rows(0)(0))
         End Function
 
+        ''' <summary>Runs a statement with parameter values (see CreateCommand); returns the number of rows changed.</summary>
         Public Function Execute(SQL As String, ParamArray Values() As Object) As Integer
             Using cmd As DbCommand = CreateCommand(SQL, Values)
                 Return cmd.ExecuteNonQuery()

@@ -16,7 +16,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Private ReadOnly _Art As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 260, .Name = "cboArt"}
         Private ReadOnly _Datum As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Width = 120, .Name = "dtpDatum"}
         Private ReadOnly _Ort As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 260, .Name = "cboOrt"}
-        Private ReadOnly _Anzahl As New NumericUpDown With {.Maximum = 1000000, .Width = 100, .Name = "numAnzahl"}
+        Private ReadOnly _Anzahl As New CountBox With {.Maximum = 1000000, .Width = 100, .Name = "numAnzahl"}
         Private ReadOnly _Bemerkung As New TextBox With {.Multiline = True, .Width = 260, .Height = 50, .Name = "txtBemerkung"}
         Private ReadOnly _Felder As New DataGridView With {.Width = 400, .Height = 160, .Name = "gridFelder"}
         Private _Werte As New DataTable

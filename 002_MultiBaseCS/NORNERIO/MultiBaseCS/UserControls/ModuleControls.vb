@@ -95,6 +95,22 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             Return If(Field.Text.Trim() = "", Nothing, CObj(CInt(Field.Value)))
         End Function
 
+        ''' <summary>
+        ''' A count that may be empty: a NumericUpDown shows its Value again whenever it validates its text (on leaving it,
+        ''' on reading Value); this one leaves an empty text empty.
+        ''' </summary>
+        Protected Class CountBox
+            Inherits NumericUpDown
+
+            Protected Overrides Sub ValidateEditText()
+                If Text.Trim() = "" Then UserEdit = False Else MyBase.ValidateEditText()
+            End Sub
+
+            Protected Overrides Sub UpdateEditText()
+                If Text.Trim() = "" AndAlso UserEdit Then UserEdit = False Else MyBase.UpdateEditText()
+            End Sub
+        End Class
+
         ''' <summary>Adds a button of the module's tool bar, named "cmd" and its text without spaces.</summary>
         Protected Shared Sub AddToolButton(Tools As Control, Text As String, Click As Action)
             Dim Button As New Button With {.Text = Text, .AutoSize = True, .Name = "cmd" & Text.Replace(" ", "")}

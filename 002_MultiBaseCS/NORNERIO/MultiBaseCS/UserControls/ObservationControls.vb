@@ -203,7 +203,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Private ReadOnly _Datum As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Width = 150, .Name = "dtpDatum"}
         Private ReadOnly _Beobachter As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 300, .Name = "cboBeobachter"}
         Private ReadOnly _Ort As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 300, .Name = "cboOrt"}
-        Private ReadOnly _Anzahl As New NumericUpDown With {.Maximum = 1000000, .Width = 100, .Name = "numAnzahl"}
+        Private ReadOnly _Anzahl As New CountBox With {.Maximum = 1000000, .Width = 100, .Name = "numAnzahl"}
         ''' <summary>The find spot in WGS 84 (longitude, latitude); 0/0 is none.</summary>
         Private ReadOnly _X As New NumericUpDown With {.Minimum = -180, .Maximum = 180, .DecimalPlaces = 6, .Width = 120, .Name = "numX"}
         Private ReadOnly _Y As New NumericUpDown With {.Minimum = -90, .Maximum = 90, .DecimalPlaces = 6, .Width = 120, .Name = "numY"}

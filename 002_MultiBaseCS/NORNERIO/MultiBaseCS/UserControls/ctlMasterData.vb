@@ -93,7 +93,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             For Each Column As DataColumn In _Table.Columns
                 Column.ColumnName = System.Text.RegularExpressions.Regex.Match(Source(2), "\b" & Column.ColumnName & "\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase).Value
             Next
-            ' A new observer gets its key when the row is made, and its flags are off.
+            ' A new row of a list with a GUID key (observers, nets) gets its key when it is made.
             If Source(1).StartsWith("GUID_") Then AddHandler _Table.TableNewRow, Sub(sender, e) e.Row(Source(1)) = Guid.NewGuid().ToString()
             _Grid.DataSource = _Table
             NumFilteredRows = _Table.Rows.Count
@@ -224,6 +224,11 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Function Store() As Boolean
             If _Table Is Nothing Then Return False
             EndGridEdit(_Grid)
+            ' A new entry left untouched (nothing typed but the key it was given) is not stored, as the grid's own new row.
+            For Each Row As DataRow In _Table.Rows.Cast(Of DataRow)().Where(Function(r) r.RowState = DataRowState.Added AndAlso _Table.Columns.Cast(Of DataColumn)().
+                All(Function(c) (c.ColumnName = Source(1) AndAlso Source(1).StartsWith("GUID_")) OrElse Standard.Components.NZ(r(c), "").ToString() = "")).ToList()
+                _Table.Rows.Remove(Row)
+            Next
             Try
                 _Adapter.Update(_Table)
             Catch ex As DbException
@@ -243,6 +248,7 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                     Application.ShowMsgBox_Error("Die Art kann nicht gelöscht werden: " & ex.Message)
                 End Try
                 FillArtenbaum()
+                OnListRefreshed()
                 Exit Sub
             End If
             If _Table Is Nothing Then Exit Sub
