@@ -74,7 +74,7 @@ Public Class AddInTests
     End Sub
 
     <Test>
-    Public Sub FieldsAndAssessmentsTypedIntoTheGrids_AreStored_AndANewRecordChoosesNoPlace()
+    Public Sub FieldsTypedIntoTheGrid_AreStored_AndANewRecordChoosesNoPlace()
         Sql("INSERT INTO tblGeometrie (GUID_Ort, Ortsbezeichnung) VALUES ('a', 'Auwald')")
         Dim Wolf = Open(Of ctlMonitoring)(Menu.Menu_KartenMonitoringWolf)
         Wolf.RefreshData(True)
@@ -85,13 +85,6 @@ Public Class AddInTests
         Assert.That(Sql("SELECT Feld || '=' || Wert FROM tblDatenDetails"), [Is].EqualTo("Nachweiskategorie=C1"))
         Control(Of Button)(Wolf, "cmdNeu").PerformClick()
         Assert.That(Control(Of ComboBox)(Wolf, "cboOrt").SelectedValue, [Is].Null)
-
-        Dim FFH = Open(Of ctlFFHMonitoring)(Menu.Menu_FFHMonitoring)
-        Dim Bewertungen = Control(Of DataGridView)(FFH, "gridBewertungen")
-        DirectCast(Bewertungen.DataSource, DataTable).Rows(0)("ID") = 1
-        TypeIntoLastRow(Bewertungen, "Jahr", "2024")
-        Control(Of Button)(FFH, "cmdSpeichern").PerformClick()
-        Assert.That(Sql("SELECT Jahr FROM tblFFHBewertungen"), [Is].EqualTo(2024))
     End Sub
 
     <Test>
@@ -112,8 +105,13 @@ Public Class AddInTests
         Dim FFH = Open(Of ctlFFHMonitoring)(Menu.Menu_FFHMonitoring)
         Dim Sites = Control(Of DataGridView)(FFH, "gridFFHGebiete")
         Assert.That(Sites.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("FFH-Gebiet").Value), [Is].EqualTo({"Rheinaue"}))
-        DirectCast(Control(Of DataGridView)(FFH, "gridBewertungen").DataSource, DataTable).Rows.Add(Nothing, 2024, 1, 2, Nothing, "", "80 %")
+        Dim Bewertungen = Control(Of DataGridView)(FFH, "gridBewertungen")
+        TypeIntoLastRow(Bewertungen, "Jahr", "2024", "ID", "91E0 Auenwälder", "Bewertung", "B", "Begruendung", "Entwässerung")
         Control(Of Button)(FFH, "cmdSpeichern").PerformClick()
-        Assert.That(Sql("SELECT GUID_Ort || ' ' || ID_LRT || ' ' || Jahr || ' ' || Bewertung FROM tblFFHBewertungen"), [Is].EqualTo("f 1 2024 2"))
+        Application.DoEvents()
+        TypeIntoLastRow(Bewertungen, "Jahr", "2025", "ID", "91E0 Auenwälder", "Bewertung", "A")
+        Control(Of Button)(FFH, "cmdSpeichern").PerformClick()
+        Assert.That(Sql("SELECT string_agg(GUID_Ort || ' ' || ID_LRT || ' ' || Jahr || ' ' || Bewertung || ' ' || COALESCE(Gutachterlich_Begruendung, ''), ',' ORDER BY Jahr) FROM tblFFHBewertungen"),
+                    [Is].EqualTo("f 1 2024 2 Entwässerung,f 1 2025 1 "))
     End Sub
 End Class

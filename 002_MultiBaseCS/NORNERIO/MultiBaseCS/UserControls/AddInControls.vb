@@ -311,6 +311,17 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _Bewertungen.BringToFront()
         End Sub
 
+        ''' <summary>A choice cell that stores the value of the text chosen or typed (Mono's own reads the text as the value).</summary>
+        Private Class ChoiceCell
+            Inherits DataGridViewComboBoxCell
+
+            Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As ComponentModel.TypeConverter, valueTypeConverter As ComponentModel.TypeConverter) As Object
+                Dim Column As DataGridViewComboBoxColumn = DirectCast(OwningColumn, DataGridViewComboBoxColumn)
+                Dim Match As DataRow = DirectCast(Column.DataSource, DataTable).Rows.Cast(Of DataRow)().FirstOrDefault(Function(r) r(Column.DisplayMember).ToString() = If(formattedValue, "").ToString())
+                Return If(Match Is Nothing, DBNull.Value, Match(Column.ValueMember))
+            End Function
+        End Class
+
         ''' <summary>Whether the species are assessed (else the habitat types).</summary>
         Public ReadOnly Property IsArten As Boolean
             Get
@@ -336,11 +347,11 @@ Namespace NORNERIO.MultiBaseCS.UserControls
                 Bewertungen.Rows.Add(Stufe)
             Next
             _Bewertungen.Columns.Add(New DataGridViewTextBoxColumn With {.DataPropertyName = "Jahr", .HeaderText = "Jahr", .Name = "Jahr"})
-            _Bewertungen.Columns.Add(New DataGridViewComboBoxColumn With {.DataPropertyName = "ID", .HeaderText = If(IsArten, "Art", "Lebensraumtyp"), .Name = "ID", .Width = 220,
+            _Bewertungen.Columns.Add(New DataGridViewComboBoxColumn With {.CellTemplate = New ChoiceCell, .DataPropertyName = "ID", .HeaderText = If(IsArten, "Art", "Lebensraumtyp"), .Name = "ID", .Width = 220,
                 .DisplayMember = "text", .ValueMember = "wert", .DataSource = Application.Database.GetDataTable(If(IsArten,
                 "SELECT ID_Art AS Wert, Art_Wissenschaftlich AS Text FROM tblArten ORDER BY 2", "SELECT ID_LRT AS Wert, CodeFFH || ' ' || COALESCE(Bezeichnung, '') AS Text FROM tblFFHLRT ORDER BY CodeFFH"))})
-            _Bewertungen.Columns.Add(New DataGridViewComboBoxColumn With {.DataPropertyName = "Bewertung", .HeaderText = "Bewertung", .Name = "Bewertung", .DisplayMember = "Text", .ValueMember = "Wert", .DataSource = Bewertungen})
-            _Bewertungen.Columns.Add(New DataGridViewComboBoxColumn With {.DataPropertyName = "Gutachterlich", .HeaderText = "Gutachterlich", .Name = "Gutachterlich", .DisplayMember = "Text", .ValueMember = "Wert", .DataSource = Bewertungen.Copy()})
+            _Bewertungen.Columns.Add(New DataGridViewComboBoxColumn With {.CellTemplate = New ChoiceCell, .DataPropertyName = "Bewertung", .HeaderText = "Bewertung", .Name = "Bewertung", .DisplayMember = "Text", .ValueMember = "Wert", .DataSource = Bewertungen})
+            _Bewertungen.Columns.Add(New DataGridViewComboBoxColumn With {.CellTemplate = New ChoiceCell, .DataPropertyName = "Gutachterlich", .HeaderText = "Gutachterlich", .Name = "Gutachterlich", .DisplayMember = "Text", .ValueMember = "Wert", .DataSource = Bewertungen.Copy()})
             _Bewertungen.Columns.Add(New DataGridViewTextBoxColumn With {.DataPropertyName = "Begruendung", .HeaderText = "Begründung", .Name = "Begruendung", .Width = 200})
             _Bewertungen.Columns.Add(New DataGridViewTextBoxColumn With {.DataPropertyName = "Wert", .HeaderText = "Wert", .Name = "Wert"})
         End Sub
