@@ -735,10 +735,12 @@ Partial Public Class frmMain
                         Dim Keep As Boolean = Tag = eMenuConstants.Erhalten_Alle OrElse _Ribbon.GetButton(Tag).Down
                         Select Case Tag
                             Case eMenuConstants.Erhalten_Alle
-                                For Each Field As String In {"Datum", "Beobachter", "Ort", "Art", "Anzahl", "Bemerkung"}.Concat(
-                                    RibbonControl.Items.OfType(Of BarBaseButtonItem)().Where(Function(i) i.Id > eMenuConstants.Erhalten_Erstes AndAlso i.Id < eMenuConstants.Erhalten_Alle).Select(Function(i) i.Caption))
+                                ' The check entries then show ticked the fields kept.
+                                Dim Entries As List(Of BarBaseButtonItem) = RibbonControl.Items.OfType(Of BarBaseButtonItem)().Where(Function(i) i.Id >= eMenuConstants.Erhalten_Erstes AndAlso i.Id < eMenuConstants.Erhalten_Alle).ToList()
+                                For Each Field As String In {"Datum", "Beobachter", "Ort", "Art", "Anzahl", "Bemerkung"}.Concat(Entries.Select(Function(i) i.Caption))
                                     _Eingabe.SetKeepField(Field, Keep)
                                 Next
+                                Entries.ForEach(Sub(i) i.Down = True)
                             Case Else
                                 Dim Field As String = _Ribbon.GetButton(Tag).Caption
                                 _Eingabe.SetKeepField(If(Field.StartsWith("Datum"), "Datum", If(Field.StartsWith("Orts"), "Ort", Field)), Keep)

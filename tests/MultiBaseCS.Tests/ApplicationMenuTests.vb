@@ -68,6 +68,31 @@ Public Class ApplicationMenuTests
     End Sub
 
     <Test>
+    Public Sub NewDatabase_IsCreatedAndOpened_AndTheListShowsItsObservations()
+        Dim Current As String = TestDatabase.CreateMultiBaseCS("mbcs_appmenu_test")
+        Using c As New Npgsql.NpgsqlConnection(Current)
+            c.Open()
+            Call New Npgsql.NpgsqlCommand("INSERT INTO tblDaten (GUID_Daten) VALUES ('d1')", c).ExecuteNonQuery()
+            Call New Npgsql.NpgsqlCommand("DROP DATABASE IF EXISTS mbcs_appmenu_neu WITH (FORCE)", c).ExecuteNonQuery()
+        End Using
+        TestDatabase.WriteINI("[Datenbank]", "Default_ConnectionString=" & Current)
+        _Form = OpenMainWindow()
+        Click(Menu.Menu_Liste)
+        Dim Liste = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of DataGridView)().First(Function(g) g.Name = "gridBeobachtungen")
+        Assert.That(Liste.Rows.Count, [Is].EqualTo(1))
+        Using New DialogAnswers(Sub(f)
+                                    DialogAnswers.AllControls(f).OfType(Of TextBox)().First().Text = "mbcs_appmenu_neu"
+                                    DialogAnswers.Click("OK")(f)
+                                End Sub, DialogAnswers.Click("OK"))
+            Click(Menu.Datenbank_Neu)
+        End Using
+        Assert.That(_Form.Application.Database.OLEDBConnection.Database, [Is].EqualTo("mbcs_appmenu_neu"))
+        Click(Menu.Menu_Eingabe)
+        Click(Menu.Menu_Liste)
+        Assert.That(Liste.Rows.Count, [Is].EqualTo(0), "the observations of the new database")
+    End Sub
+
+    <Test>
     Public Sub Backup_WritesTheDatabaseToItsFile()
         TestDatabase.WriteINI("[Datenbank]", "Default_ConnectionString=" & TestDatabase.CreateMultiBaseCS("mbcs_appmenu_test"))
         _Form = OpenMainWindow()

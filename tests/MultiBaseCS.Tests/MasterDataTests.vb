@@ -123,6 +123,9 @@ Public Class MasterDataTests
         Grid().EditingControl.Text = "Anna Muster"
         ClickButton("cmdSpeichern")
         Assert.That(Shown(), [Is].EqualTo({"Anna Muster"}))
+        ClickButton("cmdNeuerEintrag")
+        ClickButton("cmdSpeichern")
+        Assert.That(Shown(), [Is].EqualTo({"Anna Muster"}), "a new entry left untouched is not stored")
 
         Sql("INSERT INTO tblDaten (GUID_Daten, GUID_Beobachter) SELECT 'd1', GUID_Beobachter FROM tblBeobachter")
         Grid().Rows(0).Selected = True
@@ -136,7 +139,7 @@ Public Class MasterDataTests
 
     <Test>
     Public Sub SqlFunction_ListsTheObservationsMeetingIt_AndTheSpeciesTreeGroupsByGenus()
-        Sql("INSERT INTO tblArten (ID_Kategorie, Art_Wissenschaftlich) VALUES (4, 'Myotis myotis'), (4, 'Myotis daubentonii'); " &
+        Sql("INSERT INTO tblArten (ID_Kategorie, Art_Wissenschaftlich) VALUES (4, 'Myotis myotis'), (4, 'Myotis daubentonii'), (4, 'Eptesicus serotinus'); " &
             "INSERT INTO tblDaten (GUID_Daten, ID_Art, Anzahl) VALUES ('d1', 1, 1), ('d2', 2, 9); " &
             "INSERT INTO tblSQLFunktionen (Bezeichnung, SQLText) VALUES ('Große Kolonien', 'tblDaten.Anzahl > 5')")
         ShowList(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eMasterData.SQLFunctions)
@@ -148,8 +151,11 @@ Public Class MasterDataTests
         ShowList(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eMasterData.Artenbaum)
         Dim tree = DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of TreeView)().First(Function(t) t.Name = "treeArten")
         Assert.That(tree.Nodes(0).Text, [Is].EqualTo("Säugetiere"))
-        Assert.That(tree.Nodes(0).Nodes(0).Text, [Is].EqualTo("Myotis"))
-        Assert.That(tree.Nodes(0).Nodes(0).Nodes.Count, [Is].EqualTo(2))
+        Assert.That(tree.Nodes(0).Nodes(1).Text, [Is].EqualTo("Myotis"))
+        Assert.That(tree.Nodes(0).Nodes(1).Nodes.Count, [Is].EqualTo(2))
+        tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
+        ClickButton("cmdLöschen")
+        Assert.That(_Form.RibbonStatusBar.Controls.Cast(Of Control)().Select(Function(c) c.Text), Has.Member("Anzahl Einträge: 2 (0)"), "the count after the delete")
     End Sub
 
     <Test>

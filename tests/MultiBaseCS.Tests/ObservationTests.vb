@@ -201,6 +201,15 @@ Public Class ObservationTests
         DirectCast(DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "cmdKategorie4"), Button).PerformClick()
         Assert.That(Control(Of TextBox)("txtBestimmer").Text, [Is].EqualTo("B. Kundig"))
         Assert.That(Control(Of ComboBox)("cboArt").SelectedIndex, [Is].EqualTo(-1))
+
+        ' "Daten der aktuellen Beobachtung verwenden" ticks the fields it keeps; one click on an entry stops keeping its field.
+        Control(Of NumericUpDown)("numAnzahl").Value = 5
+        Click(Menu.Erhalten_Alle)
+        Dim Entries = _Form.RibbonControl.Items.OfType(Of DevExpress.XtraBars.BarBaseButtonItem)().Where(Function(i) i.Id >= Menu.Erhalten_Erstes AndAlso i.Id < Menu.Erhalten_Alle).ToList()
+        Assert.That(Entries.All(Function(i) i.Down))
+        Click(Entries.First(Function(i) i.Caption = "Anzahl").Id)
+        DirectCast(DialogAnswers.AllControls(_Form).First(Function(c) c.Name = "cmdKategorie4"), Button).PerformClick()
+        Assert.That(Control(Of NumericUpDown)("numAnzahl").Text, [Is].EqualTo("1"))
     End Sub
     <Test>
     Public Sub InputKeys_PageDownGoesToTheNextAndCtrlDigitStartsANewObservationOfTheCategory()
