@@ -224,13 +224,10 @@ Namespace NORNERIO.MultiBaseCS.UserControls
         Public Function Store() As Boolean
             If _Table Is Nothing Then Return False
             EndGridEdit(_Grid)
-            ' A new entry left untouched (nothing typed but the key it was given) is not stored, as the grid's own new row.
-            For Each Row As DataRow In _Table.Rows.Cast(Of DataRow)().Where(Function(r) r.RowState = DataRowState.Added AndAlso _Table.Columns.Cast(Of DataColumn)().
-                All(Function(c) (c.ColumnName = Source(1) AndAlso Source(1).StartsWith("GUID_")) OrElse Standard.Components.NZ(r(c), "").ToString() = "")).ToList()
-                _Table.Rows.Remove(Row)
-            Next
             Try
-                _Adapter.Update(_Table)
+                ' A new entry left untouched (nothing typed but the key it was given) is not stored, as the grid's own new row.
+                _Adapter.Update(_Table.Rows.Cast(Of DataRow)().Where(Function(r) r.RowState <> DataRowState.Added OrElse _Table.Columns.Cast(Of DataColumn)().
+                    Any(Function(c) Not (c.ColumnName = Source(1) AndAlso Source(1).StartsWith("GUID_")) AndAlso Standard.Components.NZ(r(c), "").ToString() <> "")).ToArray())
             Catch ex As DbException
                 Application.ShowMsgBox_Error("Die Stammdaten können nicht gespeichert werden: " & ex.Message)
                 Return False
