@@ -735,7 +735,7 @@ Partial Public Class frmMain
                         Dim Keep As Boolean = Tag = eMenuConstants.Erhalten_Alle OrElse _Ribbon.GetButton(Tag).Down
                         Select Case Tag
                             Case eMenuConstants.Erhalten_Alle
-                                ' The check entries then show ticked the fields kept.
+                                ' The action keeps every field; its check entries then show them ticked.
                                 Dim Entries As List(Of BarBaseButtonItem) = RibbonControl.Items.OfType(Of BarBaseButtonItem)().Where(Function(i) i.Id >= eMenuConstants.Erhalten_Erstes AndAlso i.Id < eMenuConstants.Erhalten_Alle).ToList()
                                 For Each Field As String In {"Datum", "Beobachter", "Ort", "Art", "Anzahl", "Bemerkung"}.Concat(Entries.Select(Function(i) i.Caption))
                                     _Eingabe.SetKeepField(Field, Keep)

@@ -118,9 +118,14 @@ Public Class MapTests
         End Using
         Dim map = View(Of ctlExportMap)()
         Dim spot As PointF = map.MapToScreen(map.Items(0).Geometry.Coordinate.X, map.Items(0).Geometry.Coordinate.Y)
-        Using image As New Bitmap(file)
-            Assert.That(image.GetPixel(CInt(spot.X), CInt(spot.Y)).ToArgb(), [Is].Not.EqualTo(Color.White.ToArgb()), "the point on the blank map")
-        End Using
+        Try
+            Using image As New Bitmap(file)
+                Assert.That(image.GetPixel(CInt(spot.X), CInt(spot.Y)).ToArgb(), [Is].Not.EqualTo(Color.White.ToArgb()), "the point on the blank map")
+            End Using
+        Finally
+            ' Mono's file dialogs hang when closed while they make thumbnails of the images in their folder.
+            IO.File.Delete(file)
+        End Try
     End Sub
 
     <Test>
