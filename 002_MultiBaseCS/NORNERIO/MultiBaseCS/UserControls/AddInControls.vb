@@ -295,15 +295,6 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             AddToolButton(Tools, "Speichern", Sub() Store())
             HideColumns(_Gebiete, "guid_ort")
             AddHandler _Gebiete.SelectionChanged, Sub() LoadBewertungen()
-            ' The choice columns show the text of their value (habitat type, species, A/B/C).
-            AddHandler _Bewertungen.CellFormatting, Sub(sender, e)
-                                                        Dim Column As DataGridViewComboBoxColumn = TryCast(_Bewertungen.Columns(e.ColumnIndex), DataGridViewComboBoxColumn)
-                                                        If Column Is Nothing OrElse e.Value Is Nothing OrElse e.Value Is DBNull.Value Then Exit Sub
-                                                        Dim Match As DataRow = DirectCast(Column.DataSource, DataTable).Rows.Cast(Of DataRow)().FirstOrDefault(Function(r) r(Column.ValueMember).Equals(e.Value))
-                                                        If Match Is Nothing Then Exit Sub
-                                                        e.Value = Match(Column.DisplayMember).ToString()
-                                                        e.FormattingApplied = True
-                                                    End Sub
             KeepEmptyRow(_Bewertungen, "ID")
             Controls.Add(_Bewertungen)
             Controls.Add(_Gebiete)
@@ -311,14 +302,27 @@ Namespace NORNERIO.MultiBaseCS.UserControls
             _Bewertungen.BringToFront()
         End Sub
 
-        ''' <summary>A choice cell that stores the value of the text chosen or typed (Mono's own reads the text as the value).</summary>
+        ''' <summary>
+        ''' A choice cell (habitat type, species, A/B/C) that shows the text of its value and stores the value of the text
+        ''' chosen or typed (Mono's own shows the value and reads the text as the value).
+        ''' </summary>
         Private Class ChoiceCell
             Inherits DataGridViewComboBoxCell
 
+            ''' <summary>The entry of the column's choice list whose column Member holds Value; Nothing where none does.</summary>
+            Private Function Entry(Member As String, Value As Object) As DataRow
+                Return DirectCast(DirectCast(OwningColumn, DataGridViewComboBoxColumn).DataSource, DataTable).Rows.Cast(Of DataRow)().FirstOrDefault(Function(r) r(Member).Equals(Value))
+            End Function
+
+            Protected Overrides Function GetFormattedValue(value As Object, rowIndex As Integer, ByRef cellStyle As DataGridViewCellStyle, valueTypeConverter As ComponentModel.TypeConverter,
+                                                           formattedValueTypeConverter As ComponentModel.TypeConverter, context As DataGridViewDataErrorContexts) As Object
+                Dim Match As DataRow = If(value Is Nothing, Nothing, Entry(ValueMember, value))
+                Return If(Match Is Nothing, MyBase.GetFormattedValue(value, rowIndex, cellStyle, valueTypeConverter, formattedValueTypeConverter, context), Match(DisplayMember).ToString())
+            End Function
+
             Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As ComponentModel.TypeConverter, valueTypeConverter As ComponentModel.TypeConverter) As Object
-                Dim Column As DataGridViewComboBoxColumn = DirectCast(OwningColumn, DataGridViewComboBoxColumn)
-                Dim Match As DataRow = DirectCast(Column.DataSource, DataTable).Rows.Cast(Of DataRow)().FirstOrDefault(Function(r) r(Column.DisplayMember).ToString() = If(formattedValue, "").ToString())
-                Return If(Match Is Nothing, DBNull.Value, Match(Column.ValueMember))
+                Dim Match As DataRow = Entry(DisplayMember, If(formattedValue, "").ToString())
+                Return If(Match Is Nothing, DBNull.Value, Match(ValueMember))
             End Function
         End Class
 
