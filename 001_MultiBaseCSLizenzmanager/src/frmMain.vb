@@ -384,7 +384,7 @@ Public Class frmMain
         Dim oExc As Exception = exc
 
         Try
-            sStackFrame.Append(exc.StackTrace.ToString())
+            sStackFrame.Append(exc.StackTrace)
 
             Do While Not DoExit
                 If Not oExc Is Nothing Then
@@ -419,8 +419,9 @@ Public Class frmMain
                 ' backwards lists calls from the outermost caller down to the throw site.
                 For i As Integer = aStackFrame.GetUpperBound(0) To aStackFrame.GetLowerBound(0) Step -1
                     ' Drops the first character and everything from "(" on, leaving only the
-                    ' method name. A line without "(" makes Substring throw, and the empty Catch
-                    ' below ends the whole display silently.
+                    ' method name. A line without "(" (an empty inner trace, a separator line)
+                    ' names no method and is skipped.
+                    If aStackFrame(i).IndexOf("(") < 1 Then Continue For
                     Dim cFrame As String = aStackFrame(i).ToString().Substring(1, aStackFrame(i).IndexOf("(") - 1).Trim()
 
                     ' "bei " is the German form of the "at " prefix in localized stack traces.
@@ -478,7 +479,7 @@ Public Class frmMain
             With oSFD
                 .Filter = "Datenbank-Verbindungsdateien (*.UDL, *.PostgreSQL, *.ConnectionString)|*.udl;*.postgresql;*.connectionstring"
                 .FilterIndex = 1
-                .InitialDirectory = System.Windows.Forms.Application.ExecutablePath
+                .InitialDirectory = System.Windows.Forms.Application.StartupPath
                 .Title = "Verbindungsdatei zur Lizenzdatenbank auswählen"
                 .CheckPathExists = True
                 .RestoreDirectory = False

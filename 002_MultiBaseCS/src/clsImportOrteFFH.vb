@@ -29,7 +29,7 @@ Public Class clsImportOrteFFH
     Public Event SetFilter As SetFilterEventHandler
 
     Private Const cAppTitle As String = "MultiBaseCS"
-    Private Const cConnectionTestDatenbankSQLServer As String = "Provider=SQLOLEDB.1;Password=<password>;User ID=MultiBaseCS_HomeUser;Initial Catalog=MultiBaseCS_FFH_BfN;Data Source=localhost\MULTIBASECS"
+    Private Const cConnectionTestDatenbankSQLServer As String = "Provider=SQLOLEDB.1;User ID=MultiBaseCS_HomeUser;Initial Catalog=MultiBaseCS_FFH_BfN;Data Source=localhost\MULTIBASECS"
 
     Private Const cImportFileMDB1 As String = "D:\Projekte\2022\BfN - FFH-Monitoring\Projektdaten\Monitoring_DB_Datenstand_2019\Daten_Arten_V404_alleBL.mdb"
     Private Const cImportFileMDB2 As String = "D:\Projekte\2022\BfN - FFH-Monitoring\Projektdaten\Monitoring_DB_Datenstand_2019\Daten_LRT_V405_alleBL.mdb"
@@ -56,7 +56,7 @@ Public Class clsImportOrteFFH
                 With _SQL_Server
                     .ConnectionContext.LoginSecure = False
                     .ConnectionContext.Login = "sa"
-                    .ConnectionContext.Password = "<password>"
+                    .ConnectionContext.Password = _App.Version.INIFileData.GetValue("SQLServer_sa_Password")
                 End With
             End If
             Return _SQL_Server
@@ -75,6 +75,7 @@ Public Class clsImportOrteFFH
             For CountUsers As Integer = 0 To _SQL_Server_LocalDB.Logins.Count - 1
                 If _SQL_Server_LocalDB.Logins(CountUsers).Name.Trim.ToLower = System.Security.Principal.WindowsIdentity.GetCurrent.Name.ToString.Trim.ToLower Then
                     _SQL_Server_LocalDB.Logins(CountUsers).Language = "german"
+                    _SQL_Server_LocalDB.Logins(CountUsers).Alter()
                 End If
             Next
             Return _SQL_Server_LocalDB
@@ -151,11 +152,12 @@ Public Class clsImportOrteFFH
             ' closes.
             If _CancelTestlauf Then Exit Sub
 
-            _Progress.AddLogText("FFH-Gebiete werden importiert", frmProgress.LogType.Error)
+            _Progress.AddLogText("FFH-Gebiete werden importiert", frmProgress.LogType.Normal)
             _Progress?.PerformStep()
 
             If _CancelTestlauf Then Exit Sub
             ImportOrteFromMDB(cImportFileMDB1)
+            If _CancelTestlauf Then Exit Sub
 
             _Progress.IsShowMarquee = False
             _Progress.Value = _Progress.MaxValue
@@ -172,6 +174,7 @@ Public Class clsImportOrteFFH
             _App.BusyEnd("Import Orte")
 
             _Progress?.CloseProgress()
+            _qOLECnn?.Close()
             ' This is cleared so that a later import starts with a fresh progress form.
             _Progress = Nothing
 
@@ -191,11 +194,12 @@ Public Class clsImportOrteFFH
 
             If _CancelTestlauf Then Exit Sub
 
-            _Progress.AddLogText("FFH-Gebiete werden importiert", frmProgress.LogType.Error)
+            _Progress.AddLogText("FFH-Gebiete werden importiert", frmProgress.LogType.Normal)
             _Progress?.PerformStep()
 
             If _CancelTestlauf Then Exit Sub
             ImportLRTFromMDB(cImportFileMDB2)
+            If _CancelTestlauf Then Exit Sub
 
             _Progress.IsShowMarquee = False
             _Progress.Value = _Progress.MaxValue
@@ -211,6 +215,7 @@ Public Class clsImportOrteFFH
             _App.BusyEnd("Import LRT's")
 
             _Progress?.CloseProgress()
+            _qOLECnn?.Close()
             _Progress = Nothing
 
         End Try
@@ -258,6 +263,7 @@ Public Class clsImportOrteFFH
             ' This keeps the progress form responsive and lets a Cancel click be handled during
             ' the loop.
             Application.DoEvents()
+            If _CancelTestlauf Then Exit Sub
 
             qBundesland = New clsBundesland(Loop_Bundesland)
 
@@ -313,6 +319,7 @@ Public Class clsImportOrteFFH
 
                 _Progress?.PerformStep()
                 Application.DoEvents()
+                If _CancelTestlauf Then Exit Sub
 
                 qOrt = New clsOrt(_App, .Item("GUID_Ort").ToString, False)
 
@@ -585,7 +592,7 @@ Public Class clsImportOrteFFH
 
         With qImport
             .FileName = sFileName
-            .ID_Importtyp = clsEnums.eImportTypes.FFH_BfN_Arten
+            .ID_Importtyp = clsEnums.eImportTypes.FFH_BfN_LRT
             .DateImport = Now
             .Store()
         End With
@@ -605,6 +612,7 @@ Public Class clsImportOrteFFH
 
                 _Progress?.PerformStep()
                 Application.DoEvents()
+                If _CancelTestlauf Then Exit Sub
 
                 qOrt = New clsOrt(_App, .Item("GUID_Ort").ToString, False)
 
@@ -635,7 +643,7 @@ Public Class clsImportOrteFFH
                     qOrt.SetNewOrt(CDbl(NZ(.Item("UTMRechtswert"), 0)), CDbl(NZ(.Item("UTMHochwert"), 0)), 25832, Nothing)
                 End If
 
-                qOrt.Mapping_ID_Ortstyp_Add(CInt(clsOrt.eOrtstyp.FFH_BfN_Art))
+                qOrt.Mapping_ID_Ortstyp_Add(CInt(clsOrt.eOrtstyp.FFH_BfN_LRT))
 
                 qOrt.Store()
 

@@ -42,7 +42,8 @@ Friend Class clsTestKlasse
     Private Const cNewProgressBar = False
 
     'Testdatenbank SQL Server
-    Private Const cConnectionTestDatenbankSQLServer As String = "Provider=SQLOLEDB.1;Password=<DB_PASSWORD>;User ID=MultiBaseCS_HomeUser;Initial Catalog=MultiBaseCS_TestDatenbank;Data Source=localhost\MULTIBASECS"
+    ' The password of MultiBaseCS_HomeUser is added from the settings file.
+    Private Const cConnectionTestDatenbankSQLServer As String = "Provider=SQLOLEDB.1;User ID=MultiBaseCS_HomeUser;Initial Catalog=MultiBaseCS_TestDatenbank;Data Source=localhost\MULTIBASECS"
 
     'Testdatenbank SQL Server Express localDB
     Private Const cTestDatenbankLocalDB As String = "MultiBaseCS_Testdatenbank"
@@ -116,7 +117,8 @@ Friend Class clsTestKlasse
 
     ''' <summary>
     ''' The server object is created once and reused. It targets the named instance on the local
-    ''' machine and uses SQL authentication rather than the Windows account.
+    ''' machine and uses SQL authentication rather than the Windows account; the password of "sa" is the
+    ''' SQLServer_sa_Password entry of the settings file.
     ''' </summary>
     Private ReadOnly Property SQL_Server As Microsoft.SqlServer.Management.Smo.Server
         Get
@@ -129,7 +131,7 @@ Friend Class clsTestKlasse
 
                     .ConnectionContext.LoginSecure = False
                     .ConnectionContext.Login = "sa"
-                    .ConnectionContext.Password = "<SA_PASSWORD>"
+                    .ConnectionContext.Password = _App.Version.INIFileData.GetValue("SQLServer_sa_Password")
 
                 End With
 
@@ -162,6 +164,7 @@ Friend Class clsTestKlasse
 
                 If _SQL_Server_LocalDB.Logins(index).Name.Trim.ToLower = WindowsIdentity.GetCurrent.Name.ToString.Trim.ToLower Then
                     _SQL_Server_LocalDB.Logins(index).Language = "german"
+                    _SQL_Server_LocalDB.Logins(index).Alter()
                 End If
 
             Next
@@ -222,8 +225,10 @@ Friend Class clsTestKlasse
         Try
 
             ' The constructor already set this, but the Finally block clears it after every run,
-            ' so a second run on the same instance needs it set again.
+            ' so a second run on the same instance needs it set again, and a cancel of the run
+            ' before must not stop this one.
             _App.TestLauf = True
+            _CancelTestlauf = False
 
             _App.BusyStart("Testlauf")
 
@@ -324,7 +329,7 @@ Friend Class clsTestKlasse
                 Select Case iStep
 
                     Case 1
-                        _Form.ChangeDataBasePath(cConnectionTestDatenbankSQLServer, NoMessage:=False)
+                        _Form.ChangeDataBasePath(cConnectionTestDatenbankSQLServer & ";Password=" & _App.Version.INIFileData.GetValue("SQLServer_HomeUser_Password"), NoMessage:=False)
                     Case 2
                         _Form.ChangeDataBasePath(cConnectionTestDatenbankLocalDB, NoMessage:=False)
                     Case 3
@@ -482,7 +487,7 @@ Friend Class clsTestKlasse
                 If _CancelTestlauf = True Then Exit Sub
 
                 ' ### Export
-                ExportData2MBCE()
+                If ExportData2MBCE() = False Then Throw New Exception("Der Export in eine MultiBaseCS Datenbank (MBCE) ist fehlgeschlagen.")
 
                 ' ### in das Portal Batlas.info exportieren
                 If _CancelTestlauf = True Then Exit Sub
@@ -493,7 +498,7 @@ Friend Class clsTestKlasse
                 If _CancelTestlauf = True Then Exit Sub
 
                 ' ### Export
-                ExportDataToRestBatlas()
+                If ExportDataToRestBatlas() = False Then Throw New Exception("Der Export in das Portal Batlas.info ist fehlgeschlagen.")
 
                 If _CancelTestlauf = True Then Exit Sub
                 ' ShowStammdaten returns False only when cancelled, so this stops the run only on
@@ -1203,30 +1208,32 @@ Friend Class clsTestKlasse
                         _Progress.AddLogText("Nutzer ""MultiBaseCS_HomeUser"" wird erstellt", frmProgress.LogType.Normal)
                         _Progress?.PerformStep()
 
-                        ' The login is created only if it is missing and gets the sysadmin server
-                        ' role. An existing login keeps its current settings and roles.
+                        ' The login is created only if it is missing and gets the dbcreator server
+                        ' role; the test database is its own through db_owner below. Its password
+                        ' is the SQLServer_HomeUser_Password entry of the settings file. An
+                        ' existing login keeps its current settings and roles.
                         oLogin = New Microsoft.SqlServer.Management.Smo.Login(SQL_Server, "MultiBaseCS_HomeUser")
 
                         With oLogin
 
                             .DefaultDatabase = "master"
-                            ' Turning the policy checks off lets the fixed password be used
-                            ' regardless of the Windows password policy.
-                            .PasswordPolicyEnforced = False
+                            ' The Windows password policy applies to the password; it does not
+                            ' expire, as the program's connections keep it.
+                            .PasswordPolicyEnforced = True
                             .PasswordExpirationEnabled = False
 
                             .Language = "german"
 
                             .Name = "MultiBaseCS_HomeUser"
                             .LoginType = Microsoft.SqlServer.Management.Smo.LoginType.SqlLogin
-                            .Create("<DB_PASSWORD>")
+                            .Create(_App.Version.INIFileData.GetValue("SQLServer_HomeUser_Password"))
 
                         End With
 
                         ' The login list is refreshed around AddToRole so the newly created login
                         ' is part of the server's cached collection.
                         SQL_Server.Logins.Refresh()
-                        oLogin.AddToRole("sysadmin")
+                        oLogin.AddToRole("dbcreator")
                         SQL_Server.Logins.Refresh()
 
                     End If
@@ -1313,7 +1320,7 @@ Friend Class clsTestKlasse
         Dim Exp As Boolean = False
 
         ' The text says "successfully" whatever StartExport returned. Result is the only failure
-        ' signal, and DoTestlauf does not read it.
+        ' signal; DoTestlauf ends the run with an error when it is False.
         _App.AddTextLog("Testlauf", "Daten in das Portal Batlas.info erfolgreich exportiert (" & CStr(_Export.NumWorkDone) & " Beobachtungen)", "")
         _Progress.AddLogText("Daten in das Portal Batlas.info erfolgreich exportiert (" & CStr(_Export.NumWorkDone) & " Beobachtungen)", frmProgress.LogType.Normal)
 
@@ -2025,8 +2032,7 @@ Friend Class clsTestKlasse
 
     ''' <summary>
     ''' The flag is set only after the user confirms. The step that is running finishes, and the
-    ''' next flag check ends the run. Nothing in this class clears the flag, so once set, every
-    ''' later run on this instance exits at its first check.
+    ''' next flag check ends the run. DoTestlauf clears the flag when a run starts.
     ''' </summary>
     Private Sub _Progress_CancelClicked() Handles _Progress.CancelClicked
 

@@ -194,7 +194,7 @@ Public Class clsUsercode
                                     AccessibleRole = If(ObjectData?.AccessibleRole.ToString, "")
                                     AccessibleDescription = If(ObjectData?.AccessibleDescription, "")
                                     AccessibleDefaultActionDescription = If(ObjectData?.AccessibleDefaultActionDescription, "")
-                                    Tag = CStr(If(ObjectData?.Tag, ""))
+                                    Tag = If(ObjectData?.Tag?.ToString, "")
                                 Else
                                     ' An AnzahlControls of -1 marks a type with neither
                                     ' constructor. Type2 stays empty in this branch.
@@ -235,14 +235,18 @@ Public Class clsUsercode
                                     If Parameter Then
                                         ObjectData = CType(ConstructorInfo.Invoke(New Object() {Application}), Control)
                                     Else
-                                        ObjectData = CType(ConstructorInfo.Invoke(Nothing), Control)
+                                        Try
+                                            ObjectData = CType(ConstructorInfo.Invoke(Nothing), Control)
+                                        Catch ex As Exception
+                                            Continue For
+                                        End Try
                                     End If
                                     Type2 = GetLastPart(formType.BaseType.ToString)
                                     formName = If(ObjectData?.AccessibleName, "")
                                     AccessibleRole = If(ObjectData?.AccessibleRole.ToString, "")
                                     AccessibleDescription = If(ObjectData?.AccessibleDescription, "")
                                     AccessibleDefaultActionDescription = If(ObjectData?.AccessibleDefaultActionDescription, "")
-                                    Tag = CStr(If(ObjectData?.Tag, ""))
+                                    Tag = If(ObjectData?.Tag?.ToString, "")
                                 Else
                                     formName = "Keinen Standardkonstruktor"
                                     WriteFormToDatabase(connection, _Count, Type2, formType.FullName, asm.GetName().Name, formName, AccessibleRole, AccessibleDescription, AccessibleDefaultActionDescription, Tag, -1)
@@ -355,7 +359,7 @@ Public Class clsUsercode
             ' up to four more levels, keeping the ToString of the last non-null parent reached.
             ParentControl = ctl.Parent
             ParentForm = ParentControl.ToString
-            If ParentForm.Substring(0, 3) <> "NORNERIO." Or ParentForm = "NORNERIO.Standard.Controls.Eingabe" Then
+            If ParentForm.StartsWith("NORNERIO.") = False Or ParentForm = "NORNERIO.Standard.Controls.Eingabe" Then
                 If ParentControl IsNot Nothing Then
                     ParentControl = ParentControl.Parent
                     If ParentControl IsNot Nothing Then
@@ -363,7 +367,7 @@ Public Class clsUsercode
                     End If
                 End If
             End If
-            If ParentForm.Substring(0, 3) <> "NORNERIO." Or ParentForm = "NORNERIO.Standard.Controls.Eingabe" Then
+            If ParentForm.StartsWith("NORNERIO.") = False Or ParentForm = "NORNERIO.Standard.Controls.Eingabe" Then
                 If ParentControl IsNot Nothing Then
                     ParentControl = ParentControl.Parent
                     If ParentControl IsNot Nothing Then
@@ -371,7 +375,7 @@ Public Class clsUsercode
                     End If
                 End If
             End If
-            If ParentForm.Substring(0, 3) <> "NORNERIO." Or ParentForm = "NORNERIO.Standard.Controls.Eingabe" Then
+            If ParentForm.StartsWith("NORNERIO.") = False Or ParentForm = "NORNERIO.Standard.Controls.Eingabe" Then
                 If ParentControl IsNot Nothing Then
                     ParentControl = ParentControl.Parent
                     If ParentControl IsNot Nothing Then
@@ -379,7 +383,7 @@ Public Class clsUsercode
                     End If
                 End If
             End If
-            If ParentForm.Substring(0, 3) <> "NORNERIO." Or ParentForm = "NORNERIO.Standard.Controls.Eingabe" Then
+            If ParentForm.StartsWith("NORNERIO.") = False Or ParentForm = "NORNERIO.Standard.Controls.Eingabe" Then
                 If ParentControl IsNot Nothing Then
                     ParentControl = ParentControl.Parent
                     If ParentControl IsNot Nothing Then
@@ -403,7 +407,7 @@ Public Class clsUsercode
             command.Parameters.AddWithValue("@AccessibleRole", If(ctl?.AccessibleRole.ToString, ""))
             command.Parameters.AddWithValue("@AccessibleDescription", If(ctl?.AccessibleDescription, ""))
             command.Parameters.AddWithValue("@AccessibleDefaultActionDescription", If(ctl?.AccessibleDefaultActionDescription, ""))
-            command.Parameters.AddWithValue("@Tag", If(ctl?.Tag, ""))
+            command.Parameters.AddWithValue("@Tag", If(ctl?.Tag?.ToString, ""))
 
             command.ExecuteNonQuery()
         End Using

@@ -159,6 +159,11 @@ Partial Public Class frmMain
 
         .ShowProgress = True
 
+        ' Each export hands on its own observations; none are left from the export before.
+        .Observations = New clsGUIDCollection
+        .Observations_IDs = New List(Of Integer)
+        .GUID_Parents = New clsGUIDCollection
+
         ' In test mode the file name and data source are fixed here, because the assistant below
         ' is skipped.
         If bSoftwareTest Then

@@ -237,6 +237,9 @@ Partial Public Class frmMain
                     ' range. IsNumber decides what reaches it.
                     eState = _App.NetObjects.Functions.GetStatus_Daten(CInt(SearchText), _App)
                     Select Case eState
+                        Case eDataStatus.Deleted
+                            MessageBox.Show("Die gesuchte Beobachtung wurde bereits gelöscht.", _App.Version.AppTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            Exit Sub
                         Case eDataStatus.Recyclebin
                             MessageBox.Show("Die gesuchte Beobachtung befindet sich im Papierkorb.", _App.Version.AppTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Exit Sub

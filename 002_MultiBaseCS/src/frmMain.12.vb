@@ -666,7 +666,7 @@ Partial Public Class frmMain
 
         Dim Item As ListViewItem = CType(_Combo_Liste_MaxList.SelectedItem, ListViewItem)
         If CInt(Item.Tag) < 0 Then
-            _App.System.ShowHelp(clsEnums.eHelpContext.Tab_Orte_Gebiete, "")
+            _App.System.ShowHelp(clsEnums.eHelpContext.Profi_Liste, "")
             For Each Item In _Combo_Liste_MaxList.Items
                 If CInt(Item.Tag) = _Max_Count_Liste Then
                     _Combo_Liste_MaxList.SelectedItem = Item

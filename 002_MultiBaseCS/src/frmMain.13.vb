@@ -9,8 +9,8 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Sets each observer's country region from the free-text note in Bemerkung. Every distinct
     ''' note is mapped to a standard country name, that name is looked up in tblRegionen, and the
-    ''' region is written to every observer whose note contains the note's text. Matching rows lose
-    ''' any GUID_Region they already had.
+    ''' region is written to every observer whose note, without its "Land:" prefix, is the note's
+    ''' text. Matching rows lose any GUID_Region they already had.
     ''' </summary>
     Private Sub SetLaenderCodeZentrale()
         Dim ds As DataSet
@@ -18,8 +18,7 @@ Partial Public Class frmMain
             Case eDBMS.PostgreSQL
                 ' Unlike the other variant, this one keeps empty notes. An empty note still
                 ' changes nothing, because it falls to Case Else below. Casting to NVARCHAR(100)
-                ' cuts notes to 100 characters. The UPDATE matches by substring, so full-length
-                ' rows are still reached.
+                ' cuts notes to 100 characters; no country name is that long.
                 ds = _App.Database.GetDataset("SELECT DISTINCT(CAST(Bemerkung AS NVARCHAR(100))) AS Bemerkung FROM tblBeobachter WHERE NOT Bemerkung IS NULL")
             Case Else
                 ds = _App.Database.GetDataset("SELECT DISTINCT(CAST(Bemerkung AS NVARCHAR(100))) AS Bemerkung FROM tblBeobachter WHERE NOT Bemerkung IS NULL AND NOT Bemerkung LIKE ''")
@@ -34,8 +33,8 @@ Partial Public Class frmMain
             For Each dr As DataRow In ds.Tables(0).Rows
                 ' A null note becomes an empty string, which reaches Case Else and is skipped.
                 landalt = Nz(dr.Item("Bemerkung"), "").ToString.Trim
-                ' Removes every "Land:" prefix (this is case-sensitive). The UPDATE searches for
-                ' this same remaining text, so notes with and without the prefix both match.
+                ' Removes every "Land:" prefix (this is case-sensitive). The UPDATE compares the notes
+                ' without it, so notes with and without the prefix both match.
                 landalt = landalt.Replace("Land:", "").Trim
                 landneu = ""
                 ' Matching is on the upper-cased note, so every label must be upper case. Labels
@@ -204,7 +203,7 @@ Partial Public Class frmMain
                     Case "GUINEA"
                         landneu = "Guinea"
                     Case "GUINEA-BISSAU"
-                        landneu = "Guinea"
+                        landneu = "Guinea-Bissau"
                     Case "Guinea-Bissau - Guinea-Bissau".ToUpper
                         landneu = "Guinea-Bissau"
                     Case "HONG KONG"
@@ -342,21 +341,16 @@ Partial Public Class frmMain
                     Else
                         Select Case _App.Database.DBMS
                             Case eDBMS.PostgreSQL
-                                ' The match is a substring search over the whole note, so a short
-                                ' spelling also updates rows whose longer note contains it.
-                                ' Example: the note "Guinea" maps to region "Guinea" but also
-                                ' matches rows noted "Guinea-Bissau - Guinea-Bissau", which map to
-                                ' "Guinea-Bissau". If both regions exist, those rows end up with
-                                ' whichever is written last, and that follows the order of the
-                                ' DISTINCT rows. Only apostrophes are doubled, so % or _ in a note
-                                ' still act as LIKE wildcards.
-                                _App.NetObjects.Access.Execute(_App.Database.OLEDBConnection, "UPDATE tblBeobachter SET GUID_Region = '" & guidregion.Replace("'", "''") & "' WHERE UPPER(Bemerkung) LIKE UPPER('%" & landalt.Replace("'", "''") & "%')", 0, Nothing, True)
+                                ' The match is on the whole note without its "Land:" prefix, so a
+                                ' short spelling such as "Korea" does not reach the observers of a
+                                ' longer note that contains it.
+                                _App.NetObjects.Access.Execute(_App.Database.OLEDBConnection, "UPDATE tblBeobachter SET GUID_Region = '" & guidregion.Replace("'", "''") & "' WHERE UPPER(TRIM(REPLACE(Bemerkung, 'Land:', ''))) = UPPER('" & landalt.Replace("'", "''") & "')", 0, Nothing, True)
                             Case eDBMS.Oracle
-                                _App.NetObjects.Access.Execute(_App.Database.OLEDBConnection, "UPDATE tblBeobachter SET GUID_Region = '" & guidregion.Replace("'", "''") & "' WHERE UPPER(Bemerkung) LIKE UPPER('%" & landalt.Replace("'", "''") & "%')", 0, Nothing, True)
+                                _App.NetObjects.Access.Execute(_App.Database.OLEDBConnection, "UPDATE tblBeobachter SET GUID_Region = '" & guidregion.Replace("'", "''") & "' WHERE UPPER(TRIM(REPLACE(Bemerkung, 'Land:', ''))) = UPPER('" & landalt.Replace("'", "''") & "')", 0, Nothing, True)
                             Case Else
                                 ' landalt keeps the note's original case here. Whether the match
                                 ' ignores case depends on the database collation.
-                                _App.NetObjects.Access.Execute(_App.Database.OLEDBConnection, "UPDATE tblBeobachter SET GUID_Region = '" & guidregion.Replace("'", "''") & "' WHERE Bemerkung LIKE '%" & landalt.Replace("'", "''") & "%'", 0, Nothing, True)
+                                _App.NetObjects.Access.Execute(_App.Database.OLEDBConnection, "UPDATE tblBeobachter SET GUID_Region = '" & guidregion.Replace("'", "''") & "' WHERE LTRIM(RTRIM(REPLACE(Bemerkung, 'Land:', ''))) = '" & landalt.Replace("'", "''") & "'", 0, Nothing, True)
                         End Select
                     End If
                 End If

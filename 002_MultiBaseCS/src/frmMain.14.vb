@@ -115,21 +115,26 @@ Partial Public Class frmMain
             UseWaitCursor = True
             Me.Cursor = Cursors.WaitCursor
 
-            ' The chosen name is stored before the file is written, so it is remembered even when
-            ' writing fails. Each template has its own key, for example "FileDialogSaveRestore_"
-            ' followed by the number of BB9510.
+            ' The dialog's default OverwritePrompt has already asked before an existing file is
+            ' deleted. A file that cannot be replaced, such as one open in another program, is
+            ' reported and its name is not stored.
+            Try
+                If File.Exists(FileName) = True Then
+                    File.Delete(FileName)
+                End If
+
+                File.WriteAllBytes(FileName, abyResource)
+            Catch ex As Exception
+                Me.Cursor = Cursors.Default
+                UseWaitCursor = False
+                MessageBox.Show("Die Importvorlage konnte nicht erstellt werden." & vbNewLine & vbNewLine & ex.Message, _App.Version.AppTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End Try
+
+            ' The chosen name is stored once the file is written. Each template has its own key,
+            ' for example "FileDialogSaveRestore_" followed by the number of BB9510.
             _App.NetObjects.Registry.Save34uFormSetting(_App.Version.AppTitle, cRegistryName, "FileDialogSaveRestore_" & CInt(Resource), FileName.ToString())
 
-            ' The dialog's default OverwritePrompt has already asked before an existing file is
-            ' deleted.
-            If File.Exists(FileName) = True Then
-                File.Delete(FileName)
-            End If
-
-            File.WriteAllBytes(FileName, abyResource)
-
-            ' This only checks that the file exists afterwards. Exceptions from Delete or
-            ' WriteAllBytes are not caught in this method.
             If File.Exists(FileName) = False Then
                 Me.Cursor = Cursors.Default
                 UseWaitCursor = False
@@ -306,7 +311,7 @@ Partial Public Class frmMain
                 If _App.Version.AppEdition = clsEnums.eAppEdition.Viewer Then Exit Sub
                 ' Without a ring number the BatBase module opens but keeps whatever ring number it
                 ' already had.
-                Ringnummer = _App.NetObjects.Access.DLookup(_App.Database.OLEDBConnection, "Ringnummer", "tblDaten", "GUID_Daten = " & NORNERIO.Standard.Components.clsGlobalFunctions.FormatGUID(GUID_Daten, _App.Database.DBMS, ",", True), 0, Nothing, True)
+                Ringnummer = NORNERIO.Standard.Components.clsGlobalFunctions.NZ(_App.NetObjects.Access.DLookup(_App.Database.OLEDBConnection, "Ringnummer", "tblDaten", "GUID_Daten = " & NORNERIO.Standard.Components.clsGlobalFunctions.FormatGUID(GUID_Daten, _App.Database.DBMS, ",", True), "", Nothing, True), "").ToString
                 Select_Modul(eModule.BatBase, Nothing, "")
                 If Not _BatBase Is Nothing AndAlso Ringnummer <> "" Then
                     _BatBase.Ringnummer = Ringnummer

@@ -541,6 +541,9 @@ Partial Public Class frmMain
         Dim strfilter As New StringBuilder
         Dim strfilterHerkunft As String = ""
 
+        ' An empty list would make the IN list invalid SQL.
+        If GUIDs_Import.Count = 0 Then Exit Sub
+
         Me.Cursor = Cursors.WaitCursor
         Me.UseWaitCursor = True
         System.Windows.Forms.Application.DoEvents()

@@ -187,6 +187,8 @@ Partial Class frmMain
 
         Catch exc2 As Exception
             Diagnostics.Debug.Print(exc2.Message)
+            ' The error is still shown where its report cannot be built.
+            MessageBox.Show(exc.Message, "MultiBaseCS", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
 
     End Sub

@@ -179,6 +179,7 @@ Partial Public Class frmMain
                             End If
                         End If
                     End If
+                    Ort.Store()
 
                     ' Any nonzero value marks the site as vanished. Zero removes the flag, so
                     ' re-importing a restored site clears it.
@@ -401,7 +402,7 @@ Partial Public Class frmMain
                         DT_LRTARten.Dispose()
                         DT_LRTARten = Nothing
                     End If
-                    DT_LRTARten = Application.NetObjects.Functions.GetFFHLRTArten(Application, kbsitem.ID_LRT, kbsitem.ID_LRTArtenliste, 2023, NORNERIO.Standard.BaseClasses.Enums.eBundeslaender.Baden_Württemberg, clsEnums.eBioGeogrRegion.Alpin_boreale, "")
+                    DT_LRTARten = Application.NetObjects.Functions.GetFFHLRTArten(Application, kbsitem.ID_LRT, kbsitem.ID_LRTArtenliste, Bewertung.Jahr, NORNERIO.Standard.BaseClasses.Enums.eBundeslaender.Baden_Württemberg, clsEnums.eBioGeogrRegion.Alpin_boreale, "")
 
                     Dim DSArten As DataSet = _App.NetObjects.Access.GetDataSet(LRTDB, "SELECT * FROM " & Table_LRT_Arten & " WHERE Berichtszeitraum=5 AND ID='" & LRT_Gebiet_ID_BfN.Replace("'", "''") & "' AND Param_ID=" & ID_Bewertung_Parameter, 0, False, Nothing, True, 0)
                     Dim DRArten As DataRow
@@ -435,13 +436,14 @@ Partial Public Class frmMain
                 End If
 
                 Bewertung.Store()
-                Application.NetObjects.Functions.CheckFFHLRTBewertungen(Application, ID_LRT, GUID_Ort, 2023, NORNERIO.Standard.BaseClasses.Enums.eBundeslaender.Baden_Württemberg, True)
+                Application.NetObjects.Functions.CheckFFHLRTBewertungen(Application, ID_LRT, GUID_Ort, Bewertung.Jahr, NORNERIO.Standard.BaseClasses.Enums.eBundeslaender.Baden_Württemberg, True)
                 Bewertung.RealodData()
                 ' CheckFFHLRTBewertungen works on the stored rows, so Store must come first, and
                 ' RealodData then pulls in the recalculated automatic rating. An expert rating
                 ' equal to the automatic one is cleared along with its reasoning. Only a differing
-                ' expert rating is kept, e.g. expert B (2) against automatic C (3).
-                If Bewertung.Bewertung_Gutachterlich = Bewertung.Bewertung Then
+                ' expert rating is kept, e.g. expert B (2) against automatic C (3); a reasoning
+                ' without an expert rating is kept too.
+                If Bewertung.Bewertung_Gutachterlich <> 0 AndAlso Bewertung.Bewertung_Gutachterlich = Bewertung.Bewertung Then
                     Bewertung.Bewertung_Gutachterlich = 0
                     Bewertung.Gutachterlich_Begruendung = ""
                     Bewertung.Store()

@@ -19,6 +19,7 @@ Partial Public Class frmMain
                 ' Windows account.
                 If cSM.Logins(scntr).Name.Trim.ToLower = System.Security.Principal.WindowsIdentity.GetCurrent.Name.ToString.Trim.ToLower Then
                     cSM.Logins(scntr).Language = "german"
+                    cSM.Logins(scntr).Alter()
                 End If
             Next
             Dim StrMDBDBPath As String = _App.Version.LocalDBPath
@@ -69,6 +70,7 @@ Partial Public Class frmMain
 
             End If
             If cSM.Databases.Contains("MultiBaseCS_Standard") = True Then
+                DBT = cSM.Databases("MultiBaseCS_Standard")
                 DBT.Tables.Refresh()
                 If DBT.Tables.Contains("MultiBaseCS") = True Then Return True
                 Dim EigBaseTable As Table = New Table(DBT, "MultiBaseCS")

@@ -48,7 +48,7 @@ Partial Public Class frmMain
 
             Select Case Tag
                 Case clsEnums.eMenuConstants.Tool_IdSuche : .TextLine1 = "Einstellungen & ID-Suche"
-                Case clsEnums.eMenuConstants.Tool_GUID_Suche : .TextLine1 = "Einstellungen & Ringnummern-Suche"
+                Case clsEnums.eMenuConstants.Tool_GUID_Suche : .TextLine1 = "Einstellungen & GUID-Suche"
                 Case clsEnums.eMenuConstants.Tool_Ringnummern_Suche : .TextLine1 = "Einstellungen & Ringnummern-Suche"
                 Case clsEnums.eMenuConstants.frmKarte : .TextLine1 = "Einstellungen"
                 Case clsEnums.eMenuConstants.frmOrteUndGebiete_Filter : .TextLine1 = "Filter"

@@ -45,6 +45,7 @@ Partial Public Class frmMain
 			Me.Location = New Point(CInt(rect.Left + (rect.Right - rect.Left - Me.Width) / 2), CInt(rect.Top + (rect.Bottom - rect.Top - Me.Height) / 2))
 
 		End If
+		frm.Dispose()
 
 	End Sub
 
@@ -193,6 +194,7 @@ Partial Public Class frmMain
 		With frm
 			.Application = _App
 			.ShowDialog(Me)
+			.Dispose()
 		End With
 
 	End Sub

@@ -69,7 +69,7 @@ Partial Public Class frmMain
 				'XML-Dokument anlegen
 				.WriteStartDocument()
 				.WriteStartElement("MBCS_MasterData")
-				.WriteAttributeString("xmlns:xsi", "https://www.w3.org/2001/XMLSchema-instance")
+				.WriteAttributeString("xmlns:xsi", "http://www.w3.org/2001/XMLSchema-instance")
 			End With
 
 			'Übergeordneten Element bauen

@@ -1491,11 +1491,10 @@ Partial Public Class frmMain
                         With _Browser
                             .CreationProperties = cwv2p
                             .Dock = DockStyle.Fill
-                            ' The local fallback page is resolved against the process working
-                            ' directory, not against the executable folder held in
+                            ' The local fallback page lies in the executable folder held in
                             ' _App.Version.AppPath.
                             If Optionen.AdminSettings.IsNoBrowserConnection = True Then
-                                .Source = New Uri(IO.Path.Combine(Environment.CurrentDirectory, "NoWebConnection.html"))
+                                .Source = New Uri(IO.Path.Combine(_App.Version.AppPath, "NoWebConnection.html"))
                             Else
                                 .Source = New Uri(NavBarControlEx.GetBrowserLink(eMenuConstants.Menu_Browser))
                             End If
@@ -1716,21 +1715,21 @@ Partial Public Class frmMain
                             .WhereClause = ""
                             .RefreshData(False)
                         End With
-                        _App.RemoveRefreshItem(clsApplication.eRefreshItems.LoadBundeslandObjects)
+                        _App.RemoveRefreshItem(clsApplication.eRefreshItems.Import_Refresh)
                         arrphValidatorInfo(0).Controls.Add(_Importe)
                     Else
                         With _Importe
                             If .Application.Database.DataBasePath <> _App.Database.DataBasePath Then
                                 .Application = _App
                                 .RefreshData(False)
-                                _App.RemoveRefreshItem(clsApplication.eRefreshItems.LoadBundeslandObjects)
+                                _App.RemoveRefreshItem(clsApplication.eRefreshItems.Import_Refresh)
                             End If
                         End With
                     End If
 
                     If _App.ContainsRefreshItem(clsApplication.eRefreshItems.Import_Refresh) Then
                         _Importe.RefreshData(True)
-                        _App.RemoveRefreshItem(clsApplication.eRefreshItems.LoadBundeslandObjects)
+                        _App.RemoveRefreshItem(clsApplication.eRefreshItems.Import_Refresh)
                     End If
 
                 Case eModule.ImportÖffentlich

@@ -38,7 +38,8 @@ Module mdlMain
 
   Private Sub OnThreadException(ByVal sender As Object, ByVal e As ThreadExceptionEventArgs)
     'Behandlung von UIThread Exceptions
-    ShowErrorMessage(e.Exception)
+    ' The program ends when the user does not want it to continue.
+    If ShowErrorMessage(e.Exception) Then Application.Exit()
   End Sub
 
   Private Sub OnDomainUnhandledException(ByVal sender As Object, ByVal e As UnhandledExceptionEventArgs)
@@ -66,12 +67,11 @@ Module mdlMain
 
 
     Try
-      ' Frame 1 is the caller of this function, not where the exception was thrown.
-      Dim mth As String = st.GetFrame(1).GetMethod().Name
-      Dim kls As String = st.GetFrame(1).GetMethod().ReflectedType.FullName
-      ' A Nothing StackTrace throws here; the empty Catch then returns False with no dialog and no
-      ' log.
-      sbAu.Append(exc.StackTrace.ToString)
+      ' The method and class where the exception was thrown.
+      Dim mth As String = If(exc.TargetSite?.Name, "")
+      Dim kls As String = If(exc.TargetSite?.ReflectedType?.FullName, "")
+      ' An exception that was never thrown has no StackTrace and adds nothing here.
+      sbAu.Append(exc.StackTrace)
       Do While Not fertig
 
         If innerexc IsNot Nothing Then
@@ -138,9 +138,11 @@ Module mdlMain
                           TaskDialogIcon.Warning, sUr, TaskDialogCommonButtons.Yes Or TaskDialogCommonButtons.No, sSt, 270,
                           "Falls Sie den Fehler nicht selber eingrenzen können, geben Sie bitte diese Informationen an den Anwender-Support weiter.",
                           TaskDialogIcon.Information)
-      frmMain.Application.AddErrorLog(exc.Message, kls, mth, sbUr.ToString, sbAu.ToString, "", 0, False)
+      ' Before the main window exists there is no application to keep the log.
+      frmMain?.Application.AddErrorLog(exc.Message, kls, mth, sbUr.ToString, sbAu.ToString, "", 0, False)
 
-      ' Returns True for any dialog result other than 6 and False for 6.
+      ' Returns True (end the program) for any dialog result other than 6 (Yes, continue) and
+      ' False for 6.
       If ergbut <> 6 Then
         Return True
       Else
@@ -148,7 +150,8 @@ Module mdlMain
       End If
 
     Catch ex As Exception
-
+      ' The error is still shown where its report cannot be built.
+      MessageBox.Show(exc.Message, "MultiBaseCS", MessageBoxButtons.OK, MessageBoxIcon.Warning)
     End Try
 
   End Function

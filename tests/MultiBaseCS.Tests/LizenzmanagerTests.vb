@@ -183,6 +183,18 @@ Public Class LizenzmanagerTests
     End Sub
 
     <Test>
+    Public Sub ErrorMessage_ShowsAnErrorWhoseCauseHasNoTrace()
+        Using frm As New MultiBaseCS_Lizenzmanager.frmMain, dlg As New DialogAnswers(DialogAnswers.Click("OK"))
+            Try
+                Throw New InvalidOperationException("Lizenz nicht lesbar", New IO.IOException("Datei gesperrt"))
+            Catch ex As Exception
+                GetType(MultiBaseCS_Lizenzmanager.frmMain).GetMethod("ShowErrorMessage", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(frm, {ex})
+            End Try
+            Assert.That(dlg.Texts.Single(), Does.Contain("Lizenz nicht lesbar").And.Contain("Datei gesperrt"))
+        End Using
+    End Sub
+
+    <Test>
     Public Sub StyleMenu_SwitchesSkinAndKeepsItForNextStart()
         Dim black As Integer = NORNERIO.Standard.DevEx.clsRibbon.eStyles.Office2019Black
         Using frm As New MultiBaseCS_Lizenzmanager.frmMain

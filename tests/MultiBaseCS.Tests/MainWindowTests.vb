@@ -117,5 +117,13 @@ Public Class MainWindowTests
                 Assert.That(cmd.ExecuteScalar(), [Is].EqualTo("Testfehler im Modul"))
             End Using
         End Using
+
+        ' An error of the window's thread after which the user does not want to go on ends the program.
+        Using New DialogAnswers(DialogAnswers.Click("Nein"))
+            GetType(MultiBaseCS.mdlMain).GetMethod("OnThreadException", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).Invoke(Nothing, {Nothing, New Threading.ThreadExceptionEventArgs(New InvalidOperationException("Testfehler"))})
+            Application.DoEvents()
+        End Using
+        MultiBaseCS.mdlMain.frmMain = Nothing
+        Assert.That(_Form.Visible, [Is].False)
     End Sub
 End Class

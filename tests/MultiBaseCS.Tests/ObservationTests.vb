@@ -248,11 +248,17 @@ Public Class ObservationTests
         Sql("INSERT INTO tblBenutzer (Login, Benutzergruppe) VALUES (current_user, 1)")
         _Form = OpenMainWindow()
         Click(Menu.Menu_Liste)
+        Dim Liste = Control(Of DataGridView)("gridBeobachtungen")
+        Liste.ClearSelection()
+        Liste.Rows(0).Selected = True
+        Using New DialogAnswers(Choose("optAuswahl"), DialogAnswers.SaveAs(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")), DialogAnswers.Click("OK"))
+            _Form.ExportData(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eExportTypes.MBCS)
+        End Using
         Dim FileName As String = IO.Path.Combine(IO.Path.GetTempPath(), "mbcs_export_test.csv")
         Assert.That(_Form.ExportData(NORNERIO.MultiBaseCS.BaseClasses.clsEnums.eExportTypes.CSV_OBS, bSoftwareTest:=True, sTestFileName:=FileName), [Is].True)
         Dim Lines As String() = IO.File.ReadAllLines(FileName)
         Assert.That(Lines(0), Does.StartWith("ID_Daten;GUID_Daten;Art"))
-        Assert.That(Lines.Skip(1).Select(Function(l) l.Split(";"c)(2)), [Is].EqualTo({"""Myotis myotis""", """Parus major"""}))
+        Assert.That(Lines.Skip(1).Select(Function(l) l.Split(";"c)(2)), [Is].EqualTo({"""Myotis myotis""", """Parus major"""}), "none left from the export of the row before")
     End Sub
     <Test>
     Public Sub ImportList_OpensTheObservationsOfAnImport()
@@ -351,6 +357,11 @@ Public Class ObservationTests
         Dim Template As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xlsx")
         Using New DialogAnswers(DialogAnswers.SaveAs(Template))
             Control(Of Button)("cmdImportvorlageBeobachtungen").PerformClick()
+        End Using
+        ' A file the system does not let the user replace: the program says so.
+        Using answers As New DialogAnswers(Sub(f) f.BeginInvoke(Sub() DialogAnswers.SaveAs("/proc/version")(f)), DialogAnswers.Click("OK"), DialogAnswers.Click("OK"))
+            Control(Of Button)("cmdImportvorlageBeobachtungen").PerformClick()
+            Assert.That(answers.Texts.Last(), Does.Contain("MultiBaseCS"))
         End Using
         Dim Columns As List(Of String) = MiniExcelLibs.MiniExcel.Query(Template).Cast(Of IDictionary(Of String, Object))().First().Values.Select(Function(v) v.ToString()).ToList()
         Assert.That(Columns, Does.Contain("Art").And.Contain("Datum").And.Contain("X"))

@@ -74,6 +74,19 @@ Public Class RingingTests
     End Sub
 
     <Test>
+    Public Sub BatBase_ObservationWithoutRingOpenedFromTheList_ListsTheRingings()
+        Sql("INSERT INTO tblDaten (GUID_Daten, ID_Kategorie, ID_Art, Ringnummer, Fundart, ID_AddIn) VALUES ('11111111-1111-1111-1111-111111111111', 4, 2, 'FMB 1', 1, 3), ('22222222-2222-2222-2222-222222222222', 4, 2, NULL, 1, 3)")
+        Click(Menu.Menu_Liste)
+        Dim Liste = Control(Of DataGridView)("gridBeobachtungen")
+        Dim Row As DataGridViewRow = Liste.Rows.Cast(Of DataGridViewRow)().Single(Function(r) r.Cells("GUID_Daten").Value.ToString() = "22222222-2222-2222-2222-222222222222")
+        Liste.CurrentCell = Row.Cells("Art")
+        GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Liste, {New DataGridViewCellEventArgs(Row.Cells("Art").ColumnIndex, Row.Index)})
+        Application.DoEvents()
+        Assert.That(DialogAnswers.AllControls(_Form.PanelControlModule).OfType(Of ctlBatBase)().Single().Ringnummer, [Is].Empty)
+        Assert.That(Control(Of DataGridView)("gridBeringung").Rows.Count, [Is].EqualTo(2))
+    End Sub
+
+    <Test>
     Public Sub RingStock_RingsMadeAndIssued_AreListedWithTheirRinger()
         Dim Answer = Function(WithRinger As Boolean) As Action(Of Form)
                          Return Sub(f)
