@@ -358,8 +358,8 @@ Public Class ObservationTests
         Using New DialogAnswers(DialogAnswers.SaveAs(Template))
             Control(Of Button)("cmdImportvorlageBeobachtungen").PerformClick()
         End Using
-        ' A file the system does not let the user replace: the program says so.
-        Using answers As New DialogAnswers(Sub(f) f.BeginInvoke(Sub() DialogAnswers.SaveAs("/proc/version")(f)), DialogAnswers.Click("OK"), DialogAnswers.Click("OK"))
+        ' A folder the system does not let the user write to: the program says so.
+        Using answers As New DialogAnswers(DialogAnswers.SaveAs("/proc/version"), DialogAnswers.Click("OK"))
             Control(Of Button)("cmdImportvorlageBeobachtungen").PerformClick()
             Assert.That(answers.Texts.Last(), Does.Contain("MultiBaseCS"))
         End Using
