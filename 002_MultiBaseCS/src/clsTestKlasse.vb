@@ -51,14 +51,15 @@ Friend Class clsTestKlasse
                                                               "Integrated Security=SSPI;Initial Catalog=MultiBaseCS_Testdatenbank;" &
                                                               "AttachDBFilename=C:\Users\Public\melrevik GmbH\MultiBaseCS\LocalDB\MultiBaseCS_Testdatenbank.mdf"
     'Testdatenbank Oracle
-    Private Const cConnectionOracle12cTestDatenbank_Docker As String = "Provider=OraOLEDB.Oracle.1;Password=<DB_PASSWORD>;User ID=C##MultiBaseCS_Test;Data Source=localhost:1521/ORCLCDB"
-    Private Const cConnectionOracle12cTestDatenbank_Ares As String = "Provider=OraOLEDB.Oracle.1;Password=<DB_PASSWORD>;User ID=C##MultiBaseCS_Test;Data Source=localhost:1521/ORCLCDB"
+    ' The passwords of the test databases and of the portal accounts are added from the settings file.
+    Private Const cConnectionOracle12cTestDatenbank_Docker As String = "Provider=OraOLEDB.Oracle.1;User ID=C##MultiBaseCS_Test;Data Source=localhost:1521/ORCLCDB"
+    Private Const cConnectionOracle12cTestDatenbank_Ares As String = "Provider=OraOLEDB.Oracle.1;User ID=C##MultiBaseCS_Test;Data Source=localhost:1521/ORCLCDB"
 
     'Testdatenbank PostgreSQL
     Private Const cConnectionPostgreSQLDatenbank_Docker As String = "Provider=Npgsql;Host=localhost;Port=5432;Database=MultiBaseCS_Test;" &
-                                                    "Password=<DB_PASSWORD>;Username=MultiBaseCS"
+                                                    "Username=MultiBaseCS"
     Private Const cConnectionPostgreSQLDatenbank_Ares As String = "Provider=Npgsql;Host=localhost;Port=5432;Database=multibasecs_test;" &
-                                                    "Password=<DB_PASSWORD>;Username=multibasecs"
+                                                    "Username=multibasecs"
 
     ' Export Datenbank Entwicklungsrechner
     Private Const cExportFile_MBCE As String = "D:\Softwaretest\MultiBaseCS_Softwaretest.mbce"
@@ -338,16 +339,16 @@ Friend Class clsTestKlasse
                         ' CreatePostgreSQLDB get no connection there and abort when calling Open.
                         Select Case Environment.MachineName.Trim.ToLower
                             Case "ares"
-                                _Form.ChangeDataBasePath(cConnectionOracle12cTestDatenbank_Ares, NoMessage:=False)
+                                _Form.ChangeDataBasePath(cConnectionOracle12cTestDatenbank_Ares & ";Password=" & _App.Version.INIFileData.GetValue("Testlauf_Oracle_Password"), NoMessage:=False)
                             Case "zeus"
-                                _Form.ChangeDataBasePath(cConnectionOracle12cTestDatenbank_Docker, NoMessage:=False)
+                                _Form.ChangeDataBasePath(cConnectionOracle12cTestDatenbank_Docker & ";Password=" & _App.Version.INIFileData.GetValue("Testlauf_Oracle_Password"), NoMessage:=False)
                         End Select
                     Case 4
                         Select Case Environment.MachineName.Trim.ToLower
                             Case "ares"
-                                _Form.ChangeDataBasePath(cConnectionPostgreSQLDatenbank_Ares, NoMessage:=False)
+                                _Form.ChangeDataBasePath(cConnectionPostgreSQLDatenbank_Ares & ";Password=" & _App.Version.INIFileData.GetValue("Testlauf_PostgreSQL_Password"), NoMessage:=False)
                             Case "zeus"
-                                _Form.ChangeDataBasePath(cConnectionPostgreSQLDatenbank_Docker, NoMessage:=False)
+                                _Form.ChangeDataBasePath(cConnectionPostgreSQLDatenbank_Docker & ";Password=" & _App.Version.INIFileData.GetValue("Testlauf_PostgreSQL_Password"), NoMessage:=False)
                         End Select
 
                 End Select
@@ -701,9 +702,9 @@ Friend Class clsTestKlasse
             Select Case Environment.MachineName.Trim.ToLower
 
                 Case "ares"
-                    oNpgsqlConnection = _App.NetObjects.Access.ConnectDataBase_ConnectionString(cConnectionPostgreSQLDatenbank_Ares, False)
+                    oNpgsqlConnection = _App.NetObjects.Access.ConnectDataBase_ConnectionString(cConnectionPostgreSQLDatenbank_Ares & ";Password=" & _App.Version.INIFileData.GetValue("Testlauf_PostgreSQL_Password"), False)
                 Case "zeus"
-                    oNpgsqlConnection = _App.NetObjects.Access.ConnectDataBase_ConnectionString(cConnectionPostgreSQLDatenbank_Docker, False)
+                    oNpgsqlConnection = _App.NetObjects.Access.ConnectDataBase_ConnectionString(cConnectionPostgreSQLDatenbank_Docker & ";Password=" & _App.Version.INIFileData.GetValue("Testlauf_PostgreSQL_Password"), False)
             End Select
 
             ' Only the two known machine names yield a connection. Elsewhere oNpgsqlConnection is
@@ -815,9 +816,9 @@ Friend Class clsTestKlasse
             Select Case Environment.MachineName.Trim.ToLower
 
                 Case "ares"
-                    oOracleConnection = _App.NetObjects.Access.ConnectDataBase_ConnectionString(cConnectionOracle12cTestDatenbank_Ares, False)
+                    oOracleConnection = _App.NetObjects.Access.ConnectDataBase_ConnectionString(cConnectionOracle12cTestDatenbank_Ares & ";Password=" & _App.Version.INIFileData.GetValue("Testlauf_Oracle_Password"), False)
                 Case "zeus"
-                    oOracleConnection = _App.NetObjects.Access.ConnectDataBase_ConnectionString(cConnectionOracle12cTestDatenbank_Docker, False)
+                    oOracleConnection = _App.NetObjects.Access.ConnectDataBase_ConnectionString(cConnectionOracle12cTestDatenbank_Docker & ";Password=" & _App.Version.INIFileData.GetValue("Testlauf_Oracle_Password"), False)
 
             End Select
 
@@ -1307,7 +1308,7 @@ Friend Class clsTestKlasse
             .Observations.AddDataTable(Data.Tables(0), "GUID_Daten")
 
             .Properties_Export_REST_Batlas.Username = "Erika.Beispiel"
-            .Properties_Export_REST_Batlas.Password = "<BATLAS_PASSWORD>"
+            .Properties_Export_REST_Batlas.Password = _App.Version.INIFileData.GetValue("Testlauf_Batlas_Password")
             .Properties_Export_REST_Batlas.IsDry = True
 
             .ShowProgress = False
@@ -1411,7 +1412,7 @@ Friend Class clsTestKlasse
 
             .Properties_Import_Artenfinder.Benutzername = "Erika.Beispiel"
             ' The portal receives a SHA-1 hash of the password, not the plain text.
-            .Properties_Import_Artenfinder.PasswordSHA1 = clsGlobalFunctions.SHA1StringHash("<ARTENFINDER_PASSWORD>", False, 0)
+            .Properties_Import_Artenfinder.PasswordSHA1 = clsGlobalFunctions.SHA1StringHash(_App.Version.INIFileData.GetValue("Testlauf_Artenfinder_Password"), False, 0)
             .Properties_Import_Artenfinder.StartDatum = New Date(2022, 1, 1)
             .Properties_Import_Artenfinder.EndDatum = New Date(2022, 1, 31)
             .Properties_Import_Artenfinder.Bundesland = eBundeslaender.AT_Salzburg
@@ -1555,7 +1556,7 @@ Friend Class clsTestKlasse
 
             .Properties_Import_Naturgucker.EMailAdresse = "vertrieb@firma.example"
             ' The portal receives an MD5 hash of the password, not the plain text.
-            .Properties_Import_Naturgucker.PasswordMD5 = clsGlobalFunctions.MD5StringHash("<NATURGUCKER_PASSWORD>", True)
+            .Properties_Import_Naturgucker.PasswordMD5 = clsGlobalFunctions.MD5StringHash(_App.Version.INIFileData.GetValue("Testlauf_Naturgucker_Password"), True)
             .Properties_Import_Naturgucker.StartDatum = New Date(1990, 1, 1)
             .Properties_Import_Naturgucker.EndDatum = New Date(2022, 12, 31)
 
@@ -1594,7 +1595,7 @@ Friend Class clsTestKlasse
             .FailOnError = True
 
             .Properties_Import_Ornitho.EMailAdresse = "vertrieb@firma.example"
-            .Properties_Import_Ornitho.Password = "<ORNITHO_PASSWORD>"
+            .Properties_Import_Ornitho.Password = _App.Version.INIFileData.GetValue("Testlauf_Ornitho_Password")
             .Properties_Import_Ornitho.StartDatum = New Date(2019, 1, 1)
             .Properties_Import_Ornitho.EndDatum = New Date(2019, 12, 31)
             .Properties_Import_Ornitho.SplittDetails = True
@@ -1634,7 +1635,7 @@ Friend Class clsTestKlasse
             .SkipDataMaintenance = True
 
             .Properties_Import_Cloud.Username = "Max Mustermann#1"
-            .Properties_Import_Cloud.Password = "<CLOUD_PASSWORD>"
+            .Properties_Import_Cloud.Password = _App.Version.INIFileData.GetValue("Testlauf_Cloud_Password")
             .Properties_Import_Cloud.StartDatum = New Date(2022, 1, 1)
             .Properties_Import_Cloud.MaxItems = 100
 
