@@ -54,7 +54,6 @@ Module mdlMain
 
   Public Function ShowErrorMessage(ByRef exc As Exception) As Boolean
 
-    Dim st As New StackTrace
     Dim sUr As String = ""
     Dim sSt As String = ""
     Dim sbUr As New StringBuilder
