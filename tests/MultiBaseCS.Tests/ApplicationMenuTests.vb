@@ -16,13 +16,18 @@ Public Class ApplicationMenuTests
         Application.DoEvents()
     End Sub
 
-    Private Shared Function CountTables(Con As String) As Long
+    ''' <summary>Runs one statement on the database of Con and returns its first value.</summary>
+    Private Shared Function Sql(Con As String, Statement As String) As Object
         Using c As New Npgsql.NpgsqlConnection(Con)
             c.Open()
-            Using cmd As New Npgsql.NpgsqlCommand("SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = 'public'", c)
-                Return CLng(cmd.ExecuteScalar())
+            Using cmd As New Npgsql.NpgsqlCommand(Statement, c)
+                Return cmd.ExecuteScalar()
             End Using
         End Using
+    End Function
+
+    Private Shared Function CountTables(Con As String) As Long
+        Return CLng(Sql(Con, "SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = 'public'"))
     End Function
 
     <Test>
@@ -47,10 +52,7 @@ Public Class ApplicationMenuTests
     <Test>
     Public Sub SwitchToADatabaseWithoutTheUsersRow_CountsAsAnwender_AndAFailedSwitchKeepsTheConnection()
         Dim Admin As String = TestDatabase.CreateMultiBaseCS("mbcs_appmenu_test")
-        Using c As New Npgsql.NpgsqlConnection(Admin)
-            c.Open()
-            Call New Npgsql.NpgsqlCommand("INSERT INTO tblBenutzer (Login, Benutzergruppe) VALUES (current_user, 1)", c).ExecuteNonQuery()
-        End Using
+        Sql(Admin, "INSERT INTO tblBenutzer (Login, Benutzergruppe) VALUES (current_user, 1)")
         TestDatabase.WriteINI("[Datenbank]", "Default_ConnectionString=" & Admin)
         Dim Other As New Npgsql.NpgsqlConnectionStringBuilder(TestDatabase.CreateMultiBaseCS("mbcs_appmenu_other"))
         _Form = OpenMainWindow()
@@ -70,11 +72,8 @@ Public Class ApplicationMenuTests
     <Test>
     Public Sub NewDatabase_IsCreatedAndOpened_AndTheListShowsItsObservations()
         Dim Current As String = TestDatabase.CreateMultiBaseCS("mbcs_appmenu_test")
-        Using c As New Npgsql.NpgsqlConnection(Current)
-            c.Open()
-            Call New Npgsql.NpgsqlCommand("INSERT INTO tblDaten (GUID_Daten) VALUES ('d1')", c).ExecuteNonQuery()
-            Call New Npgsql.NpgsqlCommand("DROP DATABASE IF EXISTS mbcs_appmenu_neu WITH (FORCE)", c).ExecuteNonQuery()
-        End Using
+        Sql(Current, "INSERT INTO tblDaten (GUID_Daten) VALUES ('d1')")
+        Sql(Current, "DROP DATABASE IF EXISTS mbcs_appmenu_neu WITH (FORCE)")
         TestDatabase.WriteINI("[Datenbank]", "Default_ConnectionString=" & Current)
         _Form = OpenMainWindow()
         Click(Menu.Menu_Liste)
