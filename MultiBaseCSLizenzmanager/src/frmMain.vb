@@ -624,7 +624,7 @@ Public Class frmMain
             Exit Sub
         End If
 
-        If Not Me._LizDataBase.CreateBataBaseStructure() Then
+        If Not Me._LizDataBase.CreateDataBaseStructure() Then
             clsGlobalFunctions.ShowTaskDialog(Me, cAppTitle, "Fehler beim Erstellen der Datenbankstruktur.", TaskDialogIcon.Warning, er_MSG, TaskDialogCommonButtons.Ok, "", 200, "", TaskDialogIcon.Information)
         End If
 

@@ -17,7 +17,7 @@ Public Class LicenseTests
     Private Function LicenseDataBase() As clsDataBaseLicense
         Dim db As New clsDataBaseLicense("MultiBaseCS", 400)
         db.SetConnectionFromConnectionString(_LicenseCon, False)
-        db.CreateBataBaseStructure()
+        db.CreateDataBaseStructure()
         Return db
     End Function
 

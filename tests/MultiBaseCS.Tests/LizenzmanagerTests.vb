@@ -22,7 +22,7 @@ Public Class LizenzmanagerTests
     Private Shared Sub CreateStructure()
         Dim db As New clsDataBaseLicense("MultiBaseCS", 400)
         db.SetConnectionFromConnectionString(TestDatabase.Create("mbcs_lizenz_test"), False)
-        Assert.That(db.CreateBataBaseStructure(), [Is].True)
+        Assert.That(db.CreateDataBaseStructure(), [Is].True)
     End Sub
 
     <Test>

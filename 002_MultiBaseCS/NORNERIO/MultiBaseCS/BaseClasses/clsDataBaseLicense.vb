@@ -145,7 +145,7 @@ Namespace NORNERIO.MultiBaseCS.BaseClasses
             Return _ConnectionChecked
         End Function
 
-        Public Function CreateBataBaseStructure() As Boolean
+        Public Function CreateDataBaseStructure() As Boolean
             If _Connection Is Nothing Then Return False
             Try
                 Using Cmd As DbCommand = CreateCommand("CREATE TABLE IF NOT EXISTS " & cTable & " (GUID_License VARCHAR(38) PRIMARY KEY, Produkt VARCHAR(100) NOT NULL, " &
