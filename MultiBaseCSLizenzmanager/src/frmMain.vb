@@ -11,7 +11,6 @@ Imports DevExpress.LookAndFeel
 Imports DevExpress.Utils
 Imports DevExpress.XtraBars
 Imports DevExpress.XtraBars.Ribbon
-Imports ODTWSD = DevExpress.XtraEditors
 Imports Microsoft.Samples
 #End Region
 
@@ -178,10 +177,10 @@ Public Class frmMain
 
         If Me._Ribbon Is Nothing Then Me._Ribbon = New clsRibbon(Me.RibbonControl)
 
-        ' Falls back to the style -10005 when no value is saved; the stored text is converted
-        ' directly to clsRibbon.eStyles.
+        ' Falls back to MainStyle when no value is saved; the stored text is converted directly to
+        ' clsRibbon.eStyles.
         Me._RibbonStyle = CType(Me._App.NetObjects.Registry.GetSetting(clsRegistry.eRegistryType.HKEY_CURRENT_USER, _
-                                            "Software\melrevik GmbH\MultiBaseCS Lizenzmanager\Settings", "RibbonStyle", CStr(-10005)), clsRibbon.eStyles)
+                                            "Software\melrevik GmbH\MultiBaseCS Lizenzmanager\Settings", "RibbonStyle", CStr(clsRibbon.eStyles.MainStyle)), clsRibbon.eStyles)
         DevExpress.LookAndFeel.UserLookAndFeel.Default.SetSkinStyle(Me._Ribbon.GetRibbonStyle(Me._RibbonStyle))
     End Sub
 
@@ -422,7 +421,7 @@ Public Class frmMain
                     ' method name. A line without "(" (an empty inner trace, a separator line)
                     ' names no method and is skipped.
                     If aStackFrame(i).IndexOf("(") < 1 Then Continue For
-                    Dim cFrame As String = aStackFrame(i).ToString().Substring(1, aStackFrame(i).IndexOf("(") - 1).Trim()
+                    Dim cFrame As String = aStackFrame(i).Substring(1, aStackFrame(i).IndexOf("(") - 1).Trim()
 
                     ' "bei " is the German form of the "at " prefix in localized stack traces.
                     If cFrame.StartsWith("bei ") Then cFrame = cFrame.Substring(4).Trim()
@@ -747,8 +746,8 @@ Public Class frmMain
 
         txt = txt.Trim()
         ' Cancel leaves txt empty, so a cancelled dialog ends here without a message.
-        If txt.ToString() = "" Then Exit Sub
-        If Not clsGlobalFunctions.IsGUID(txt.Trim()) Then
+        If txt = "" Then Exit Sub
+        If Not clsGlobalFunctions.IsGUID(txt) Then
             Call clsGlobalFunctions.ShowTaskDialog(Me, cAppTitle, "Falsches Format", TaskDialogIcon.Warning, "Der angegebene Lizenzschlüssel besitzt kein gültiges Format.", _
                                                TaskDialogCommonButtons.Ok, _
                                    "", 200, "", TaskDialogIcon.Information)
