@@ -1179,7 +1179,7 @@ Partial Public Class frmMain
     ''' of 1200 yields 700, and 600 yields 150. The box is found only by its name; if it is missing
     ''' or not an edit item, nothing changes.
     ''' </summary>
-    Private Sub frmRibbon_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub frmMain_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         If RibbonControl IsNot Nothing Then
             ' The ribbon item is found by its Name; FirstOrDefault gives Nothing if it was not
             ' created.
