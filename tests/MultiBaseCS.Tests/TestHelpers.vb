@@ -84,10 +84,10 @@ Friend Module TestDatabase
         Return Server & ";Database=" & Name & ";Pooling=false"
     End Function
 
-    ''' <summary>Makes a new MultiBaseCS database from the schema in 002_MultiBaseCS/src/Database and returns its connection string.</summary>
+    ''' <summary>Makes a new MultiBaseCS database from the schema in MultiBaseCS/src/Database and returns its connection string.</summary>
     Public Function CreateMultiBaseCS(Name As String) As String
         Dim con As String = Create(Name)
-        Dim folder As String = IO.Path.Combine(NUnit.Framework.TestContext.CurrentContext.TestDirectory, "..", "..", "..", "..", "..", "002_MultiBaseCS", "src", "Database")
+        Dim folder As String = IO.Path.Combine(NUnit.Framework.TestContext.CurrentContext.TestDirectory, "..", "..", "..", "..", "..", "MultiBaseCS", "src", "Database")
         Using conn As New NpgsqlConnection(con)
             conn.Open()
             For Each file As String In IO.Directory.GetFiles(folder, "*.sql").OrderBy(Function(f) f)
