@@ -44,18 +44,10 @@ Partial Public Class frmMain
     ' EPSG-Liste im RubbonGroupComboBox
     Private _EPSGCombos As Dictionary(Of Object, ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox)
 
-    ''' <summary>
-    ''' Adding a key that is already present throws an ArgumentException. Use the indexer to
-    ''' overwrite an entry, or ContainsKey to test for it first.
-    ''' </summary>
     Private _Controls As Dictionary(Of String, System.Windows.Forms.Control)
 
     ' Dient zur Auswahl der Module
     Public WithEvents _ContextMenuModulauswahl As ContextMenuStrip
-    ''' <summary>
-    ''' These menus are public and WithEvents. Assigning a new menu from outside moves every
-    ''' Handles binding to it, and assigning Nothing detaches them without any error.
-    ''' </summary>
     Public WithEvents _ContextMenuBundeslandauswahl As ContextMenuStrip
     Public WithEvents _ContextMenuListeDetailModus As ContextMenuStrip
     Public WithEvents _ContextMenuGISWMSServices As ContextMenuStrip
@@ -69,10 +61,6 @@ Partial Public Class frmMain
 
     ' Timer
     Public WithEvents _Timer_Connect_Database As System.Windows.Forms.Timer
-    ''' <summary>
-    ''' Windows Forms timers raise Tick on the UI thread and only while Enabled. A slow Tick
-    ''' handler freezes the whole window.
-    ''' </summary>
     Public WithEvents _Timer_Start As System.Windows.Forms.Timer
     Public WithEvents _Timer_Background As System.Windows.Forms.Timer
     Public WithEvents _Timer_TaskDialog As System.Windows.Forms.Timer
@@ -89,28 +77,17 @@ Partial Public Class frmMain
     Private WithEvents _Combo_Importe_Importtypen As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
     Private WithEvents _Combo_Importe_Jahre As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
     Private WithEvents _Combo_Stammdaten_MaxList As ComponentFactory.Krypton.Ribbon.KryptonRibbonGroupComboBox
-    ''' <summary>
-    ''' Also not WithEvents, so events of this button spec reach code only through AddHandler.
-    ''' </summary>
     Private _Button_Modul_Function As ComponentFactory.Krypton.Toolkit.ButtonSpecAny
 
     'Hilfe zu Stammdaten
     Private _Stammdatenauswahl As eMasterData
 
-    ''' <summary>
-    ''' Not declared WithEvents, so no Handles clause can bind to this form's events. Handlers
-    ''' must be attached with AddHandler and removed when the instance is replaced.
-    ''' </summary>
     Private _EditOrt As frmEditOrt
 
 #End Region
 
 #Region " Konstanten "
 
-    ''' <summary>
-    ''' Status bar item names are kept as constants so every use in this class refers to the
-    ''' same string.
-    ''' </summary>
     Private Const cStatusBar_StatusImage As String = "StatusBar_StatusImage"
     Private Const cStatusBar_BrowserStatus As String = "StatusBar_BrowserStatus"
     Private Const cStatusBar_DBMS As String = "StatusBar_DBMS"
@@ -129,9 +106,6 @@ Partial Public Class frmMain
 
     Private _WindowState As FormWindowState
 
-    ''' <summary>
-    ''' Integer fields start at 0, so a count read before it is assigned is zero.
-    ''' </summary>
     Private _Max_Count_Orte As Integer
 
     ' Liste
@@ -145,9 +119,6 @@ Partial Public Class frmMain
 
     ' Suchparameter für Kartenbuch
     Private _RefreshFundpunkte As Boolean
-    ''' <summary>
-    ''' Boolean fields start as False until they are set.
-    ''' </summary>
     Private _DrawOnlyMarkierte As Boolean
     ' Zugriff auf Kartenmodule in MultiMapCS
     Private _UserMaps As String
@@ -159,9 +130,6 @@ Partial Public Class frmMain
 
     Private _ConnectionDataBase As String
 
-    ''' <summary>
-    ''' Starts as False until it is set.
-    ''' </summary>
     Private _NoQueryEndApplication As Boolean
 
     Private _DisableRefreshStatusbar As Boolean
@@ -174,9 +142,6 @@ Partial Public Class frmMain
 
     ' EigenschaftenProgressBar
     Private _ProgressBar_CancelClick_Message As String
-    ''' <summary>
-    ''' Starts as False until it is set.
-    ''' </summary>
     Private _ProgressBar_IsCancelClicked As Boolean
 
 #End Region
@@ -185,19 +150,12 @@ Partial Public Class frmMain
 
     ' Control: Testlauf
     Private _StarteTestlauf As Boolean
-    ''' <summary>
-    ''' Starts as False until it is set.
-    ''' </summary>
     Private _NewProgress As Boolean
 
 #End Region
 
 #End Region
 
-    ''' <summary>
-    ''' The class carries DesignerGenerated. Renaming one of these fields breaks every Handles
-    ''' clause that names it.
-    ''' </summary>
     Friend WithEvents StatusStrip As System.Windows.Forms.StatusStrip
     Friend WithEvents Header_Modul As ComponentFactory.Krypton.Toolkit.KryptonHeader
     Friend WithEvents Panel_Main As ComponentFactory.Krypton.Toolkit.KryptonPanel
@@ -211,10 +169,6 @@ Partial Public Class frmMain
     Friend WithEvents Tab_OrteUndGebiete As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
     Friend WithEvents Tab_Stammdaten As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
     Friend WithEvents imlModulauswahl As System.Windows.Forms.ImageList
-    ''' <summary>
-    ''' Private, unlike the other designer fields, so only this class can reach the shortcut
-    ''' bar.
-    ''' </summary>
     Private WithEvents _ShortcutBar As DevEx.NavBar
     Friend WithEvents Tab_Gruppenansicht As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
     Friend WithEvents Tab_Erweiterungen As ComponentFactory.Krypton.Ribbon.KryptonRibbonTab
