@@ -11,9 +11,9 @@ Partial Public Class frmMain
     ''' shortcut bar. A close can be called off by the module itself, by a failed store or by a
     ''' running BirdBase import; in those cases nothing is switched or disposed.
     ''' </summary>
-    Public Sub CloseModul(Optional ByVal nModul As eModule = -1, Optional IsSelectLastModul As Boolean = True, Optional IsStoreModulData As Boolean = True)
+    Public Sub CloseModul(Optional ByVal nModul As eModule = eModule.Null, Optional IsSelectLastModul As Boolean = True, Optional IsStoreModulData As Boolean = True)
 
-        If nModul = -1 Then nModul = _ShortcutBar.SelectedPage
+        If nModul = eModule.Null Then nModul = _ShortcutBar.SelectedPage
         If Not Get_ModulCanClose(nModul) Then Exit Sub
 
         ' When storing is requested and fails, the close stops here, so the module stays open with

@@ -30,7 +30,7 @@ Partial Public Class frmMain
 	''' Erzeugt die RibbonButtons für Modulwechsel zu erzeugten Modulen
 	''' </summary>
 	''' <param name="Tag">Gewünschtes Modul in Enum eMenuConstants</param>
-	Private Sub Create_ModulRibbonButtons_Modulauswahl(Optional Modul As NORNERIO.MultiBaseCS.UserControls.ShortcutBar.eModule = -1,
+	Private Sub Create_ModulRibbonButtons_Modulauswahl(Optional Modul As NORNERIO.MultiBaseCS.UserControls.ShortcutBar.eModule = ShortcutBar.eModule.Null,
 											Optional Tag As eMenuConstants = Nothing, Optional Tab As KryptonRibbonTab = Nothing)
 
 		' The helper objects are created fresh for each call and used only inside this method.
@@ -114,7 +114,7 @@ Partial Public Class frmMain
 			clsControls.AddToolStripMenuItem(_ContextMenuModulauswahl, eMenuConstants._Anpassenneu.ToString, "Modulauswahl anpassen", eMenuConstants._Anpassenneu, _App.NetObjects.RessourcenFiles.GetImage(NORNERIO.Standard.RessourcenFiles.eIcons16.Left), "Öffnet die Modulkonfiguration.", ToolStripItemDisplayStyle.ImageAndText, AddressOf Menu_Clicked, Keys.None)
 		End If
 
-		' A recognised Modul overrides any Tag and Tab passed in. For the default -1 or an
+		' A recognised Modul overrides any Tag and Tab passed in. For the default Null or an
 		' unlisted module, the caller's Tag and Tab are used unchanged.
 		Select Case Modul
 			Case ShortcutBar.eModule.Eingabe
