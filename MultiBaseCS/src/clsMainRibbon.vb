@@ -160,29 +160,29 @@ Public Class clsMainRibbon
         ' enum changes which commands appear. Switching, creating and localDB creation of
         ' databases, and the user commands further down, are limited to those editions.
         If cAppType > clsEnums.eAppType.range_Advanced Then
-            _Ribbon.AddApplicationButton(amenu, "Datenbank wechseln", 500, 0, iconsAndImages.eIcons16.table_go_18, iconsAndImages.eIcons32.table_go, "Klicken Sie hier, um die" & Chr(13) & Chr(10) & "Datenbank zu wechseln.", "Datenbank wechseln", Keys.None, "W", BarItemVisibility.Always, True, Menu_Clicked)
+            _Ribbon.AddApplicationButton(amenu, "Datenbank wechseln", eMenuConstants.Datenbank_Wechseln, 0, iconsAndImages.eIcons16.table_go_18, iconsAndImages.eIcons32.table_go, "Klicken Sie hier, um die" & Chr(13) & Chr(10) & "Datenbank zu wechseln.", "Datenbank wechseln", Keys.None, "W", BarItemVisibility.Always, True, Menu_Clicked)
         End If
 
-        _Ribbon.AddApplicationButton(amenu, "Datenbank sichern", 506, 0,
+        _Ribbon.AddApplicationButton(amenu, "Datenbank sichern", eMenuConstants.Datenbank_Sichern, 0,
                                     iconsAndImages.eIcons16.database_save, iconsAndImages.eIcons32.database_save, "Klicken Sie hier, um die" & Chr(13) & Chr(10) & "Datenbank zu sichern.", "Datenbank sichern", Keys.None, "S", BarItemVisibility.Always, True, Menu_Clicked)
 
-        _Ribbon.AddApplicationButton(amenu, "Datenbank verkleinern", 508, 0,
+        _Ribbon.AddApplicationButton(amenu, "Datenbank verkleinern", eMenuConstants.Datenbank_Verkleinern, 0,
                                     iconsAndImages.eIcons16.database_delete, iconsAndImages.eIcons32.database_delete, "Klicken Sie hier, um das" & Chr(13) & Chr(10) & "Transaktionsprotokoll der Datenbank zu verkleinern.", "Datenbank verkleinern", Keys.None, "V", BarItemVisibility.Always, True, Menu_Clicked)
 
         If cAppType > clsEnums.eAppType.range_Advanced Then
-            _Ribbon.AddApplicationButton(amenu, "Neue Datenbank anlegen", 510, 0,
+            _Ribbon.AddApplicationButton(amenu, "Neue Datenbank anlegen", eMenuConstants.Datenbank_Neu, 0,
                                     iconsAndImages.eIcons16.database_add, iconsAndImages.eIcons32.database_add, "Klicken Sie hier, um eine" & Chr(13) & Chr(10) & "neue MultiBaseCS Datenbank anzulegen.", "Datenbank anlegen", Keys.None, "N", BarItemVisibility.Always, True, Menu_Clicked)
         End If
 
         If cAppType > clsEnums.eAppType.range_Advanced Then
-            _Ribbon.AddApplicationButton(amenu, "Neue Datenbank anlegen (localDB)", 511, 0,
+            _Ribbon.AddApplicationButton(amenu, "Neue Datenbank anlegen (localDB)", eMenuConstants.Datenbank_Neu_LocalDB, 0,
                                     iconsAndImages.eIcons16.database_add, iconsAndImages.eIcons32.database_add, "Klicken Sie hier, um eine" & Chr(13) & Chr(10) & "neue MultiBaseCS Datenbank (localDB) anzulegen.", "Datenbank anlegen (localDB)", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
         End If
 
         ' Initializing a database uses a higher threshold and appears only in editions above
         ' range_Professional.
         If cAppType > clsEnums.eAppType.range_Professional Then
-            _Ribbon.AddApplicationButton(amenu, "Datenbank initialisieren", 512, 0,
+            _Ribbon.AddApplicationButton(amenu, "Datenbank initialisieren", eMenuConstants.Datenbank_Initialisieren, 0,
                                     iconsAndImages.eIcons16.database_gear, iconsAndImages.eIcons32.database_gear, "Klicken Sie hier, um eine" & Chr(13) & Chr(10) & "bestehende Datenbank zu initialisieren.", "Datenbank initialisieren", Keys.None, "I", BarItemVisibility.Always, True, Menu_Clicked)
         End If
 
@@ -190,30 +190,30 @@ Public Class clsMainRibbon
 
 
         If cAppType > clsEnums.eAppType.range_Advanced Then
-            _Ribbon.AddApplicationButton(amenu, "Benutzer wechseln", 501, 0,
+            _Ribbon.AddApplicationButton(amenu, "Benutzer wechseln", eMenuConstants.Benutzer_Wechseln, 0,
                                     iconsAndImages.eIcons16.arrow_refresh, iconsAndImages.eIcons32.arrow_refresh, "Klicken Sie hier, um den" & Chr(13) & Chr(10) & "Benutzer zu wechseln.", "Benutzer wechseln", Keys.None, "E", BarItemVisibility.Always, True, Menu_Clicked)
 
-            _Ribbon.AddApplicationButton(amenu, "Kennwort ändern", 502, 0,
+            _Ribbon.AddApplicationButton(amenu, "Kennwort ändern", eMenuConstants.Kennwort_Aendern, 0,
                                   iconsAndImages.eIcons16.user_man_Accessories, iconsAndImages.eIcons32.user_man_Accessories, "Klicken Sie hier, um ihr" & Chr(13) & Chr(10) & "Kennwort zu ändern.", "Kennwort ändern", Keys.None, "K", BarItemVisibility.Always, True, Menu_Clicked)
 
-            _Ribbon.AddApplicationButton(amenu, "Benutzerverwaltung", 503, 0,
+            _Ribbon.AddApplicationButton(amenu, "Benutzerverwaltung", eMenuConstants.Benutzerverwaltung, 0,
                                   iconsAndImages.eIcons16.user_comment, iconsAndImages.eIcons32.user_comment, "Klicken Sie hier, um die" & Chr(13) & Chr(10) & "Benutzerverwaltung zu öffnen.", "Benutzerverwaltung", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
         End If
 
         _Ribbon.AddApplicationHeader(amenu, "Hilfe", 452, 0, Nothing, Nothing, "", "", Keys.None, "", BarItemVisibility.Always, True)
 
-        _Ribbon.AddApplicationButton(amenu, "Hilfe", 513, 0, iconsAndImages.eIcons16.help,
+        _Ribbon.AddApplicationButton(amenu, "Hilfe", eMenuConstants.Hilfe, 0, iconsAndImages.eIcons16.help,
         iconsAndImages.eIcons32.help, "Klicken Sie hier, um die" & Chr(13) & Chr(10) & "Online-Hilfe zu öffnen.", "Hilfe", Keys.None, "H", BarItemVisibility.Always, True, Menu_Clicked)
 
-        _Ribbon.AddApplicationButton(amenu, "Online-Support (TeamViewer)", 514, 0,
+        _Ribbon.AddApplicationButton(amenu, "Online-Support (TeamViewer)", eMenuConstants.Support_TeamViewer, 0,
         iconsAndImages.eIcons16.computer_connect, iconsAndImages.eIcons32.computer_connect, "Klicken Sie hier, um die" & Chr(13) & Chr(10) & "Datenbank zu sichern.", "Online-Support (TeamViewer)", Keys.None, "T", BarItemVisibility.Always, True, Menu_Clicked)
 
-        _Ribbon.AddApplicationButton(amenu, "Online-Support (RustDesk)", 515, 0,
+        _Ribbon.AddApplicationButton(amenu, "Online-Support (RustDesk)", eMenuConstants.Support_RustDesk, 0,
         iconsAndImages.eIcons16.computer, iconsAndImages.eIcons32.computer, "Klicken Sie hier, um die" & Chr(13) & Chr(10) & "Datenbank zu sichern.", "Online-Support (RustDesk)", Keys.None, "R", BarItemVisibility.Always, True, Menu_Clicked)
 
         _Ribbon.AddApplicationHeader(amenu, "Extras", 453, 0, Nothing, Nothing, "", "", Keys.None, "", BarItemVisibility.Always, True)
 
-        _Ribbon.AddApplicationButton(amenu, "Optionen", 505, 0,
+        _Ribbon.AddApplicationButton(amenu, "Optionen", eMenuConstants.Optionen, 0,
                                     iconsAndImages.eIcons16.Settings, iconsAndImages.eIcons32.Settings, "Klicken Sie hier, um die" & Chr(13) & Chr(10) & "Optionen zu öffnen.", "Optionen", Keys.None, "O", BarItemVisibility.Always, True, Menu_Clicked)
 
 
@@ -229,14 +229,14 @@ Public Class clsMainRibbon
         'Intro-Gruppe hinzufügen
         rgroup = _Ribbon.AddGroup(rpage, "Favoriten", 102, "", True)
 
-        _Ribbon.AddBigButton(rgroup, "MultiBaseCS Cloud", 1007, 0, iconsAndImages.eIcons16.cloud, iconsAndImages.eIcons32.cloud, "Zeigt die Internetseite «MultiBaseCS Cloud» an.", "MultiBaseCS Cloud", Keys.None, "C", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(rgroup, "MultiBaseCS Cloud", eMenuConstants.MultiBaseCSCloud, 0, iconsAndImages.eIcons16.cloud, iconsAndImages.eIcons32.cloud, "Zeigt die Internetseite «MultiBaseCS Cloud» an.", "MultiBaseCS Cloud", Keys.None, "C", BarItemVisibility.Always, True, Menu_Clicked)
 
 
         'Navigationsgruppe hinzufügen.
         rgroup = _Ribbon.AddGroup(rpage, "Navigation", 103, "", True)
-        _Ribbon.AddBigButton(rgroup, "Seite" & Chr(13) & Chr(10) & "neu laden", 1021, 0, iconsAndImages.eIcons16.arrow_refresh, iconsAndImages.eIcons32.arrow_refresh, "Lädt die aktuelle Seite neu.", "", Keys.None, "R", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(rgroup, "Zurück" & Chr(13) & Chr(10) & "navigieren", 1022, 0, iconsAndImages.eIcons16.arrow_undo, iconsAndImages.eIcons32.arrow_undo, "Navigiert zur vorherigen Seite.", "", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(rgroup, "Vorwärts" & Chr(13) & Chr(10) & "navigieren", 1023, 0, iconsAndImages.eIcons16.arrow_redo, iconsAndImages.eIcons32.arrow_redo, "Navigiert zur nächsten Seite.", "", Keys.None, "V", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(rgroup, "Seite" & Chr(13) & Chr(10) & "neu laden", eMenuConstants.Browser_Reload, 0, iconsAndImages.eIcons16.arrow_refresh, iconsAndImages.eIcons32.arrow_refresh, "Lädt die aktuelle Seite neu.", "", Keys.None, "R", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(rgroup, "Zurück" & Chr(13) & Chr(10) & "navigieren", eMenuConstants.Browser_GoBack, 0, iconsAndImages.eIcons16.arrow_undo, iconsAndImages.eIcons32.arrow_undo, "Navigiert zur vorherigen Seite.", "", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(rgroup, "Vorwärts" & Chr(13) & Chr(10) & "navigieren", eMenuConstants.Browser_GoForward, 0, iconsAndImages.eIcons16.arrow_redo, iconsAndImages.eIcons32.arrow_redo, "Navigiert zur nächsten Seite.", "", Keys.None, "V", BarItemVisibility.Always, True, Menu_Clicked)
         CreateBrowserCombo(rgroup)
 
         'Kopfregisterkarte «Eingabe» hinzufügen
@@ -268,12 +268,12 @@ Public Class clsMainRibbon
         ' Cancel is 2202 and save is 2201. The ids are independent of the order in which the
         ' buttons are added.
         rgroup = _Ribbon.AddGroup(rpage, "Daten speichern", 113, "", True)
-        _Ribbon.AddBigButton(rgroup, "Abbrechen", 2202, 0,
+        _Ribbon.AddBigButton(rgroup, "Abbrechen", eMenuConstants.Eingabe_Abbrechen, 0,
         iconsAndImages.eIcons16.cancel02_16x16, iconsAndImages.eIcons32.cancel02_32x32, "Verwirft die aktuellen Eingaben.", "Eingabe abbrechen", Keys.None,
         "A", BarItemVisibility.Always, True, Menu_Clicked)
         ' Keys.S + Keys.Control works because modifier flags and key codes use separate bits: 83 +
         ' 131072 = 131155. The other shortcuts in this class are combined the same way.
-        _Ribbon.AddBigButton(rgroup, "Speichern", 2201, 0,
+        _Ribbon.AddBigButton(rgroup, "Speichern", eMenuConstants.Eingabe_Speichern, 0,
         iconsAndImages.eIcons16.disk_16x16, iconsAndImages.eIcons32.disk_32x32, "Speichert die eingegebene Beobachtung in der Datenbank.", "Beobachtung speichern (Strg+S)", Keys.S + Keys.Control,
         "S", BarItemVisibility.Always, True, Menu_Clicked)
 
@@ -428,39 +428,39 @@ Public Class clsMainRibbon
 
             ' F2 toggles the module selection. The check style keeps the state visible in the
             ' menu.
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Modulauswahl anzeigen/ ausblenden", 550, 0, iconsAndImages.eIcons16.application_side_list, "Zeigt die Modulauswahl an oder blendet sie aus.", Keys.F2, "A", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Browser", 551, 0, iconsAndImages.eIcons16.world_link, "Öffnet das Modul «Browser».", Keys.None, "B", BarItemVisibility.Always, True, False, True, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Modulauswahl anzeigen/ ausblenden", eMenuConstants._Modulauswahl_Anzeigen, 0, iconsAndImages.eIcons16.application_side_list, "Zeigt die Modulauswahl an oder blendet sie aus.", Keys.F2, "A", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Browser", eMenuConstants.Menu_Startseite, 0, iconsAndImages.eIcons16.world_link, "Öffnet das Modul «Browser».", Keys.None, "B", BarItemVisibility.Always, True, False, True, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
             ' Module ids (550 to 577) do not follow menu order. Key tips run from A to Z in menu
             ' order. Entries limited to editions above range_Advanced (C, H, S, V, W, Y) leave
             ' gaps in lower editions instead of shifting the letters of the others.
-            If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Explorer", 552, 0, iconsAndImages.eIcons16.folder_explore, "Öffnet das Modul «Explorer».", Keys.None, "C", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Stammdaten", 553, 0, iconsAndImages.eIcons16.table_multiple, "Öffnet das Modul «Stammdaten».", Keys.S + Keys.Alt, "D", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Explorer", eMenuConstants.Menu_Explorer, 0, iconsAndImages.eIcons16.folder_explore, "Öffnet das Modul «Explorer».", Keys.None, "C", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Stammdaten", eMenuConstants.Menu_Stammdaten, 0, iconsAndImages.eIcons16.table_multiple, "Öffnet das Modul «Stammdaten».", Keys.S + Keys.Alt, "D", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
             ' Ctrl+O is also bound to id 2207 on the Eingabe tab, which opens the same module.
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Orte und Gebiete", 554, 0, iconsAndImages.eIcons16.map_pin2, "Öffnet das Modul «Orte und Gebiete».", Keys.O + Keys.Control, "E", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Räumliche Einheiten", 572, 0, iconsAndImages.eIcons16.layers, "Öffnet das Modul «Räumliche Einheiten».", Keys.R + Keys.Control, "F", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Bilder und Dokumente", 573, 0, iconsAndImages.eIcons16.documents, "Öffnet das Modul «Bilder und Dokumente».", Keys.D + Keys.Alt, "G", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Importe", 575, 0, iconsAndImages.eIcons16.data_go_16x16, "Öffnet das Modul «Bilder und Dokumente».", Keys.None, "H", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Briefe", 574, 0, iconsAndImages.eIcons16.email, "Öffnet das Modul «Briefe».", Keys.None, "I", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Eingabe", 555, 0, iconsAndImages.eIcons16.application_form, "Öffnet das Modul «Eingabe».", Keys.E + Keys.Control, "J", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Gruppenansicht", 557, 0, iconsAndImages.eIcons16.group, "Öffnet das Modul «Gruppenansicht».", Keys.G + Keys.Control, "K", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Korrekturliste", 576, 0, iconsAndImages.eIcons16.bug_error, "Öffnet das Modul «Korrekturliste».", Keys.None, "L", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "BatBase", 564, 0, iconsAndImages.eIcons16.bat, "Öffnet das Modul «BatBase».", Keys.None, "M", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "BirdBase", 565, 0, iconsAndImages.eIcons16.bird, "Öffnet das Modul «BirdBase».", Keys.B + Keys.Control, "N", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Liste", 558, 0, iconsAndImages.eIcons16.listview_32x32, "Öffnet das Modul «Liste».", Keys.L + Keys.Control, "O", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Karte", 559, 0, iconsAndImages.eIcons16.map, "Öffnet das Modul «Karte».", Keys.None, "P", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Kartenexport", 556, 0, iconsAndImages.eIcons16.map_go, "Öffnet das Modul «Kartenexport».", Keys.None, "Q", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Auswertung", 560, 0, iconsAndImages.eIcons16.chart_bar, "Öffnet das Modul «Auswertung».", Keys.None, "R", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Etikettendruck", 561, 0, iconsAndImages.eIcons16.printer, "Öffnet das Modul «Etikettendruck».", Keys.None, "S", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "WebTile-Karte", 563, 0, iconsAndImages.eIcons16.image16x16, "Öffnet das Modul «WebTile-Karte».", Keys.None, "T", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Erweiterungen", 566, 0, iconsAndImages.eIcons16.plugin, "Öffnet das Modul «Erweiterungen».", Keys.None, "U", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Fischkataster", 577, 0, iconsAndImages.eIcons16.fish, "Öffnet das Modul «Fischkataster».", Keys.None, "V", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Orte und Gebiete", eMenuConstants.Menu_OrteUndGebiete, 0, iconsAndImages.eIcons16.map_pin2, "Öffnet das Modul «Orte und Gebiete».", Keys.O + Keys.Control, "E", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Räumliche Einheiten", eMenuConstants.Menu_Regionen, 0, iconsAndImages.eIcons16.layers, "Öffnet das Modul «Räumliche Einheiten».", Keys.R + Keys.Control, "F", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Bilder und Dokumente", eMenuConstants.Menu_Dateimanager, 0, iconsAndImages.eIcons16.documents, "Öffnet das Modul «Bilder und Dokumente».", Keys.D + Keys.Alt, "G", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Importe", eMenuConstants.Menu_Importe, 0, iconsAndImages.eIcons16.data_go_16x16, "Öffnet das Modul «Bilder und Dokumente».", Keys.None, "H", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Briefe", eMenuConstants.Menu_Briefe, 0, iconsAndImages.eIcons16.email, "Öffnet das Modul «Briefe».", Keys.None, "I", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Eingabe", eMenuConstants.Menu_Eingabe, 0, iconsAndImages.eIcons16.application_form, "Öffnet das Modul «Eingabe».", Keys.E + Keys.Control, "J", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Gruppenansicht", eMenuConstants.Menu_Gruppe, 0, iconsAndImages.eIcons16.group, "Öffnet das Modul «Gruppenansicht».", Keys.G + Keys.Control, "K", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Korrekturliste", eMenuConstants.Menu_Korrekturliste, 0, iconsAndImages.eIcons16.bug_error, "Öffnet das Modul «Korrekturliste».", Keys.None, "L", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "BatBase", eMenuConstants.Menu_BatBase_Table, 0, iconsAndImages.eIcons16.bat, "Öffnet das Modul «BatBase».", Keys.None, "M", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "BirdBase", eMenuConstants.Menu_BirdBase_Table, 0, iconsAndImages.eIcons16.bird, "Öffnet das Modul «BirdBase».", Keys.B + Keys.Control, "N", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Liste", eMenuConstants.Menu_Liste, 0, iconsAndImages.eIcons16.listview_32x32, "Öffnet das Modul «Liste».", Keys.L + Keys.Control, "O", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Karte", eMenuConstants.Menu_Karte, 0, iconsAndImages.eIcons16.map, "Öffnet das Modul «Karte».", Keys.None, "P", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Kartenexport", eMenuConstants.Menu_Kartenexport, 0, iconsAndImages.eIcons16.map_go, "Öffnet das Modul «Kartenexport».", Keys.None, "Q", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Auswertung", eMenuConstants.Menu_KATIS, 0, iconsAndImages.eIcons16.chart_bar, "Öffnet das Modul «Auswertung».", Keys.None, "R", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Etikettendruck", eMenuConstants.Menu_Etikettendruck, 0, iconsAndImages.eIcons16.printer, "Öffnet das Modul «Etikettendruck».", Keys.None, "S", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "WebTile-Karte", eMenuConstants.Menu_WebTileKarte, 0, iconsAndImages.eIcons16.image16x16, "Öffnet das Modul «WebTile-Karte».", Keys.None, "T", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Erweiterungen", eMenuConstants.Menu_Erweiterungen, 0, iconsAndImages.eIcons16.plugin, "Öffnet das Modul «Erweiterungen».", Keys.None, "U", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Fischkataster", eMenuConstants.Menu_KartenFischkataster, 0, iconsAndImages.eIcons16.fish, "Öffnet das Modul «Fischkataster».", Keys.None, "V", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
 
-            If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Monitoring Wolf", 567, 0, iconsAndImages.eIcons16.wolf, "Öffnet das Modul «Monitoring Wolf».", Keys.W + Keys.Control, "W", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "FFH-Monitoring", 568, 0, iconsAndImages.eIcons16.flower, "Öffnet das Modul «FFH-Monitoring».", Keys.M + Keys.Control, "X", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Monitoring Wolf", eMenuConstants.Menu_KartenMonitoringWolf, 0, iconsAndImages.eIcons16.wolf, "Öffnet das Modul «Monitoring Wolf».", Keys.W + Keys.Control, "W", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "FFH-Monitoring", eMenuConstants.Menu_FFHMonitoring, 0, iconsAndImages.eIcons16.flower, "Öffnet das Modul «FFH-Monitoring».", Keys.M + Keys.Control, "X", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
 
-            If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Referenzlistenpflege", 569, 0, iconsAndImages.eIcons16.book_edit, "Öffnet das Modul «Referenzlistenpflege».", Keys.T + Keys.Control, "Y", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
+            If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Referenzlistenpflege", eMenuConstants.Menu_Referenzlistenpflege, 0, iconsAndImages.eIcons16.book_edit, "Öffnet das Modul «Referenzlistenpflege».", Keys.T + Keys.Control, "Y", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
 
-            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Modulauswahl anpassen", 570, 0, iconsAndImages.eIcons16.Settings, "Öffnet die Modulkonfiguration.", Keys.None, "Z", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Default, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(_DropButtonModulauswahl, "Modulauswahl anpassen", eMenuConstants._Anpassenneu, 0, iconsAndImages.eIcons16.Settings, "Öffnet die Modulkonfiguration.", Keys.None, "Z", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Default, Menu_Clicked)
 
         End If
 
@@ -478,39 +478,39 @@ Public Class clsMainRibbon
             _DropButtonBundesland = _Ribbon.AddBigDropButton(RibbonGroup, "Bundesland", -1, 0, Nothing, NORNERIO.Standard.RessourcenFiles.eIcons32.nationalpark_32, "Wählen Sie hier ein anderes Bundesland aus.", "Bundesland", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
 
             ' Key tips run from A to Q in menu order, so an inserted entry needs a free letter.
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Deutschland", 20016, 0, Nothing, "Ändert die Bundelsnadauswahl zu Deutschland",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Deutschland", eMenuConstants.m20016, 0, Nothing, "Ändert die Bundelsnadauswahl zu Deutschland",
                               Keys.None, "A", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Baden-Württemberg", 20001, 0, Nothing, "Ändert die Bundeslandauswahl zu Baden-Württemberg",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Baden-Württemberg", eMenuConstants.m20001, 0, Nothing, "Ändert die Bundeslandauswahl zu Baden-Württemberg",
                              Keys.None, "B", BarItemVisibility.Always, True, False, True, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Bayern", 20002, 0, Nothing, "Ändert die Bundeslandauswahl zu Bayern",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Bayern", eMenuConstants.m20002, 0, Nothing, "Ändert die Bundeslandauswahl zu Bayern",
                              Keys.None, "C", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Berlin", 20017, 0, Nothing, "Ändert die Bundeslandauswahl zu Berlin",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Berlin", eMenuConstants.m20017, 0, Nothing, "Ändert die Bundeslandauswahl zu Berlin",
                              Keys.None, "D", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Brandenburg", 20003, 0, Nothing, "Ändert die Bundeslandauswahl zu Brandenburg",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Brandenburg", eMenuConstants.m20003, 0, Nothing, "Ändert die Bundeslandauswahl zu Brandenburg",
                              Keys.None, "E", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Bremen", 20004, 0, Nothing, "Ändert die Bundeslandauswahl zu Bremen",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Bremen", eMenuConstants.m20004, 0, Nothing, "Ändert die Bundeslandauswahl zu Bremen",
                              Keys.None, "F", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Hamburg", 20005, 0, Nothing, "Ändert die Bundeslandauswahl zu Hamburg",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Hamburg", eMenuConstants.m20005, 0, Nothing, "Ändert die Bundeslandauswahl zu Hamburg",
                              Keys.None, "G", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Hessen", 20006, 0, Nothing, "Ändert die Bundeslandauswahl zu Hessen",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Hessen", eMenuConstants.m20006, 0, Nothing, "Ändert die Bundeslandauswahl zu Hessen",
                              Keys.None, "H", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Mecklenburg-Vorpommern", 20007, 0, Nothing, "Ändert die Bundeslandauswahl zu Mecklenburg-Vorpommern",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Mecklenburg-Vorpommern", eMenuConstants.m20007, 0, Nothing, "Ändert die Bundeslandauswahl zu Mecklenburg-Vorpommern",
                              Keys.None, "I", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Niedersachsen", 20008, 0, Nothing, "Ändert die Bundeslandauswahl zu Niedersachsen",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Niedersachsen", eMenuConstants.m20008, 0, Nothing, "Ändert die Bundeslandauswahl zu Niedersachsen",
                              Keys.None, "J", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Nordrhein-Westfalen", 20009, 0, Nothing, "Ändert die Bundeslandauswahl zu Nordrhein-Westfalen",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Nordrhein-Westfalen", eMenuConstants.m20009, 0, Nothing, "Ändert die Bundeslandauswahl zu Nordrhein-Westfalen",
                              Keys.None, "K", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Rheinland-Pfalz", 20010, 0, Nothing, "Ändert die Bundeslandauswahl zu Rheinland-Pfalz",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Rheinland-Pfalz", eMenuConstants.m20010, 0, Nothing, "Ändert die Bundeslandauswahl zu Rheinland-Pfalz",
                              Keys.None, "L", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Saarland", 20011, 0, Nothing, "Ändert die Bundeslandauswahl zu Saarland",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Saarland", eMenuConstants.m20011, 0, Nothing, "Ändert die Bundeslandauswahl zu Saarland",
                              Keys.None, "M", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Sachsen", 20012, 0, Nothing, "Ändert die Bundeslandauswahl zu Sachsen",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Sachsen", eMenuConstants.m20012, 0, Nothing, "Ändert die Bundeslandauswahl zu Sachsen",
                              Keys.None, "N", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Sachsen-Anhalt", 20013, 0, Nothing, "Ändert die Bundeslandauswahl zu Sachsen-Anhalt",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Sachsen-Anhalt", eMenuConstants.m20013, 0, Nothing, "Ändert die Bundeslandauswahl zu Sachsen-Anhalt",
                              Keys.None, "O", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Schleswig-Holstein", 20014, 0, Nothing, "Ändert die Bundeslandauswahl zu Schleswig-Holstein",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Schleswig-Holstein", eMenuConstants.m20014, 0, Nothing, "Ändert die Bundeslandauswahl zu Schleswig-Holstein",
                              Keys.None, "P", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Thüringen", 20015, 0, Nothing, "Ändert die Bundeslandauswahl zu Thüringen",
+            _Ribbon.AddDropMenuItem(_DropButtonBundesland, "Thüringen", eMenuConstants.m20015, 0, Nothing, "Ändert die Bundeslandauswahl zu Thüringen",
                              Keys.None, "Q", BarItemVisibility.Always, True, False, False, DevExpress.XtraBars.BarButtonStyle.Check, Menu_Clicked)
 
         End If
@@ -547,11 +547,11 @@ Public Class clsMainRibbon
 
     Private Sub Create_Eingabe_Aktionen(ByRef RibbonGroup As RibbonPageGroup)
 
-        _Ribbon.AddBigButton(RibbonGroup, "Beobachtung" & Chr(13) & Chr(10) & "duplizieren", 2203, 0, Nothing, iconsAndImages.eIcons32.page_copy2_32, "Dupliziert die aktuelle Beobachtung.", "Beobachtung duplizieren (Strg+D)", Keys.D + Keys.Control, "D", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Rückgängig", 2204, 0, iconsAndImages.eIcons16.undo_16x16, iconsAndImages.eIcons32.undo_32x32, "Die letzten Änderungen zurücksetzen.", "Rückgängig (Strg+Z)", Keys.Z + Keys.Control, "U", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Aktualisieren", 2206, 0, iconsAndImages.eIcons16.arrow_refresh, iconsAndImages.eIcons32.arrow_refresh, "Die Eingabe aktualisieren, Auswahllisten neu laden.", "Ansicht aktualisieren", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Löschen", 2205, 0, iconsAndImages.eIcons16.delete_new_18, iconsAndImages.eIcons32.delete_new_18, "Die aktuelle Beobachtung in den Papierkorb verschieben.", "Beobachtung löschen", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "Kategorie" & Chr(13) & Chr(10) & "ändern", 2227, 0, Nothing, iconsAndImages.eIcons32.category_add_32, "Ändert die Kategorie der aktuellen Beobachtung.", "Kategorie ändern", Keys.None, "K", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Beobachtung" & Chr(13) & Chr(10) & "duplizieren", eMenuConstants.Eingabe_Duplizieren, 0, Nothing, iconsAndImages.eIcons32.page_copy2_32, "Dupliziert die aktuelle Beobachtung.", "Beobachtung duplizieren (Strg+D)", Keys.D + Keys.Control, "D", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Rückgängig", eMenuConstants.Eingabe_Rueckgaengig, 0, iconsAndImages.eIcons16.undo_16x16, iconsAndImages.eIcons32.undo_32x32, "Die letzten Änderungen zurücksetzen.", "Rückgängig (Strg+Z)", Keys.Z + Keys.Control, "U", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Aktualisieren", eMenuConstants.Eingabe_Aktualisieren, 0, iconsAndImages.eIcons16.arrow_refresh, iconsAndImages.eIcons32.arrow_refresh, "Die Eingabe aktualisieren, Auswahllisten neu laden.", "Ansicht aktualisieren", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Löschen", eMenuConstants.Eingabe_Loeschen, 0, iconsAndImages.eIcons16.delete_new_18, iconsAndImages.eIcons32.delete_new_18, "Die aktuelle Beobachtung in den Papierkorb verschieben.", "Beobachtung löschen", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Kategorie" & Chr(13) & Chr(10) & "ändern", eMenuConstants.Eingabe_Kategorie_Aendern, 0, Nothing, iconsAndImages.eIcons32.category_add_32, "Ändert die Kategorie der aktuellen Beobachtung.", "Kategorie ändern", Keys.None, "K", BarItemVisibility.Always, True, Menu_Clicked)
 
     End Sub
 
@@ -559,7 +559,7 @@ Public Class clsMainRibbon
 
         ' This field is public so other code can read and set its pressed state. The Check style
         ' keeps the button pressed until it is clicked again.
-        Eingabe_Schreibschutz = _Ribbon.AddBigButton(RibbonGroup, "Schreibschutz", 2226, 0,
+        Eingabe_Schreibschutz = _Ribbon.AddBigButton(RibbonGroup, "Schreibschutz", eMenuConstants.Eingabe_Schreibschutz, 0,
         iconsAndImages.eIcons16.system_lock2_32, iconsAndImages.eIcons32.system_lock2_32, "Schaltet den Schreibschutz an oder wieder aus.", "Schreibschutz", Keys.None, "S", BarItemVisibility.Always, True, Menu_Clicked)
         Eingabe_Schreibschutz.ButtonStyle = BarButtonStyle.Check
 
@@ -576,17 +576,17 @@ Public Class clsMainRibbon
         _Ribbon.AddDropMenuItem(btnDropMenu, clsEnums.GetEnumDescription(clsEnums.eArtDisplayModus.NachDeutschenName_V), 30306, 0, Nothing, "", Keys.None, "G", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, clsEnums.GetEnumDescription(clsEnums.eArtDisplayModus.NachDeutschenName_W), 30307, 0, Nothing, "", Keys.None, "H", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
 
-        _Ribbon.AddSmallButton(RibbonGroup, "Orte und" & Chr(13) & Chr(10) & "Gebiete", 2207, 0, iconsAndImages.eIcons16.map_pin2, iconsAndImages.eIcons32.map_pin2, "Öffnet das Modul «Orte und Gebiete».", "Orte und Gebiete (Strg+O)", Keys.O + Keys.Control, "O", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Orte und" & Chr(13) & Chr(10) & "Gebiete", eMenuConstants.Eingabe_OrteUndGebiete, 0, iconsAndImages.eIcons16.map_pin2, iconsAndImages.eIcons32.map_pin2, "Öffnet das Modul «Orte und Gebiete».", "Orte und Gebiete (Strg+O)", Keys.O + Keys.Control, "O", BarItemVisibility.Always, True, Menu_Clicked)
 
-        _Ribbon.AddSmallButton(RibbonGroup, "Fundort" & Chr(13) & Chr(10) & "anzeigen", 2208, 0, iconsAndImages.eIcons16.map_fln, iconsAndImages.eIcons32.map_fln, "Zeigt den Fundort der aktuellen Beobachtung in der Karte an.", "Fundort anzeigen", Keys.None, "F", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Artensteckbrief", 2210, 0, iconsAndImages.eIcons16.new_page_16, iconsAndImages.eIcons32.new_page_32, "Zeigt für die Art der aktuellen Beobachtung den Artensteckbrief an.", "Artensteckbrief", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Fundort" & Chr(13) & Chr(10) & "anzeigen", eMenuConstants.Map_ShowOccurrencePoint, 0, iconsAndImages.eIcons16.map_fln, iconsAndImages.eIcons32.map_fln, "Zeigt den Fundort der aktuellen Beobachtung in der Karte an.", "Fundort anzeigen", Keys.None, "F", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Artensteckbrief", eMenuConstants.Eingabe_Artensteckbrief, 0, iconsAndImages.eIcons16.new_page_16, iconsAndImages.eIcons32.new_page_32, "Zeigt für die Art der aktuellen Beobachtung den Artensteckbrief an.", "Artensteckbrief", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
 
         btnDropMenu = _Ribbon.AddBigDropButton(RibbonGroup, "Sichtbarkeit von" & Chr(13) & Chr(10) & "Eingabefeldern", 2229, 0, iconsAndImages.eIcons16.eye14, iconsAndImages.eIcons32.eye14, "Legt die Sichtbarkeit für Eingabefelder fest.", "Sichtbarkeit von Eingabefeldern", Keys.None, "I", BarItemVisibility.Always, True, Nothing)
 
         ' The ids of the visibility entries (30011 to 30033 and 30047) do not follow menu order,
         ' so the handler must go by id. An empty key tip gives the entry none.
         _Ribbon.AddDropMenuItem(btnDropMenu, "Genauigkeit (Datum)", 30019, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
-        _Ribbon.AddDropMenuItem(btnDropMenu, "Bestimmer", 30011, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnDropMenu, "Bestimmer", eMenuConstants.Sichtbarkeit_Erstes, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, "Weitere Beobachter", 30018, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, "Quelle", 30013, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, "Sammlung", 30012, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
@@ -595,7 +595,7 @@ Public Class clsMainRibbon
         _Ribbon.AddDropMenuItem(btnDropMenu, "Herausgabe", 30016, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, "Verwendung", 30017, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, "Literatur", 30020, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
-        _Ribbon.AddDropMenuItem(btnDropMenu, "Synonyme/Nummer", 30047, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Check, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnDropMenu, "Synonyme/Nummer", eMenuConstants.Sichtbarkeit_Letztes, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, "Region", 30021, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, "Shape-Informationen", 30024, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, "Höhe", 30022, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
@@ -610,14 +610,14 @@ Public Class clsMainRibbon
         _Ribbon.AddDropMenuItem(btnDropMenu, "Details zur Anzahl", 30030, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         ' Unlike the check entries above, this one has Default style. It runs an action and holds
         ' no on or off state.
-        _Ribbon.AddDropMenuItem(btnDropMenu, "Sichtbarkeit anpassen", 30033, 0, iconsAndImages.eIcons16.Settings, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnDropMenu, "Sichtbarkeit anpassen", eMenuConstants.Sichtbarkeit_Anpassen, 0, iconsAndImages.eIcons16.Settings, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
 
         btnDropMenu = _Ribbon.AddBigDropButton(RibbonGroup, "Erhalten von" & Chr(13) & Chr(10) & "Eingabefeldern", 2231, 0, iconsAndImages.eIcons16.editlist_32x32, iconsAndImages.eIcons32.editlist_32x32, "Legt die Eingabefelder fest, deren Inhalt bei der Anlage von neuen Beobachtungen erhalten bleibt.", "Erhalten von Eingabefeldern", Keys.None, "E", BarItemVisibility.Always, True, Nothing)
         ' The first entry has Default style and is an action. The check entries below record which
         ' fields keep their value for a new observation.
-        _Ribbon.AddDropMenuItem(btnDropMenu, "Daten der aktuellen Beobachtung verwenden", 30823, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnDropMenu, "Daten der aktuellen Beobachtung verwenden", eMenuConstants.Erhalten_Alle, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, "Datum bzw. Monat/Jahr", 30802, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Check, Menu_Clicked)
-        _Ribbon.AddDropMenuItem(btnDropMenu, "Beobachter", 30800, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnDropMenu, "Beobachter", eMenuConstants.Erhalten_Erstes, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, "Bestimmer", 30801, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, "Weitere Beobachter", 30804, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnDropMenu, "Sammlung", 30805, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
@@ -645,7 +645,7 @@ Public Class clsMainRibbon
     Private Sub Create_Eingabe_Zusatzfelder(ByRef RibbonGroup As RibbonPageGroup)
 
         ' This field is public so other code can read and set whether the extra fields are shown.
-        Eingabe_ZusatzfelderSichtbarkeit = _Ribbon.AddBigButton(RibbonGroup, "Sichtbarkeit" & Chr(13) & Chr(10) & "Zusatzfelder", 2209, 0,
+        Eingabe_ZusatzfelderSichtbarkeit = _Ribbon.AddBigButton(RibbonGroup, "Sichtbarkeit" & Chr(13) & Chr(10) & "Zusatzfelder", eMenuConstants.Eingabe_Zusatzfelder, 0,
         iconsAndImages.eIcons16.container, iconsAndImages.eIcons32.container2, "Zeigt die Zusatzfelder an oder blendet sie aus.", "Sichtbarkeit Zusatzfelder", Keys.None, "S", BarItemVisibility.Always, True, Menu_Clicked)
         Eingabe_ZusatzfelderSichtbarkeit.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
 
@@ -654,8 +654,8 @@ Public Class clsMainRibbon
         2230, 0, iconsAndImages.eIcons16.document_list, iconsAndImages.eIcons32.document_list2, "Legt die Anzeigeoptionen der Zusatzfelder fest.", "Ansicht der Zusatzfelder", Keys.None, "A", BarItemVisibility.Always, True, Nothing)
 
         _Ribbon.AddDropMenuItem(btnAZel, "Weitere Eingabefelder", 30402, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
-        _Ribbon.AddDropMenuItem(btnAZel, "Zusatzfelder", 30401, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
-        _Ribbon.AddDropMenuItem(btnAZel, "Geographische Elemente", 30406, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnAZel, "Zusatzfelder", eMenuConstants.Zusatzfelder_Erstes, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnAZel, "Geographische Elemente", eMenuConstants.Zusatzfelder_Letztes, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnAZel, "Korrekturliste", 30404, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnAZel, "Bilder und Dokumente", 30403, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnAZel, "Karte", 30405, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Check, Menu_Clicked)
@@ -664,46 +664,46 @@ Public Class clsMainRibbon
 
     Private Sub Create_Eingabe_Lesezeichen(ByRef RibbonGroup As RibbonPageGroup)
 
-        _Ribbon.AddBigButton(RibbonGroup, "Lesezeichen" & Chr(13) & Chr(10) & "Ein/Aus", 2211, 0, iconsAndImages.eIcons16.bookmark_add_18, iconsAndImages.eIcons32.bookmark_add_32, "Setzt ein Lesezeichen auf die aktuelle Beobachtung oder löscht dieses Lesezeichen.", "Lesezeichen setzen / löschen", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Nächstes", 2214, 0, iconsAndImages.eIcons16.arrow_next16, iconsAndImages.eIcons32.arrow_next32, "Zum nächsten Lesezeichen navigieren.", "Nächstes Lesezeichen", Keys.None, "N", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Vorheriges", 2213, 0, iconsAndImages.eIcons16.arrow_previous16, iconsAndImages.eIcons32.arrow_previous32, "Zum vorherigen Lesezeichen navigieren.", "Vorheriges Lesezeichen", Keys.None, "V", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Alle löschen", 2212, 0, iconsAndImages.eIcons16.bookmark_cancel_18, iconsAndImages.eIcons32.bookmark_cancel_18, "Löscht alle vorhandenen Lesezeichen.", "Alle Lesezeichen löschen", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Lesezeichen" & Chr(13) & Chr(10) & "Ein/Aus", eMenuConstants.Lesezeichen_EinAus, 0, iconsAndImages.eIcons16.bookmark_add_18, iconsAndImages.eIcons32.bookmark_add_32, "Setzt ein Lesezeichen auf die aktuelle Beobachtung oder löscht dieses Lesezeichen.", "Lesezeichen setzen / löschen", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Nächstes", eMenuConstants.Lesezeichen_Naechstes, 0, iconsAndImages.eIcons16.arrow_next16, iconsAndImages.eIcons32.arrow_next32, "Zum nächsten Lesezeichen navigieren.", "Nächstes Lesezeichen", Keys.None, "N", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Vorheriges", eMenuConstants.Lesezeichen_Vorheriges, 0, iconsAndImages.eIcons16.arrow_previous16, iconsAndImages.eIcons32.arrow_previous32, "Zum vorherigen Lesezeichen navigieren.", "Vorheriges Lesezeichen", Keys.None, "V", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Alle löschen", eMenuConstants.Lesezeichen_AlleLoeschen, 0, iconsAndImages.eIcons16.bookmark_cancel_18, iconsAndImages.eIcons32.bookmark_cancel_18, "Löscht alle vorhandenen Lesezeichen.", "Alle Lesezeichen löschen", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
 
     End Sub
 
     Private Sub Create_Eingabe_Einstellungen(ByRef RibbonGroup As RibbonPageGroup)
 
-        Dim btnKarteSettings As BarSubItem = _Ribbon.AddBigDropButton(RibbonGroup, "Kartenanzeige" & Chr(13) & Chr(10) & "einstellen", 2215, 0,
+        Dim btnKarteSettings As BarSubItem = _Ribbon.AddBigDropButton(RibbonGroup, "Kartenanzeige" & Chr(13) & Chr(10) & "einstellen", eMenuConstants.frmTools_BeringungsObs_Karten_Auswahl, 0,
         iconsAndImages.eIcons16.map_add16x16, iconsAndImages.eIcons32.map_add32x32, "Stellen Sie hier den Kartentyp für die Fundpunktverortung um.", "Kartenanzeige einstellen", Keys.None, "K", BarItemVisibility.Always, True, Nothing)
-        ' These entries reuse the ids of the map settings on the Orte und Gebiete tab (2208, 2217,
-        ' 2219, 2220, 2221, 2223), so both tabs trigger the same commands. 2208 is also the
-        ' "Fundort anzeigen" button in the Tools group.
-        _Ribbon.AddDropMenuItem(btnKarteSettings, "Fundort anzeigen", 2208, 0, iconsAndImages.eIcons16.map_fln, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
+        ' These entries reuse the ids of the map settings on the Orte und Gebiete tab, so both tabs
+        ' trigger the same commands. Map_ShowOccurrencePoint is also the "Fundort anzeigen" button
+        ' in the Tools group.
+        _Ribbon.AddDropMenuItem(btnKarteSettings, "Fundort anzeigen", eMenuConstants.Map_ShowOccurrencePoint, 0, iconsAndImages.eIcons16.map_fln, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
         If cAppType > clsEnums.eAppType.range_Advanced Then
-            _Ribbon.AddDropMenuItem(btnKarteSettings, "Dateibasierte Karten", 2217, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(btnKarteSettings, "WebTileServer-Kartenanzeige", 2219, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(btnKarteSettings, "WMS-Kartenanzeige", 2220, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(btnKarteSettings, "Dateibasierte Karten", eMenuConstants.Map_FileBased, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(btnKarteSettings, "WebTileServer-Kartenanzeige", eMenuConstants.Map_WebTileServer_EPSG3857, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(btnKarteSettings, "WMS-Kartenanzeige", eMenuConstants.Map_WMS_MapServer, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
         Else
-            _Ribbon.AddDropMenuItem(btnKarteSettings, "WebTileServer-Kartenanzeige", 2219, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(btnKarteSettings, "WebTileServer-Kartenanzeige", eMenuConstants.Map_WebTileServer_EPSG3857, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
         End If
-        _Ribbon.AddDropMenuItem(btnKarteSettings, "Kartenanzeige zurücksetzen", 2221, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
-        _Ribbon.AddDropMenuItem(btnKarteSettings, "Projektionssystem ändern", 2223, 0, iconsAndImages.eIcons16.Settings, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnKarteSettings, "Kartenanzeige zurücksetzen", eMenuConstants.Map_FactoryReset, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnKarteSettings, "Projektionssystem ändern", eMenuConstants.Map_ReferenceSystem, 0, iconsAndImages.eIcons16.Settings, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
 
         'Menüeingabe für Eingabecombo
         Dim cb As New RepositoryItemTextEdit() With {
             .CharacterCasing = CharacterCasing.Upper
         }
 
-        ' Id and Tag.MenuConstants both carry 2225, as in the other hand-built edit items; keep
+        ' Id and Tag.MenuConstants both carry CONTROL_SEARCHBOX, as in the other hand-built edit items; keep
         ' them equal when changing either. The editor above upper-cases typed text, so whatever is
         ' read from this box arrives in upper case. The field is public so other code can read the
         ' search text.
-        Dim RibbonTag = New NORNERIO.Standard.DevEx.clsRibbonTag With {.MenuConstants = 2225}
+        Dim RibbonTag = New NORNERIO.Standard.DevEx.clsRibbonTag With {.MenuConstants = eMenuConstants.CONTROL_SEARCHBOX}
         Eingabe_SearchBox = New BarEditItem() With {
             .Edit = cb,
             .Width = 172,
             .Name = "Eingabe_SearchBox",
-            .Id = 2225,
+            .Id = eMenuConstants.CONTROL_SEARCHBOX,
             .Tag = RibbonTag
         }
         ' The editor is registered in RepositoryItems of the ribbon control. The bar item is added
@@ -720,10 +720,10 @@ Public Class clsMainRibbon
     ''' because the handler sees only the id.
     ''' </summary>
     Private Sub Create_Eingabe_Navigation(ByRef RibbonGroup As RibbonPageGroup)
-        _Ribbon.AddSmallButton(RibbonGroup, "Erste", 2250, 0, iconsAndImages.eIcons16._168, iconsAndImages.eIcons32.quick_start, "Navigiert zur ersten Beobachtung.", "Erste Beobachtung", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Vorher", 2251, 0, iconsAndImages.eIcons16.control_end_blue_16x, iconsAndImages.eIcons32.control_end_16x, "Navigiert zur vorhergehenden Beobachtung.", "Vorhergehende Beobachtung", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Letzte", 2253, 0, iconsAndImages.eIcons16.control_110_blue_16x16, iconsAndImages.eIcons32.control_110_16x16, "Navigiert zur letzten Beobachtung.", "Letzte Beobachtung", Keys.None, "C", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Nächste", 2252, 0, iconsAndImages.eIcons16.control, iconsAndImages.eIcons32.control_32x32, "Navigiert zur nächsten Beobachtung.", "Nächste Beobachtung", Keys.None, "D", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Erste", eMenuConstants.Navigation_Erste, 0, iconsAndImages.eIcons16._168, iconsAndImages.eIcons32.quick_start, "Navigiert zur ersten Beobachtung.", "Erste Beobachtung", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Vorher", eMenuConstants.Navigation_Vorher, 0, iconsAndImages.eIcons16.control_end_blue_16x, iconsAndImages.eIcons32.control_end_16x, "Navigiert zur vorhergehenden Beobachtung.", "Vorhergehende Beobachtung", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Letzte", eMenuConstants.Navigation_Letzte, 0, iconsAndImages.eIcons16.control_110_blue_16x16, iconsAndImages.eIcons32.control_110_16x16, "Navigiert zur letzten Beobachtung.", "Letzte Beobachtung", Keys.None, "C", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Nächste", eMenuConstants.Navigation_Naechste, 0, iconsAndImages.eIcons16.control, iconsAndImages.eIcons32.control_32x32, "Navigiert zur nächsten Beobachtung.", "Nächste Beobachtung", Keys.None, "D", BarItemVisibility.Always, True, Menu_Clicked)
     End Sub
 
 #End Region
@@ -732,21 +732,21 @@ Public Class clsMainRibbon
 
     Private Sub Create_Stammdaten_Aktionen(ByRef RibbonGroup As RibbonPageGroup)
 
-        _Ribbon.AddBigButton(RibbonGroup, "Neuer" & Chr(13) & Chr(10) & "Eintrag", 3102, 0, iconsAndImages.eIcons16.new_page_7, iconsAndImages.eIcons32.new_page_7, "Legt einen neuen Eintrag an.", "Neuer Eintrag", Keys.None, "N", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "Eintrag" & Chr(13) & Chr(10) & "bearbeiten", 3103, 0, iconsAndImages.eIcons16.page1_edit, iconsAndImages.eIcons32.page1_edit, "Den ausgewählten Eintrag bearbeiten.", "Eintrag bearbeiten", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "Eintrag" & Chr(13) & Chr(10) & "löschen", 3104, 0, iconsAndImages.eIcons16.delete_new_18, iconsAndImages.eIcons32.delete_new_18, "Löscht den ausgewählten Eintrag.", "Eintrag löschen", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Neuer" & Chr(13) & Chr(10) & "Eintrag", eMenuConstants.Stammdaten_Neu, 0, iconsAndImages.eIcons16.new_page_7, iconsAndImages.eIcons32.new_page_7, "Legt einen neuen Eintrag an.", "Neuer Eintrag", Keys.None, "N", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Eintrag" & Chr(13) & Chr(10) & "bearbeiten", eMenuConstants.Stammdaten_Bearbeiten, 0, iconsAndImages.eIcons16.page1_edit, iconsAndImages.eIcons32.page1_edit, "Den ausgewählten Eintrag bearbeiten.", "Eintrag bearbeiten", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Eintrag" & Chr(13) & Chr(10) & "löschen", eMenuConstants.Stammdaten_Loeschen, 0, iconsAndImages.eIcons16.delete_new_18, iconsAndImages.eIcons32.delete_new_18, "Löscht den ausgewählten Eintrag.", "Eintrag löschen", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
 
     End Sub
 
     Private Sub Create_Stammdaten_Tools(ByRef RibbonGroup As RibbonPageGroup)
-        _Ribbon.AddSmallButton(RibbonGroup, "Eintrag anzeigen", 3105, 0, iconsAndImages.eIcons16.page_edit16_2, iconsAndImages.eIcons32.page_edit16_2, "Durch Aktivieren wird der Eintrag in allen Auswahllisten angezeigt.", "Eintrag anzeigen", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Eintrag ausblenden", 3106, 0, iconsAndImages.eIcons16.page_edit16, iconsAndImages.eIcons32.page_edit16, "Durch Deaktivieren wird der Eintrag in allen Auswahllisten ausgeblendet.", "Eintrag ausblenden", Keys.None, "U", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Literaturzitate", 3113, 0, iconsAndImages.eIcons16.paper_text_image16x16, Nothing, "Zeigt für die ausgewählte Art die Literaturzitate an.", "Literaturzitate", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "Artensteckbrief", 3111, 0, iconsAndImages.eIcons16.new_page_16, iconsAndImages.eIcons32.new_page_32, "Zeigt für die ausgewählte Art den Artensteckbrief an.", "Artensteckbrief", Keys.None, "S", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Eintrag anzeigen", eMenuConstants.Stammdaten_Anzeigen, 0, iconsAndImages.eIcons16.page_edit16_2, iconsAndImages.eIcons32.page_edit16_2, "Durch Aktivieren wird der Eintrag in allen Auswahllisten angezeigt.", "Eintrag anzeigen", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Eintrag ausblenden", eMenuConstants.Stammdaten_Ausblenden, 0, iconsAndImages.eIcons16.page_edit16, iconsAndImages.eIcons32.page_edit16, "Durch Deaktivieren wird der Eintrag in allen Auswahllisten ausgeblendet.", "Eintrag ausblenden", Keys.None, "U", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Literaturzitate", eMenuConstants.Stammdaten_Literaturzitate, 0, iconsAndImages.eIcons16.paper_text_image16x16, Nothing, "Zeigt für die ausgewählte Art die Literaturzitate an.", "Literaturzitate", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Artensteckbrief", eMenuConstants.Stammdaten_Artensteckbrief, 0, iconsAndImages.eIcons16.new_page_16, iconsAndImages.eIcons32.new_page_32, "Zeigt für die ausgewählte Art den Artensteckbrief an.", "Artensteckbrief", Keys.None, "S", BarItemVisibility.Always, True, Menu_Clicked)
 
-        _Ribbon.AddBigButton(RibbonGroup, "Spalten-" & Chr(13) & Chr(10) & "konfiguration", 3107, 0, iconsAndImages.eIcons16.hide_column, iconsAndImages.eIcons32.hide_column, "Öffnet die Spaltenkonfiguration.", "Spaltenkonfiguration", Keys.None, "K", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Spalten-" & Chr(13) & Chr(10) & "konfiguration", eMenuConstants.Stammdaten_Spaltenkonfiguration, 0, iconsAndImages.eIcons16.hide_column, iconsAndImages.eIcons32.hide_column, "Öffnet die Spaltenkonfiguration.", "Spaltenkonfiguration", Keys.None, "K", BarItemVisibility.Always, True, Menu_Clicked)
         If cAppType > clsEnums.eAppType.range_Advanced Then
-            _Ribbon.AddBigButton(RibbonGroup, "Spaltenbreiten" & Chr(13) & Chr(10) & "anpassen", 3108, 0, Nothing, iconsAndImages.eIcons32.columnwidth, "Passt die Spaltenbreiten automatisch" & Chr(13) & Chr(10) & "an deren Inhalt an.", "Spaltenbreiten anpassen", Keys.None, "W", BarItemVisibility.Always, True, Menu_Clicked)
+            _Ribbon.AddBigButton(RibbonGroup, "Spaltenbreiten" & Chr(13) & Chr(10) & "anpassen", eMenuConstants.Stammdaten_Spaltenbreiten, 0, Nothing, iconsAndImages.eIcons32.columnwidth, "Passt die Spaltenbreiten automatisch" & Chr(13) & Chr(10) & "an deren Inhalt an.", "Spaltenbreiten anpassen", Keys.None, "W", BarItemVisibility.Always, True, Menu_Clicked)
         End If
     End Sub
 
@@ -757,36 +757,36 @@ Public Class clsMainRibbon
         ' range_Advanced also get the large "Filter entfernen" button further down. Editions below
         ' range_Advanced get no "Filter entfernen" at all.
         If cAppType = clsEnums.eAppType.range_Advanced Then
-            Dim btnRowFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile anzeigen", 3114, 0, iconsAndImages.eIcons16.autofilter, iconsAndImages.eIcons32.funnel2_32x32, "Filterzeile der Liste anzeigen/ausblenden", "Filterzeile anzeigen", Keys.None, "F", BarItemVisibility.Always, True, Menu_Clicked)
+            Dim btnRowFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile anzeigen", eMenuConstants.cmdVVK_ShowReportFilterRow, 0, iconsAndImages.eIcons16.autofilter, iconsAndImages.eIcons32.funnel2_32x32, "Filterzeile der Liste anzeigen/ausblenden", "Filterzeile anzeigen", Keys.None, "F", BarItemVisibility.Always, True, Menu_Clicked)
             btnRowFilter.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
 
-            _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile löschen", 3115, 0, iconsAndImages.eIcons16.funnel3_16x16, iconsAndImages.eIcons32.funnel3_32x32, "Löscht alle Einträge aus der Filterzeile und aktualisiert die Liste.", "Filterzeile löschen", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
+            _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile löschen", eMenuConstants.cmdVVK_ResetReportFliterData, 0, iconsAndImages.eIcons16.funnel3_16x16, iconsAndImages.eIcons32.funnel3_32x32, "Löscht alle Einträge aus der Filterzeile und aktualisiert die Liste.", "Filterzeile löschen", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
 
-            Dim btnClearFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filter entfernen", 3116, 0, iconsAndImages.eIcons16.qube_blue16, iconsAndImages.eIcons32.qube_blue32, "Entfernt den aktuellen Filter und zeigt die Liste ungefiltert an.", "Filter entfernen", Keys.None, "E", BarItemVisibility.Always, True, Menu_Clicked)
+            Dim btnClearFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filter entfernen", eMenuConstants.cmdVVK_ResetFilter, 0, iconsAndImages.eIcons16.qube_blue16, iconsAndImages.eIcons32.qube_blue32, "Entfernt den aktuellen Filter und zeigt die Liste ungefiltert an.", "Filter entfernen", Keys.None, "E", BarItemVisibility.Always, True, Menu_Clicked)
             ' The button starts disabled and stays so until other code enables it.
             btnClearFilter.Enabled = False
         Else
-            Dim btnRowFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile anzeigen", 3114, 0, iconsAndImages.eIcons16.autofilter, iconsAndImages.eIcons32.funnel2_32x32, "Filterzeile der Liste anzeigen/ausblenden", "Filterzeile anzeigen", Keys.None, "F", BarItemVisibility.Always, True, Menu_Clicked)
+            Dim btnRowFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile anzeigen", eMenuConstants.cmdVVK_ShowReportFilterRow, 0, iconsAndImages.eIcons16.autofilter, iconsAndImages.eIcons32.funnel2_32x32, "Filterzeile der Liste anzeigen/ausblenden", "Filterzeile anzeigen", Keys.None, "F", BarItemVisibility.Always, True, Menu_Clicked)
             btnRowFilter.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
 
-            _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile löschen", 3115, 0, iconsAndImages.eIcons16.funnel3_16x16, iconsAndImages.eIcons32.funnel3_32x32, "Löscht alle Einträge aus der Filterzeile und aktualisiert die Liste.", "Filterzeile löschen", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
+            _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile löschen", eMenuConstants.cmdVVK_ResetReportFliterData, 0, iconsAndImages.eIcons16.funnel3_16x16, iconsAndImages.eIcons32.funnel3_32x32, "Löscht alle Einträge aus der Filterzeile und aktualisiert die Liste.", "Filterzeile löschen", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
 
-            Dim btnSQLFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "SQL-Filter", 3117, 0, iconsAndImages.eIcons16.textfield16x16, iconsAndImages.eIcons32.textfield32x32, "Eingabefeld zum Erstellen von benutzerdefinierten SQL-Statements anzeigen/ausblenden", "SQL-Filter", Keys.None, "S", BarItemVisibility.Always, True, Menu_Clicked)
+            Dim btnSQLFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "SQL-Filter", eMenuConstants.cmdVVK_ShowSQLFilterText, 0, iconsAndImages.eIcons16.textfield16x16, iconsAndImages.eIcons32.textfield32x32, "Eingabefeld zum Erstellen von benutzerdefinierten SQL-Statements anzeigen/ausblenden", "SQL-Filter", Keys.None, "S", BarItemVisibility.Always, True, Menu_Clicked)
             btnSQLFilter.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
         End If
 
-        _Ribbon.AddBigButton(RibbonGroup, "Filter-Assistent", 3118, 0, Nothing, NORNERIO.Standard.RessourcenFiles.eIcons32.filter1_32x32, "Startet den Filter-Assistenten.", "Filter-Assistent", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Filter-Assistent", eMenuConstants.cmdVVK_OpenFilterAssistent, 0, Nothing, NORNERIO.Standard.RessourcenFiles.eIcons32.filter1_32x32, "Startet den Filter-Assistenten.", "Filter-Assistent", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
         ' The large variant uses the same id 3116 as the small one in the Advanced branch, so the
         ' handler treats both alike. It also starts disabled.
         If cAppType > clsEnums.eAppType.range_Advanced Then
-            Dim btnClearFilter As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Filter" & Chr(13) & Chr(10) & "entfernen", 3116, 0, iconsAndImages.eIcons16.qube_blue16, iconsAndImages.eIcons32.qube_blue32, "Entfernt den aktuellen Filter und zeigt die Liste ungefiltert an.", "Filter entfernen", Keys.None, "E", BarItemVisibility.Always, True, Menu_Clicked)
+            Dim btnClearFilter As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Filter" & Chr(13) & Chr(10) & "entfernen", eMenuConstants.cmdVVK_ResetFilter, 0, iconsAndImages.eIcons16.qube_blue16, iconsAndImages.eIcons32.qube_blue32, "Entfernt den aktuellen Filter und zeigt die Liste ungefiltert an.", "Filter entfernen", Keys.None, "E", BarItemVisibility.Always, True, Menu_Clicked)
             btnClearFilter.Enabled = False
         End If
     End Sub
 
     Private Sub Create_Stammdaten_Exportieren(ByRef RibbonGroup As RibbonPageGroup)
-        _Ribbon.AddBigButton(RibbonGroup, "Microsoft" & Chr(13) & Chr(10) & "Excel-Datei", 3109, 0, iconsAndImages.eIcons16.excel16x16, iconsAndImages.eIcons32.table_excel, "Exportiert die aktuelle Liste als Microsoft Excel-Datei.", "Microsoft Excel-Export", Keys.None, "X", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "XML-Datei", 3110, 0, iconsAndImages.eIcons16.xml_document_16x16, iconsAndImages.eIcons32.xml_document_32x32, "Exportiert die aktuelle Liste als XML-Datei.", "XML-Export", Keys.None, "M", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Microsoft" & Chr(13) & Chr(10) & "Excel-Datei", eMenuConstants.Stammdaten_Excel, 0, iconsAndImages.eIcons16.excel16x16, iconsAndImages.eIcons32.table_excel, "Exportiert die aktuelle Liste als Microsoft Excel-Datei.", "Microsoft Excel-Export", Keys.None, "X", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "XML-Datei", eMenuConstants.Stammdaten_XML, 0, iconsAndImages.eIcons16.xml_document_16x16, iconsAndImages.eIcons32.xml_document_32x32, "Exportiert die aktuelle Liste als XML-Datei.", "XML-Export", Keys.None, "M", BarItemVisibility.Always, True, Menu_Clicked)
     End Sub
 
     Private Sub Create_Stammdaten_Weitergabe(ByRef RibbonGroup As RibbonPageGroup)
@@ -796,17 +796,17 @@ Public Class clsMainRibbon
     End Sub
 
     Private Sub Create_Stammdaten_Ringbestand(ByRef RibbonGroup As RibbonPageGroup)
-        _Ribbon.AddSmallButton(RibbonGroup, "Ringe anlegen", 3119, 0, iconsAndImages.eIcons16.add_column, iconsAndImages.eIcons32.add_column, "Öffnet den Dialog, um neue Ringe anzulegen.", "Ringe anlegen", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Ringbestand öffnen", 3122, 0, iconsAndImages.eIcons16.documents, iconsAndImages.eIcons32.documents, "Öffnet den Ringbestand.", "Ringbestand öffnen", Keys.None, "R", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddSmallButton(RibbonGroup, "Ringbestand anzeigen", 3123, 0, iconsAndImages.eIcons16.table_sql_view, iconsAndImages.eIcons32.table_sql_view, "Zeigt den Ringbestand der Beringungszentrale an.", "Ringbestand anzeigen", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Ringe anlegen", eMenuConstants.Ringe_Anlegen, 0, iconsAndImages.eIcons16.add_column, iconsAndImages.eIcons32.add_column, "Öffnet den Dialog, um neue Ringe anzulegen.", "Ringe anlegen", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Ringbestand öffnen", eMenuConstants.Ringbestand_Oeffnen, 0, iconsAndImages.eIcons16.documents, iconsAndImages.eIcons32.documents, "Öffnet den Ringbestand.", "Ringbestand öffnen", Keys.None, "R", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddSmallButton(RibbonGroup, "Ringbestand anzeigen", eMenuConstants.Ringbestand_Zentrale, 0, iconsAndImages.eIcons16.table_sql_view, iconsAndImages.eIcons32.table_sql_view, "Zeigt den Ringbestand der Beringungszentrale an.", "Ringbestand anzeigen", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
 
     End Sub
 
     Private Sub Create_Stammdaten_Ringausgabe(ByRef RibbonGroup As RibbonPageGroup)
 
-        ' The BirdBase issue (3120) and the ring list (3121) are usable in every edition.
-        _Ribbon.AddBigButton(RibbonGroup, "Ringausgabe" & Chr(13) & Chr(10) & "öffnen", 3120, 0, iconsAndImages.eIcons16.notebook_add2_16x16, iconsAndImages.eIcons32.notebook_add2_32x32, "Öffnet die Ringausgabe für BirdBase.", "Ringausgabe (BirdBase)", Keys.None, "R", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "Ringliste" & Chr(13) & Chr(10) & "anzeigen", 3121, 0, iconsAndImages.eIcons16.table_sql_view, iconsAndImages.eIcons32.table_sql_view, "Öffnet die Druckvorschau für die Ausgabe einer Ringliste.", "Ringliste anzeigen", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
+        ' The BirdBase issue and the ring list are usable in every edition.
+        _Ribbon.AddBigButton(RibbonGroup, "Ringausgabe" & Chr(13) & Chr(10) & "öffnen", eMenuConstants.Ringausgabe_Oeffnen, 0, iconsAndImages.eIcons16.notebook_add2_16x16, iconsAndImages.eIcons32.notebook_add2_32x32, "Öffnet die Ringausgabe für BirdBase.", "Ringausgabe (BirdBase)", Keys.None, "R", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Ringliste" & Chr(13) & Chr(10) & "anzeigen", eMenuConstants.Ringliste_Anzeigen, 0, iconsAndImages.eIcons16.table_sql_view, iconsAndImages.eIcons32.table_sql_view, "Öffnet die Druckvorschau für die Ausgabe einer Ringliste.", "Ringliste anzeigen", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
         ' The BatBase variant, id 3124, is created but disabled and set to Visibility Never. Both
         ' settings must change before anyone can click it.
         Dim btnBatBaseRing As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Ringausgabe" & Chr(13) & Chr(10) & "öffnen", 3124, 0, iconsAndImages.eIcons16.notebook_add2_16x16, iconsAndImages.eIcons32.notebook_add2_32x32, "Öffnet die Ringausgabe für BatBase.", "Ringausgabe (BatBase)", Keys.None, "", BarItemVisibility.Always, True, Menu_Clicked)
@@ -859,44 +859,44 @@ Public Class clsMainRibbon
     Private Sub Create_OrteUndGebiete_Ansicht(ByRef RibbonGroup As RibbonPageGroup)
         ' "Baum" and "Liste" are separate check buttons. Nothing here makes them exclusive, so
         ' pressing one does not release the other.
-        Dim btnAnsichtAislBaum As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Ansicht" & Chr(13) & Chr(10) & "als Baum", 4011, 0,
+        Dim btnAnsichtAislBaum As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Ansicht" & Chr(13) & Chr(10) & "als Baum", eMenuConstants.Orte_AlsBaum, 0,
        NORNERIO.Standard.RessourcenFiles.eIcons16.folder_exp16, NORNERIO.Standard.RessourcenFiles.eIcons32.folder_exp32, "Zeigt die Orte in der Baumstruktur an.", "Ansicht als Baumstruktur", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
         btnAnsichtAislBaum.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
 
-        Dim btnAnsichtAislListe As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Ansicht" & Chr(13) & Chr(10) & "als Liste", 4010, 0,
+        Dim btnAnsichtAislListe As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Ansicht" & Chr(13) & Chr(10) & "als Liste", eMenuConstants.Orte_AlsListe, 0,
         NORNERIO.Standard.RessourcenFiles.eIcons16.listview_32x32, NORNERIO.Standard.RessourcenFiles.eIcons32.listview_32x322, "Zeigt die Orte als Liste an.", "Ansicht als Liste", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
         btnAnsichtAislListe.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
 
-        Dim btnAnsichtOrdnerZuerst As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Ordner" & Chr(13) & Chr(10) & "zuerst", 4019, 0,
+        Dim btnAnsichtOrdnerZuerst As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Ordner" & Chr(13) & Chr(10) & "zuerst", eMenuConstants.Orte_OrdnerZuerst, 0,
         NORNERIO.Standard.RessourcenFiles.eIcons16.folder_document, NORNERIO.Standard.RessourcenFiles.eIcons32.folder_document, "Zeigt Ordner in der Liste der Baumansicht oben an.", "Ordner zuerst anzeigen", Keys.None, "O", BarItemVisibility.Always, True, Menu_Clicked)
         btnAnsichtOrdnerZuerst.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
 
     End Sub
 
     Private Sub Create_OrteUndGebiete_Aktionen(ByRef RibbonGroup As RibbonPageGroup)
-        _Ribbon.AddBigButton(RibbonGroup, "Neuer" & Chr(13) & Chr(10) & "Ort", 4001, 0, iconsAndImages.eIcons16.new_page_7, iconsAndImages.eIcons32.new_page_7, "Fügt einen neuen Ort der Liste hinzu.", "Neuer Ort", Keys.None, "N", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "Ort" & Chr(13) & Chr(10) & "bearbeiten", 4002, 0, iconsAndImages.eIcons16.page1_edit, iconsAndImages.eIcons32.page1_edit, "Öffnet den Dialog zum Bearbeiten des Ortes.", "Ort bearbeiten", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "Ort" & Chr(13) & Chr(10) & "löschen", 4003, 0, iconsAndImages.eIcons16.delete_new_18, iconsAndImages.eIcons32.delete_new_18, "Löscht den ausgewählten Ort.", "Ort löschen", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "Aktualisieren", 4008, 0, iconsAndImages.eIcons16.arrow_refresh, iconsAndImages.eIcons32.arrow_refresh, "Aktualisiert die Liste.", "Liste aktualisieren", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Neuer" & Chr(13) & Chr(10) & "Ort", eMenuConstants.Ort_Neu, 0, iconsAndImages.eIcons16.new_page_7, iconsAndImages.eIcons32.new_page_7, "Fügt einen neuen Ort der Liste hinzu.", "Neuer Ort", Keys.None, "N", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Ort" & Chr(13) & Chr(10) & "bearbeiten", eMenuConstants.Ort_Bearbeiten, 0, iconsAndImages.eIcons16.page1_edit, iconsAndImages.eIcons32.page1_edit, "Öffnet den Dialog zum Bearbeiten des Ortes.", "Ort bearbeiten", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Ort" & Chr(13) & Chr(10) & "löschen", eMenuConstants.Ort_Loeschen, 0, iconsAndImages.eIcons16.delete_new_18, iconsAndImages.eIcons32.delete_new_18, "Löscht den ausgewählten Ort.", "Ort löschen", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Aktualisieren", eMenuConstants.Orte_Aktualisieren, 0, iconsAndImages.eIcons16.arrow_refresh, iconsAndImages.eIcons32.arrow_refresh, "Aktualisiert die Liste.", "Liste aktualisieren", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
 
     End Sub
 
     Private Sub Create_OrteUndGebiete_Tools(ByRef RibbonGroup As RibbonPageGroup)
-        _Ribbon.AddBigButton(RibbonGroup, "Ort in Karte" & Chr(13) & Chr(10) & "anzeigen", 4004, 0, iconsAndImages.eIcons16.map_fln, iconsAndImages.eIcons32.map_fln, "Zeigt den ausgewählten Ort in der Karte an.", "Ort in Karte anzeigen", Keys.None, "K", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "Biberrevierkarte" & Chr(13) & Chr(10) & "erstellen", 4018, 0, iconsAndImages.eIcons16.image16x16, iconsAndImages.eIcons32.map1, "Erstellt eine Biberrevierkarte für das ausgewählte Biberrevier und zeigt diese an.", "Biberrevierkarte anzeigen", Keys.None, "V", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Ort in Karte" & Chr(13) & Chr(10) & "anzeigen", eMenuConstants.Ort_InKarte, 0, iconsAndImages.eIcons16.map_fln, iconsAndImages.eIcons32.map_fln, "Zeigt den ausgewählten Ort in der Karte an.", "Ort in Karte anzeigen", Keys.None, "K", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Biberrevierkarte" & Chr(13) & Chr(10) & "erstellen", eMenuConstants.Orte_Biberrevierkarte, 0, iconsAndImages.eIcons16.image16x16, iconsAndImages.eIcons32.map1, "Erstellt eine Biberrevierkarte für das ausgewählte Biberrevier und zeigt diese an.", "Biberrevierkarte anzeigen", Keys.None, "V", BarItemVisibility.Always, True, Menu_Clicked)
 
-        _Ribbon.AddBigButton(RibbonGroup, "Ort" & Chr(13) & Chr(10) & "suchen", 4005, 0, iconsAndImages.eIcons16.search16x16, iconsAndImages.eIcons32.search16x16, "Öffnet den Dialog zum Suchen eines Ortes.", "Ort suchen (Strg+F)", Keys.F + Keys.Control, "S", BarItemVisibility.Always, True, Menu_Clicked)
-        Dim btnSpaltenkonfiguration As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Spalten-" & Chr(13) & Chr(10) & "konfiguration", 4016, 0, iconsAndImages.eIcons16.hide_column, iconsAndImages.eIcons32.hide_column, "Öffnet die Spaltenkonfiguration.", "Spaltenkonfiguration", Keys.None, "K", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Ort" & Chr(13) & Chr(10) & "suchen", eMenuConstants.Ort_Suchen, 0, iconsAndImages.eIcons16.search16x16, iconsAndImages.eIcons32.search16x16, "Öffnet den Dialog zum Suchen eines Ortes.", "Ort suchen (Strg+F)", Keys.F + Keys.Control, "S", BarItemVisibility.Always, True, Menu_Clicked)
+        Dim btnSpaltenkonfiguration As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Spalten-" & Chr(13) & Chr(10) & "konfiguration", eMenuConstants.Orte_Spaltenkonfiguration, 0, iconsAndImages.eIcons16.hide_column, iconsAndImages.eIcons32.hide_column, "Öffnet die Spaltenkonfiguration.", "Spaltenkonfiguration", Keys.None, "K", BarItemVisibility.Always, True, Menu_Clicked)
         ' On this tab the column configuration starts disabled. The Stammdaten counterpart, 3107,
         ' starts enabled.
         btnSpaltenkonfiguration.Enabled = False
-        If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddBigButton(RibbonGroup, "Spaltenbreiten" & Chr(13) & Chr(10) & "anpassen", 4017, 0, Nothing, iconsAndImages.eIcons32.columnwidth, "Passt die Spaltenbreiten automatisch" & Chr(13) & Chr(10) & "an deren Inhalt an.", "Spaltenbreiten anpassen", Keys.None, "W", BarItemVisibility.Always, True, Menu_Clicked)
+        If cAppType > clsEnums.eAppType.range_Advanced Then _Ribbon.AddBigButton(RibbonGroup, "Spaltenbreiten" & Chr(13) & Chr(10) & "anpassen", eMenuConstants.Orte_Spaltenbreiten, 0, Nothing, iconsAndImages.eIcons32.columnwidth, "Passt die Spaltenbreiten automatisch" & Chr(13) & Chr(10) & "an deren Inhalt an.", "Spaltenbreiten anpassen", Keys.None, "W", BarItemVisibility.Always, True, Menu_Clicked)
 
     End Sub
 
     Private Sub Create_OrteUndGebiete_Zusatzfelder(ByRef RibbonGroup As RibbonPageGroup)
 
-        Dim btnVisibleZFelder As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Sichtbarkeit" & Chr(13) & Chr(10) & "Zusatzfelder", 4006, 0,
+        Dim btnVisibleZFelder As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Sichtbarkeit" & Chr(13) & Chr(10) & "Zusatzfelder", eMenuConstants.Orte_Zusatzfelder, 0,
         iconsAndImages.eIcons16.container, iconsAndImages.eIcons32.container2, "Zeigt die Zusatzfelder an oder blendet sie aus.", "Sichtbarkeit Zusatzfelder", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
         btnVisibleZFelder.ButtonStyle = BarButtonStyle.Check
 
@@ -904,8 +904,8 @@ Public Class clsMainRibbon
         Dim btnAZel As BarSubItem = _Ribbon.AddBigDropButton(RibbonGroup, "Ansicht" & Chr(13) & Chr(10) & "Zusatzfelder",
         4020, 0, iconsAndImages.eIcons16.document_list, iconsAndImages.eIcons32.document_list2, "Legt die Anzeigeoptionen der Zusatzfelder fest.", "Ansicht der Zusatzfelder", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
 
-        _Ribbon.AddDropMenuItem(btnAZel, "Ortsdaten / Ortsdetails", 30902, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
-        _Ribbon.AddDropMenuItem(btnAZel, "Geographische Elemente", 30906, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnAZel, "Ortsdaten / Ortsdetails", eMenuConstants.Orte_Zusatzfelder_Erstes, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnAZel, "Geographische Elemente", eMenuConstants.Orte_Zusatzfelder_Letztes, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnAZel, "Korrekturliste", 30904, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnAZel, "Bilder und Dokumente", 30903, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btnAZel, "Karte", 30905, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
@@ -917,29 +917,29 @@ Public Class clsMainRibbon
         ' Same edition split as in the Stammdaten filter group, here with ids 4013, 4014, 4015 and
         ' 4007.
         If cAppType = clsEnums.eAppType.range_Advanced Then
-            Dim btnRowFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile anzeigen", 4013, 0, iconsAndImages.eIcons16.autofilter, iconsAndImages.eIcons32.funnel2_32x32, "Filterzeile der Liste anzeigen/ausblenden", "Filterzeile anzeigen", Keys.None, "F", BarItemVisibility.Always, True, Menu_Clicked)
+            Dim btnRowFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile anzeigen", eMenuConstants.cmdShowReportFilterRow, 0, iconsAndImages.eIcons16.autofilter, iconsAndImages.eIcons32.funnel2_32x32, "Filterzeile der Liste anzeigen/ausblenden", "Filterzeile anzeigen", Keys.None, "F", BarItemVisibility.Always, True, Menu_Clicked)
             btnRowFilter.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
 
-            Dim btnRowFilterClear As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile löschen", 4014, 0, iconsAndImages.eIcons16.funnel3_16x16, iconsAndImages.eIcons32.funnel3_32x32, "Löscht alle Einträge aus der Filterzeile und aktualisiert die Liste.", "Filterzeile löschen", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
+            Dim btnRowFilterClear As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile löschen", eMenuConstants.cmdResetReportFliterData, 0, iconsAndImages.eIcons16.funnel3_16x16, iconsAndImages.eIcons32.funnel3_32x32, "Löscht alle Einträge aus der Filterzeile und aktualisiert die Liste.", "Filterzeile löschen", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
             ' Unlike in Stammdaten, "Filterzeile löschen" starts disabled here, in both branches.
             btnRowFilterClear.Enabled = False
 
-            Dim btnClearFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filter entfernen", 4007, 0, iconsAndImages.eIcons16.qube_blue16, iconsAndImages.eIcons32.qube_blue32, "Entfernt den aktuellen Filter und zeigt die Liste ungefiltert an.", "Filter entfernen", Keys.None, "E", BarItemVisibility.Always, True, Menu_Clicked)
+            Dim btnClearFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filter entfernen", eMenuConstants.cmdResetFilter, 0, iconsAndImages.eIcons16.qube_blue16, iconsAndImages.eIcons32.qube_blue32, "Entfernt den aktuellen Filter und zeigt die Liste ungefiltert an.", "Filter entfernen", Keys.None, "E", BarItemVisibility.Always, True, Menu_Clicked)
             btnClearFilter.Enabled = False
         Else
-            Dim btnRowFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile anzeigen", 4013, 0, iconsAndImages.eIcons16.autofilter, iconsAndImages.eIcons32.funnel2_32x32, "Filterzeile der Liste anzeigen/ausblenden", "Filterzeile anzeigen", Keys.None, "F", BarItemVisibility.Always, True, Menu_Clicked)
+            Dim btnRowFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile anzeigen", eMenuConstants.cmdShowReportFilterRow, 0, iconsAndImages.eIcons16.autofilter, iconsAndImages.eIcons32.funnel2_32x32, "Filterzeile der Liste anzeigen/ausblenden", "Filterzeile anzeigen", Keys.None, "F", BarItemVisibility.Always, True, Menu_Clicked)
             btnRowFilter.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
 
-            Dim btnRowFilterClear As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile löschen", 4014, 0, iconsAndImages.eIcons16.funnel3_16x16, iconsAndImages.eIcons32.funnel3_32x32, "Löscht alle Einträge aus der Filterzeile und aktualisiert die Liste.", "Filterzeile löschen", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
+            Dim btnRowFilterClear As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "Filterzeile löschen", eMenuConstants.cmdResetReportFliterData, 0, iconsAndImages.eIcons16.funnel3_16x16, iconsAndImages.eIcons32.funnel3_32x32, "Löscht alle Einträge aus der Filterzeile und aktualisiert die Liste.", "Filterzeile löschen", Keys.None, "Z", BarItemVisibility.Always, True, Menu_Clicked)
             btnRowFilterClear.Enabled = False
 
-            Dim btnSQLFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "SQL-Filter", 4015, 0, iconsAndImages.eIcons16.textfield16x16, iconsAndImages.eIcons32.textfield32x32, "Eingabefeld zum Erstellen von benutzerdefinierten SQL-Statements anzeigen/ausblenden", "SQL-Filter", Keys.None, "S", BarItemVisibility.Always, True, Menu_Clicked)
+            Dim btnSQLFilter As BarButtonItem = _Ribbon.AddSmallButton(RibbonGroup, "SQL-Filter", eMenuConstants.cmdShowSQLFilterText, 0, iconsAndImages.eIcons16.textfield16x16, iconsAndImages.eIcons32.textfield32x32, "Eingabefeld zum Erstellen von benutzerdefinierten SQL-Statements anzeigen/ausblenden", "SQL-Filter", Keys.None, "S", BarItemVisibility.Always, True, Menu_Clicked)
             btnSQLFilter.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
         End If
 
-        _Ribbon.AddBigButton(RibbonGroup, "Filter-Assistent", 4009, 0, Nothing, iconsAndImages.eIcons32.filter1_32x32, "Öffnet den Filter-Assistenten.", "Filter-Assistent", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Filter-Assistent", eMenuConstants.cmdOpenFilterAssistent, 0, Nothing, iconsAndImages.eIcons32.filter1_32x32, "Öffnet den Filter-Assistenten.", "Filter-Assistent", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
         If cAppType > clsEnums.eAppType.range_Advanced Then
-            Dim btnClearFilter As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Filter" & Chr(13) & Chr(10) & "entfernen", 4007, 0, iconsAndImages.eIcons16.qube_blue16, iconsAndImages.eIcons32.qube_blue32, "Entfernt den aktuellen Filter und zeigt die Liste ungefiltert an.", "Filter entfernen", Keys.None, "E", BarItemVisibility.Always, True, Menu_Clicked)
+            Dim btnClearFilter As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Filter" & Chr(13) & Chr(10) & "entfernen", eMenuConstants.cmdResetFilter, 0, iconsAndImages.eIcons16.qube_blue16, iconsAndImages.eIcons32.qube_blue32, "Entfernt den aktuellen Filter und zeigt die Liste ungefiltert an.", "Filter entfernen", Keys.None, "E", BarItemVisibility.Always, True, Menu_Clicked)
             btnClearFilter.Enabled = False
         End If
     End Sub
@@ -948,20 +948,20 @@ Public Class clsMainRibbon
 
         ' Here the map settings use a small drop-down button instead of a BarSubItem as on the
         ' Eingabe tab. The entries and ids are the same.
-        Dim btnKarteSettings As BarButtonItem = _Ribbon.AddSmallDropDownButton(RibbonGroup, "Kartenanzeige" & Chr(13) & Chr(10) & "einstellen", 2215, 0,
+        Dim btnKarteSettings As BarButtonItem = _Ribbon.AddSmallDropDownButton(RibbonGroup, "Kartenanzeige" & Chr(13) & Chr(10) & "einstellen", eMenuConstants.frmTools_BeringungsObs_Karten_Auswahl, 0,
         iconsAndImages.eIcons16.map_add16x16, iconsAndImages.eIcons32.map_add32x32, "Stellen Sie hier den Kartentyp " & Chr(13) & Chr(10) & "für die Fundpunktverortung um.", "Kartenanzeige einstellen", Keys.None, "K", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddDropMenuItem(btnKarteSettings, "Fundort anzeigen", 2208, 0, iconsAndImages.eIcons16.map_fln, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnKarteSettings, "Fundort anzeigen", eMenuConstants.Map_ShowOccurrencePoint, 0, iconsAndImages.eIcons16.map_fln, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
         If cAppType > clsEnums.eAppType.range_Advanced Then
-            _Ribbon.AddDropMenuItem(btnKarteSettings, "Dateibasierte Karten", 2217, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(btnKarteSettings, "WebTileServer-Kartenanzeige", 2219, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
-            _Ribbon.AddDropMenuItem(btnKarteSettings, "WMS-Kartenanzeige", 2220, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(btnKarteSettings, "Dateibasierte Karten", eMenuConstants.Map_FileBased, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(btnKarteSettings, "WebTileServer-Kartenanzeige", eMenuConstants.Map_WebTileServer_EPSG3857, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(btnKarteSettings, "WMS-Kartenanzeige", eMenuConstants.Map_WMS_MapServer, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
         Else
-            _Ribbon.AddDropMenuItem(btnKarteSettings, "WebTileServer-Kartenanzeige", 2219, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
+            _Ribbon.AddDropMenuItem(btnKarteSettings, "WebTileServer-Kartenanzeige", eMenuConstants.Map_WebTileServer_EPSG3857, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
         End If
-        _Ribbon.AddDropMenuItem(btnKarteSettings, "Kartenanzeige zurücksetzen", 2221, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
-        _Ribbon.AddDropMenuItem(btnKarteSettings, "Projektionssystem ändern", 2223, 0, iconsAndImages.eIcons16.Settings, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnKarteSettings, "Kartenanzeige zurücksetzen", eMenuConstants.Map_FactoryReset, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btnKarteSettings, "Projektionssystem ändern", eMenuConstants.Map_ReferenceSystem, 0, iconsAndImages.eIcons16.Settings, "", Keys.None, "", BarItemVisibility.Always, True, False, True, BarButtonStyle.Default, Menu_Clicked)
 
-        Dim btnEPSGSettings As BarButtonItem = _Ribbon.AddSmallDropDownButton(RibbonGroup, "Referenzsystem" & Chr(13) & Chr(10) & "einstellen", 2223, 0,
+        Dim btnEPSGSettings As BarButtonItem = _Ribbon.AddSmallDropDownButton(RibbonGroup, "Referenzsystem" & Chr(13) & Chr(10) & "einstellen", eMenuConstants.Map_ReferenceSystem, 0,
         iconsAndImages.eIcons16.globe6, iconsAndImages.eIcons32.globe6, "Stellen Sie hier das Referenzsystem (EPSG) " & Chr(13) & Chr(10) & "für die Koordinatenanzeige ein. Lassen sich " & Chr(13) & Chr(10) & " die erfassten Koordinaten nicht im ausgewählten" & Chr(13) & Chr(10) & " Referenzsystem darstellen, wird der Fundpunkt in" & Chr(13) & Chr(10) & " Geographischen Koordinaten (WGS84) dargestellt.", "Referenzsystem einstellen", Keys.None, "R", BarItemVisibility.Always, True, Menu_Clicked)
 
         ' The cast to Integer() works only while eKnownEPSGSystems keeps Integer as its underlying
@@ -990,10 +990,10 @@ Public Class clsMainRibbon
         ' 4023 to 4025 choose point, line or polygon.
         Dim btn_FilterGeometrie As BarSubItem = _Ribbon.AddBigDropButton(RibbonGroup, "Filter Geometrietyp" & Chr(13) & Chr(10) & "- Keine Auswahl -",
         4021, 0, iconsAndImages.eIcons16.filter3_16x16, NORNERIO.Standard.RessourcenFiles.eIcons32.filter2_32x32, "Filtert die Liste nach einem Geometrietyp.", "Filter nach Geometrietyp", Keys.None, "G", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddDropMenuItem(btn_FilterGeometrie, "- Keine Auswahl -", 4022, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btn_FilterGeometrie, "- Keine Auswahl -", eMenuConstants.Orte_Geometrietyp_Keiner, 0, Nothing, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btn_FilterGeometrie, "Punkt", 4023, 0, iconsAndImages.eIcons16.world_pin, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
         _Ribbon.AddDropMenuItem(btn_FilterGeometrie, "Linie", 4024, 0, iconsAndImages.eIcons16.world_line, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
-        _Ribbon.AddDropMenuItem(btn_FilterGeometrie, "Fläche", 4025, 0, iconsAndImages.eIcons16.world_polygon, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
+        _Ribbon.AddDropMenuItem(btn_FilterGeometrie, "Fläche", eMenuConstants.Orte_Geometrietyp_Flaeche, 0, iconsAndImages.eIcons16.world_polygon, "", Keys.None, "", BarItemVisibility.Always, True, False, False, BarButtonStyle.Default, Menu_Clicked)
 
     End Sub
 
@@ -1175,7 +1175,7 @@ Public Class clsMainRibbon
 
     Private Sub Create_Regionen_Ansicht(ByRef RibbonGroup As RibbonPageGroup)
 
-        Dim btnVisibleZFelder As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Details" & Chr(13) & Chr(10) & "zum Eintrag", 4201, 0,
+        Dim btnVisibleZFelder As BarButtonItem = _Ribbon.AddBigButton(RibbonGroup, "Details" & Chr(13) & Chr(10) & "zum Eintrag", eMenuConstants.Regionen_Details, 0,
         iconsAndImages.eIcons16.container, iconsAndImages.eIcons32.container2, "Zeigt Details zur aktuellen räumlichen Einheit.", "Details zum Eintrag", Keys.None, "D", BarItemVisibility.Always, True, Menu_Clicked)
         btnVisibleZFelder.ButtonStyle = BarButtonStyle.Check
 
@@ -1183,15 +1183,15 @@ Public Class clsMainRibbon
 
     Private Sub Create_Regionen_Aktionen(ByRef RibbonGroup As RibbonPageGroup)
 
-        _Ribbon.AddBigButton(RibbonGroup, "Neuer" & Chr(13) & Chr(10) & "Eintrag", 4202, 0, iconsAndImages.eIcons16.new_page_7, iconsAndImages.eIcons32.new_page_7, "Fügt eine neue räumliche Einheit der Liste hinzu.", "Neuer Eintrag", Keys.None, "N", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "Eintrag" & Chr(13) & Chr(10) & "bearbeiten", 4203, 0, iconsAndImages.eIcons16.page1_edit, iconsAndImages.eIcons32.page1_edit, "Öffnet den Dialog zum Bearbeiten der räumlichen Einheit.", "Eintrag bearbeiten", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "Eintrag" & Chr(13) & Chr(10) & "löschen", 4204, 0, iconsAndImages.eIcons16.delete_new_18, iconsAndImages.eIcons32.delete_new_18, "Löscht die ausgewählte räumliche Einheit.", "Eintrag löschen", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
-        _Ribbon.AddBigButton(RibbonGroup, "Aktualisieren", 4206, 0, iconsAndImages.eIcons16.arrow_refresh, iconsAndImages.eIcons32.arrow_refresh, "Aktualisiert die Liste.", "Aktualisieren", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Neuer" & Chr(13) & Chr(10) & "Eintrag", eMenuConstants.Regionen_Neu, 0, iconsAndImages.eIcons16.new_page_7, iconsAndImages.eIcons32.new_page_7, "Fügt eine neue räumliche Einheit der Liste hinzu.", "Neuer Eintrag", Keys.None, "N", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Eintrag" & Chr(13) & Chr(10) & "bearbeiten", eMenuConstants.Regionen_Bearbeiten, 0, iconsAndImages.eIcons16.page1_edit, iconsAndImages.eIcons32.page1_edit, "Öffnet den Dialog zum Bearbeiten der räumlichen Einheit.", "Eintrag bearbeiten", Keys.None, "B", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Eintrag" & Chr(13) & Chr(10) & "löschen", eMenuConstants.Regionen_Loeschen, 0, iconsAndImages.eIcons16.delete_new_18, iconsAndImages.eIcons32.delete_new_18, "Löscht die ausgewählte räumliche Einheit.", "Eintrag löschen", Keys.None, "L", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Aktualisieren", eMenuConstants.Regionen_Aktualisieren, 0, iconsAndImages.eIcons16.arrow_refresh, iconsAndImages.eIcons32.arrow_refresh, "Aktualisiert die Liste.", "Aktualisieren", Keys.None, "A", BarItemVisibility.Always, True, Menu_Clicked)
 
     End Sub
 
     Private Sub Create_Regionen_Tools(ByRef RibbonGroup As RibbonPageGroup)
-        _Ribbon.AddBigButton(RibbonGroup, "Räumliche" & Chr(13) & Chr(10) & "Einheit suchen", 4205, 0, iconsAndImages.eIcons16.search16x16, iconsAndImages.eIcons32.search16x16, "Öffnet den Dialog zum Suchen einer räumlichen Einheit.", "Räumliche Einheit suchen", Keys.F + Keys.Control, "S", BarItemVisibility.Always, True, Menu_Clicked)
+        _Ribbon.AddBigButton(RibbonGroup, "Räumliche" & Chr(13) & Chr(10) & "Einheit suchen", eMenuConstants.Regionen_Suchen, 0, iconsAndImages.eIcons16.search16x16, iconsAndImages.eIcons32.search16x16, "Öffnet den Dialog zum Suchen einer räumlichen Einheit.", "Räumliche Einheit suchen", Keys.F + Keys.Control, "S", BarItemVisibility.Always, True, Menu_Clicked)
     End Sub
 
 #End Region
