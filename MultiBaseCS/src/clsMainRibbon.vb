@@ -15,7 +15,7 @@ Imports iconsAndImages = NORNERIO.Standard.RessourcenFiles
 ''' <summary>
 ''' Builds the application menu, the ribbon tabs and the status bar for one RibbonControl. Every
 ''' command is wired to the single click handler given to the constructor, so the handler tells
-''' commands apart by the number passed after each caption. Which commands exist depends on the
+''' commands apart by the menu constant passed after each caption. Which commands exist depends on the
 ''' edition stored in cAppType.
 ''' </summary>
 Public Class clsMainRibbon
